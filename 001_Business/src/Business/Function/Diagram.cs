@@ -1,0 +1,10 @@
+using Business.Function;
+using System.Windows.Forms;
+using C1.Win.C1FlexGrid;
+using C1.Win.C1FlexGrid.Util;
+using UI;
+using CommonCSharp;
+
+namespace Business.Function
+{
+}

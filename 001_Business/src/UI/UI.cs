@@ -1,0 +1,8 @@
+using System.Windows.Forms;
+using C1.Win.C1FlexGrid;
+using C1.Win.C1FlexGrid.Util;
+using VbLibrary;
+
+namespace UI
+{
+}

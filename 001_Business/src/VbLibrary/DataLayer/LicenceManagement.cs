@@ -1,0 +1,5 @@
+using MagicLocalLibrary;
+
+namespace VbLibrary.DataLayer
+{
+}

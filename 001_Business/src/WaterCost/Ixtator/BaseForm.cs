@@ -1,0 +1,172 @@
+using System;
+using System.Windows.Forms;
+using System.Collections;
+using System.Threading;
+using System.Diagnostics;
+using System.Drawing;
+
+using C1.Win.C1FlexGrid;
+
+
+namespace WaterCost.Ixtator
+{
+	public class BaseForm : System.Windows.Forms.Form
+	{
+		/// <summary>
+		/// Set once: later assignments are ignored while a bar is already stored.
+		/// </summary>
+		private static Control _TheMainStatusBar = null;
+		public static Control TheMainStatusBar
+		{
+			get
+			{
+				return _TheMainStatusBar;
+			}
+			set
+			{
+				if (_TheMainStatusBar == null)
+					_TheMainStatusBar = value;
+			}
+		}
+
+		/// <summary>
+		/// Shared by every tip thread so that only one flash sequence runs on the bar at a time.
+		/// </summary>
+		private static Mutex mutex = new Mutex(false);
+
+
+
+		public static void ShowGridTip(BaseGrid grid, string message, EnumStatusMode mode)
+		{
+			if (mode == EnumStatusMode.Normal)
+				ShowNormalStatusBarText(grid, message);
+			if (EnumStatusMode.Warring == mode)
+				ShowWarringStatusBarText(grid, message);
+		}
+
+		private static void ShowNormalStatusBarText(BaseGrid grid, string message)
+		{
+			StatusThread mythread = new StatusThread(grid, mutex, TheMainStatusBar, EnumStatusMode.Warring, message);
+			Thread t = new Thread(new ThreadStart(mythread.ThreadProc));
+
+			t.Start();
+		}
+
+		class StatusThread
+		{
+			Mutex mtx;
+			Control pnl;
+			EnumStatusMode mode;
+			string message;
+
+			public StatusThread(BaseGrid grid, Mutex _mtx, Control _pnl, EnumStatusMode _mode, string _msg)
+			{
+				mtx = _mtx;
+				pnl = _pnl;
+				mode = _mode;
+				message = _msg;
+
+				// Places the tip at the bottom-right corner of the current cell, in screen
+				// coordinates.
+				Rectangle rect = grid.GetCellRect(grid.Row, grid.Col);
+
+				rect = grid.RectangleToScreen(rect);
+
+				int left = rect.Right;
+				int top = rect.Bottom;
+
+				// Clamps to the primary screen, e.g. width 1920 and bar width 300 put the left
+				// edge at 1620 at most.
+				if (left + pnl.Width > Screen.PrimaryScreen.Bounds.Width)
+				{
+					left = Screen.PrimaryScreen.Bounds.Width - pnl.Width;
+				}
+
+				if (top + pnl.Height > Screen.PrimaryScreen.Bounds.Height)
+				{
+					top = Screen.PrimaryScreen.Bounds.Height - pnl.Height;
+				}
+
+				Point location = new Point(left, top);
+
+				pnl.Location = location;
+				pnl.Visible = true;
+			}
+
+			public void ThreadProc()
+			{
+				try
+				{
+					System.Diagnostics.Debug.WriteLine("Thread from StatusThread of BaseForm");
+					pnl.Visible = true;
+					mtx.WaitOne();
+					pnl.Text = message;
+					System.Drawing.Color orginalColor = pnl.BackColor;
+					bool b = true;
+					// 24 steps of 100 ms alternate red and green text for about 2.4 seconds.
+					for (int i = 0; i < 24; i++)
+					{
+						pnl.ForeColor = (b) ? System.Drawing.Color.Red : System.Drawing.Color.Green;
+						b = !b;
+						System.Threading.Thread.Sleep(100);
+					}
+
+					pnl.BackColor = orginalColor;
+				}
+				catch (Exception)
+				{ }
+				finally
+				{
+					// Runs even after an exception, so the bar is always hidden and the mutex
+					// released.
+					pnl.Visible = false;
+					mtx.ReleaseMutex();
+				}
+			}
+		}
+
+		private static void ShowWarringStatusBarText(BaseGrid grid, string message)
+		{
+		}
+
+		public BaseForm()
+		{
+			this.StartPosition = FormStartPosition.CenterScreen;
+			this.Load += new EventHandler(BaseForm_Load);
+			this.Closed += new EventHandler(BaseForm_Closed);
+		}
+
+		public static System.Collections.ArrayList AllForms = new ArrayList();
+
+		void BaseForm_Closed(object sender, EventArgs e)
+		{
+			FormAndSetting setting = getFormAndSetting();
+
+			AllForms.Remove(setting);
+		}
+
+		void BaseForm_Load(object sender, EventArgs e)
+		{
+
+			FormAndSetting setting = getFormAndSetting();
+
+			// Keeps one entry per form; whether an entry counts as a duplicate depends on how
+			// FormAndSetting compares.
+			if (AllForms.Contains(setting))
+				return;
+
+			AllForms.Add(setting);
+		}
+
+		/// <summary>
+		/// Override to register a different setting object; the same method supplies the key for
+		/// both adding and removing.
+		/// </summary>
+		protected virtual FormAndSetting getFormAndSetting()
+		{
+			return new FormAndSetting(this);
+		}
+
+
+	}
+}

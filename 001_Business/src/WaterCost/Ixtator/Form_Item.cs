@@ -1,0 +1,7 @@
+using Business;
+using Business.Function;
+using System.Windows.Forms;
+
+namespace WaterCost.Ixtator
+{
+}
