@@ -1,4 +1,3 @@
-Imports Business.ReportBusiness.ReportCommon
 Imports VbLibrary.DataLayer
 
 ''' <summary>

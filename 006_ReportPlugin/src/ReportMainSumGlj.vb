@@ -1,7 +1,5 @@
 Option Explicit On
 Imports Business
-Imports VBReportFun
-Imports VbCom
 
 ''' <summary>
 ''' 主材汇总表

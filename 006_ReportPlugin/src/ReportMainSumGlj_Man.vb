@@ -4,7 +4,6 @@ Imports Business
 Imports VBFlexGrid = C1.Win.C1FlexGrid
 Imports VbLibrary.DataLayer.SqlHelper
 Imports Business.DataAccess.PrjReport
-Imports Business.SystemClass
 Imports System.Windows.Forms
 Imports System.Data.SqlClient
 

@@ -1,10 +1,6 @@
 Imports Business
 Imports Business.DataAccess
-Imports Business.ClassInfo
 Imports System.Data.SqlClient
-Imports Business.DataAccess.PrjReport.ReportBaseInfo
-Imports Business.DataAccess.PrjReport.ReportPrjInfo
-Imports Business.DataAccess.PrjReport.ReportEquipInfo
 Imports Business.DataAccess.PrjReport.ReportClass
 Imports VbLibrary.DataLayer
 

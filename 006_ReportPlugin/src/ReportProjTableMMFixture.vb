@@ -4,8 +4,6 @@ Imports Business.DataAccess.PrjReport.ReportClass
 Imports System.Math
 Imports Business.DataAccess
 Imports System.Drawing
-Imports Business.SysParam
-Imports VbLibrary.Generic
 Imports CELL50Lib
 
 

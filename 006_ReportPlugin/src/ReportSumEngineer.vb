@@ -1,5 +1,4 @@
 Imports option_report
-Imports Business.ReportBusiness.ReportCommon
 Imports VbLibrary.DataLayer
 ''' <summary>
 ''' Main work quantities summary: one column per PriceType entry, and one row per node of the

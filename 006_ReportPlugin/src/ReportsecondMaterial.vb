@@ -1,4 +1,3 @@
-Imports Business.ReportBusiness.ReportCommon
 Imports VbLibrary.DataLayer
 ''' <summary>
 ''' Secondary material budget prices. It lists PriceMaterial rows with a positive price,

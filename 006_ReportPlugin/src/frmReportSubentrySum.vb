@@ -1,4 +1,3 @@
-Imports Business.Publics
 Imports VbLibrary.DataLayer
 Public Class frmReportSubentrySum
     Public sql As SqlClient.SqlConnection
