@@ -1,0 +1,196 @@
+CREATE PROCEDURE GS_Machine_SelectSort()
+SELECT s.TreeID, s.TreeCode, s.Name, (SELECT COUNT(*) FROM PriceMachine m JOIN PriceMachineSort t ON t.TreeID = m.TreeID WHERE LEFT(t.TreeCode, CHAR_LENGTH(s.TreeCode)) = s.TreeCode) AS ItemPriceNum
+FROM PriceMachineSort s ORDER BY s.TreeCode
+GO
+CREATE PROCEDURE GS_Machine_Select(p_TreeCode varchar(100))
+SELECT m.TreeID, m.AllowDelete, m.GljCode, m.Name, m.Spell, m.Unit, m.GGName, m.GGNumeric, m.OneTotol, m.OneNum, m.OneTotolLimit, m.TwoTotol, m.TwoNum, m.TwoTotolLimit,
+  m.ThreeTotol, m.ThreeNum, m.ThreeTotolLimit, m.Price, m.PriceLimit, m.Memo, m.ToPrinter, m.Used
+FROM PriceMachine m
+WHERE IFNULL(p_TreeCode, '') = '' OR m.TreeID IN (SELECT TreeID FROM PriceMachineSort WHERE LEFT(TreeCode, CHAR_LENGTH(p_TreeCode)) = p_TreeCode)
+ORDER BY m.GljCode
+GO
+CREATE PROCEDURE GS_Machine_Insert(p_TreeID int, p_GLJCode varchar(20), p_Name varchar(100), p_Unit varchar(20), p_GGName varchar(50), p_GGNumeric decimal(18,4),
+  p_OneTotol decimal(18,4), p_OneTotolLimit decimal(18,4), p_OneNum decimal(18,4), p_TwoTotol decimal(18,4), p_TwoTotolLimit decimal(18,4), p_TwoNum decimal(18,4),
+  p_ThreeTotol decimal(18,4), p_ThreeTotolLimit decimal(18,4), p_ThreeNum decimal(18,4), p_Memo varchar(200), p_ToPrinter bit)
+INSERT INTO PriceMachine (TreeID, GljCode, Name, Spell, Unit, GGName, GGNumeric, OneTotol, OneTotolLimit, OneNum, TwoTotol, TwoTotolLimit, TwoNum,
+  ThreeTotol, ThreeTotolLimit, ThreeNum, Memo, ToPrinter, AllowDelete, Price, PriceLimit)
+VALUES (IFNULL(p_TreeID, 0), p_GLJCode, p_Name, FUN_GETSPELL(p_Name), p_Unit, p_GGName, IFNULL(p_GGNumeric, 0), IFNULL(p_OneTotol, 0), IFNULL(p_OneTotolLimit, 0),
+  IFNULL(p_OneNum, 1), IFNULL(p_TwoTotol, 0), IFNULL(p_TwoTotolLimit, 0), IFNULL(p_TwoNum, 1), IFNULL(p_ThreeTotol, 0), IFNULL(p_ThreeTotolLimit, 0), IFNULL(p_ThreeNum, 1),
+  p_Memo, IFNULL(p_ToPrinter, 0), 1,
+  IFNULL(p_OneTotol, 0) * IFNULL(p_OneNum, 1) + IFNULL(p_TwoTotol, 0) * IFNULL(p_TwoNum, 1) + IFNULL(p_ThreeTotol, 0) * IFNULL(p_ThreeNum, 1),
+  IFNULL(p_OneTotolLimit, 0) * IFNULL(p_OneNum, 1) + IFNULL(p_TwoTotolLimit, 0) * IFNULL(p_TwoNum, 1) + IFNULL(p_ThreeTotolLimit, 0) * IFNULL(p_ThreeNum, 1))
+GO
+CREATE PROCEDURE GS_Machine_Update(p_GLJCode varchar(20), p_Name varchar(100), p_Unit varchar(20), p_GGName varchar(50), p_GGNumeric decimal(18,4),
+  p_OneTotol decimal(18,4), p_OneTotolLimit decimal(18,4), p_OneNum decimal(18,4), p_TwoTotol decimal(18,4), p_TwoTotolLimit decimal(18,4), p_TwoNum decimal(18,4),
+  p_ThreeTotol decimal(18,4), p_ThreeTotolLimit decimal(18,4), p_ThreeNum decimal(18,4), p_Memo varchar(200), p_ToPrinter bit, p_GLJCodeOld varchar(50))
+BEGIN
+  IF p_GLJCode <> p_GLJCodeOld THEN
+    UPDATE PriceMachineDetail SET GljCode = p_GLJCode WHERE GljCode = p_GLJCodeOld;
+    UPDATE ProjRationDetail SET GljCode = p_GLJCode WHERE GljCode = p_GLJCodeOld;
+  END IF;
+  UPDATE PriceMachine SET GljCode = p_GLJCode, Name = p_Name, Spell = FUN_GETSPELL(p_Name), Unit = p_Unit, GGName = p_GGName, GGNumeric = IFNULL(p_GGNumeric, 0),
+    OneTotol = IFNULL(p_OneTotol, 0), OneTotolLimit = IFNULL(p_OneTotolLimit, 0), OneNum = IFNULL(p_OneNum, 1), TwoTotol = IFNULL(p_TwoTotol, 0),
+    TwoTotolLimit = IFNULL(p_TwoTotolLimit, 0), TwoNum = IFNULL(p_TwoNum, 1), ThreeTotol = IFNULL(p_ThreeTotol, 0), ThreeTotolLimit = IFNULL(p_ThreeTotolLimit, 0),
+    ThreeNum = IFNULL(p_ThreeNum, 1), Memo = p_Memo, ToPrinter = IFNULL(p_ToPrinter, 0),
+    Price = IFNULL(p_OneTotol, 0) * IFNULL(p_OneNum, 1) + IFNULL(p_TwoTotol, 0) * IFNULL(p_TwoNum, 1) + IFNULL(p_ThreeTotol, 0) * IFNULL(p_ThreeNum, 1),
+    PriceLimit = IFNULL(p_OneTotolLimit, 0) * IFNULL(p_OneNum, 1) + IFNULL(p_TwoTotolLimit, 0) * IFNULL(p_TwoNum, 1) + IFNULL(p_ThreeTotolLimit, 0) * IFNULL(p_ThreeNum, 1)
+  WHERE GljCode = p_GLJCodeOld;
+END
+GO
+CREATE PROCEDURE GS_Machine_Delete(p_GLJCode varchar(20))
+BEGIN
+  IF EXISTS (SELECT 1 FROM ProjRationDetail WHERE GljCode = p_GLJCode) OR EXISTS (SELECT 1 FROM AppendRationDetail WHERE DetailCode = p_GLJCode)
+     OR EXISTS (SELECT 1 FROM PriceMaterialDFSMachine WHERE MachineCode = p_GLJCode) THEN
+    SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = 'used';
+  END IF;
+  DELETE FROM PriceMachineDetail WHERE GljCode = p_GLJCode;
+  DELETE FROM PriceMachine WHERE GljCode = p_GLJCode;
+END
+GO
+CREATE PROCEDURE GS_Machine_ComputeAllPrice()
+BEGIN
+  UPDATE PriceMachine m LEFT JOIN (SELECT GljCode, SUM(NewAmount * Price) AS T, SUM(NewAmount * LimitPrice) AS L FROM PriceMachineDetail GROUP BY GljCode) d
+    ON d.GljCode = m.GljCode
+  SET m.TwoTotol = IFNULL(d.T, 0), m.TwoTotolLimit = IFNULL(d.L, 0);
+  UPDATE PriceMachine SET Price = OneTotol * OneNum + TwoTotol * TwoNum + ThreeTotol * ThreeNum,
+    PriceLimit = OneTotolLimit * OneNum + TwoTotolLimit * TwoNum + ThreeTotolLimit * ThreeNum;
+  UPDATE PriceMachine m SET m.Used = EXISTS (SELECT 1 FROM ProjRationDetail d WHERE d.GljCode = m.GljCode);
+  CALL GS_Detail_RefreshPrice();
+END
+GO
+CREATE PROCEDURE GS_Machine_DFS_ComputeAllPrice()
+BEGIN
+  CALL GS_Machine_ComputeAllPrice();
+  UPDATE PriceMaterialDFSMachine d JOIN PriceMachine m ON m.GljCode = d.MachineCode SET d.Price = m.Price, d.PriceTotol = m.Price * d.Number;
+END
+GO
+CREATE PROCEDURE GS_Machine_Select_For_InsertDialog(p_gljCode varchar(20), p_selfTableGljCode varchar(20), p_ISZero bit, p_ISLike bit, p_TableName varchar(100),
+  p_SelectType int, p_TableColGlj varchar(20), p_SelWhere varchar(100))
+BEGIN
+  SET @dlg_sql = CONCAT('SELECT GljCode, Name, Spell, Unit, GGName, GGNumeric, Price, PriceLimit AS LimitPrice, Memo FROM PriceMachine WHERE 1=1',
+    GS_InsertDialog_Filter('GljCode', p_gljCode, p_selfTableGljCode, p_TableName, p_TableColGlj, p_SelWhere), ' ORDER BY GljCode');
+  PREPARE dlg_stmt FROM @dlg_sql;
+  EXECUTE dlg_stmt;
+  DEALLOCATE PREPARE dlg_stmt;
+END
+GO
+CREATE PROCEDURE GS_MachineDetail_SelectAllWMachineCodeLogic(p_GljCode varchar(20))
+SELECT d.GljCode, d.DetailCode, g.Name, d.Unit, d.Price, d.LimitPrice, d.OldAmount, d.ChangeFormula, d.NewAmount, d.Type
+FROM PriceMachineDetail d LEFT JOIN (SELECT GljCode, Name FROM PriceManual UNION ALL SELECT GljCode, Name FROM PriceMaterial) g ON g.GljCode = d.DetailCode
+WHERE d.GljCode = p_GljCode ORDER BY d.DetailCode
+GO
+CREATE PROCEDURE GS_MachineDetail_Insert(p_GljCode varchar(20), p_DetailCode varchar(20), p_Unit varchar(20), p_Price decimal(18,4), p_LimitPrice decimal(18,4),
+  p_OldAmount decimal(18,4), p_NewAmount decimal(18,4), p_ChangeFormula varchar(100), p_Type int)
+INSERT INTO PriceMachineDetail (GljCode, DetailCode, Unit, Price, LimitPrice, OldAmount, NewAmount, ChangeFormula, Type)
+VALUES (p_GljCode, p_DetailCode, p_Unit, IFNULL(p_Price, 0), IFNULL(p_LimitPrice, 0), IFNULL(p_OldAmount, 0), IFNULL(p_NewAmount, IFNULL(p_OldAmount, 0)), p_ChangeFormula, IFNULL(p_Type, 2))
+GO
+CREATE PROCEDURE GS_MachineDetail_Update(p_GljCode varchar(20), p_DetailCode varchar(20), p_NewAmount decimal(18,4), p_ChangeFormula varchar(100), p_Type int)
+UPDATE PriceMachineDetail SET NewAmount = IFNULL(p_NewAmount, 0), ChangeFormula = p_ChangeFormula, Type = IFNULL(p_Type, Type)
+WHERE GljCode = p_GljCode AND DetailCode = p_DetailCode
+GO
+CREATE PROCEDURE GS_MachineDetail_Delete(p_GljCode varchar(20), p_DetailCode varchar(100))
+DELETE FROM PriceMachineDetail WHERE GljCode = p_GljCode AND DetailCode = p_DetailCode
+GO
+CREATE PROCEDURE Gs_MachineDetail_Machine2Detail(p_GljCode varchar(20), p_DetailCode varchar(20))
+INSERT INTO PriceMachineDetail (GljCode, DetailCode, Unit, Price, LimitPrice, OldAmount, NewAmount, Type)
+SELECT p_GljCode, d.DetailCode, g.Unit, IFNULL(g.Price, 0), IFNULL(g.LimitPrice, 0), d.Amount, d.Amount, d.Type
+FROM gsfoundation.GljMachineDetail d JOIN ItemSetup i ON i.RationSort = d.RationSort
+LEFT JOIN (SELECT GljCode, Unit, Price, LimitPrice FROM PriceManual UNION ALL SELECT GljCode, Unit, Price, LimitPrice FROM PriceMaterial) g ON g.GljCode = d.DetailCode
+WHERE d.GljCode = p_DetailCode AND NOT EXISTS (SELECT 1 FROM PriceMachineDetail x WHERE x.GljCode = p_GljCode AND x.DetailCode = d.DetailCode)
+GO
+CREATE PROCEDURE GS_PriceMachine_ImportNum(p_NumSortID int)
+BEGIN
+  UPDATE PriceMachine m JOIN gsfoundation.GljMachineOneNum n ON n.GljCode = m.GljCode AND n.NumSortID = p_NumSortID SET m.OneNum = n.OneNum;
+  UPDATE PriceMachine SET Price = OneTotol * OneNum + TwoTotol * TwoNum + ThreeTotol * ThreeNum,
+    PriceLimit = OneTotolLimit * OneNum + TwoTotolLimit * TwoNum + ThreeTotolLimit * ThreeNum;
+END
+GO
+CREATE PROCEDURE GS_DFS_selectMachine(p_MaterialCode varchar(20), p_Sort int)
+SELECT ID, GljCode AS MaterialCode, MachineCode, Name, Unit, NumberGG, Price, Number, PriceTotol, Sort
+FROM PriceMaterialDFSMachine WHERE GljCode = p_MaterialCode AND Sort = p_Sort ORDER BY ID
+GO
+CREATE PROCEDURE GS_DFS_MachineInsert(INOUT p_id int, p_MaterialCode varchar(20), p_name varchar(20), p_unit varchar(20), p_MachineCode varchar(20),
+  p_numberGG decimal(18,4), p_price decimal(18,4), p_number int, p_sort int)
+BEGIN
+  INSERT INTO PriceMaterialDFSMachine (GljCode, MachineCode, Name, Unit, NumberGG, Price, Number, PriceTotol, Sort)
+  VALUES (p_MaterialCode, p_MachineCode, p_name, p_unit, IFNULL(p_numberGG, 0), IFNULL(p_price, 0), IFNULL(p_number, 0), IFNULL(p_price, 0) * IFNULL(p_number, 0), IFNULL(p_sort, 0));
+  SET p_id = LAST_INSERT_ID();
+END
+GO
+CREATE PROCEDURE GS_DFS_updateMachine(p_id int, p_number decimal(18,4), p_numberGG decimal(18,4))
+UPDATE PriceMaterialDFSMachine SET Number = IFNULL(p_number, 0), NumberGG = IFNULL(p_numberGG, 0), PriceTotol = Price * IFNULL(p_number, 0) WHERE ID = p_id
+GO
+CREATE PROCEDURE GS_DFS_DeleteMachine(p_id int)
+DELETE FROM PriceMaterialDFSMachine WHERE ID = p_id
+GO
+CREATE PROCEDURE GS_DTree_Select()
+SELECT TreeID, TreeCode, GljCode AS MaterialCode, Name, Spell, Unit, BasePriceNumber, BasePrice, SJPercent, Price, IsByHand, Sort
+FROM PriceMaterialDFS WHERE Sort = 0 ORDER BY TreeCode
+GO
+CREATE PROCEDURE GS_DTree_Update(p_price decimal(18,4), p_isbyhand bit)
+UPDATE PriceMaterialDFS SET Price = IFNULL(p_price, 0), IsByHand = IFNULL(p_isbyhand, 0) WHERE Sort = 0
+GO
+CREATE PROCEDURE GS_FSTree_Select(p_Sort int)
+SELECT TreeID, TreeCode, GljCode AS MaterialCode, Name, Spell, Unit, BasePriceNumber, BasePrice, Price, SJPercent, baseAndPrice, IsByHand, Sort
+FROM PriceMaterialDFS WHERE Sort = p_Sort ORDER BY TreeCode
+GO
+CREATE PROCEDURE GS_FSTree_Insert(INOUT p_TreeID int, p_Sort int, p_GljCode varchar(20), p_TreeCode varchar(100), p_Level int)
+BEGIN
+  INSERT INTO PriceMaterialDFS (TreeCode, GljCode, Sort, Unit) VALUES (p_TreeCode, p_GljCode, IFNULL(p_Sort, 0),
+    (SELECT Unit FROM PriceMaterial WHERE GljCode = CASE IFNULL(p_Sort, 0) WHEN 0 THEN 'C110010' WHEN 3 THEN 'C110020' ELSE 'C110030' END));
+  SET p_TreeID = LAST_INSERT_ID();
+END
+GO
+CREATE PROCEDURE GS_FSTree_Update(p_TreeID int, p_MaterialCode varchar(20), p_Name varchar(100), p_unit varchar(50), p_price decimal(18,4), p_SJPercent decimal(18,4),
+  p_BasePriceNumber int, p_basePrice decimal(18,4), p_baseandprice decimal(18,4), p_isbyhand char(1))
+UPDATE PriceMaterialDFS SET GljCode = p_MaterialCode, Name = p_Name, Spell = FUN_GETSPELL(p_Name), Unit = p_unit, Price = IFNULL(p_price, 0),
+  SJPercent = IFNULL(p_SJPercent, 0), BasePriceNumber = IFNULL(p_BasePriceNumber, 0), BasePrice = IFNULL(p_basePrice, 0), baseAndPrice = IFNULL(p_baseandprice, 0),
+  IsByHand = IF(p_isbyhand IN ('1', 'T', 't', 'Y', 'y'), 1, 0)
+WHERE TreeID = p_TreeID
+GO
+CREATE PROCEDURE GS_FSTree_Delete(p_TreeID int)
+BEGIN
+  DECLARE v_code varchar(100);
+  DECLARE v_sort int;
+  SELECT TreeCode, Sort INTO v_code, v_sort FROM PriceMaterialDFS WHERE TreeID = p_TreeID;
+  DELETE FROM PriceMaterialDFS WHERE Sort = v_sort AND TreeID <> p_TreeID AND LEFT(TreeCode, CHAR_LENGTH(v_code)) = v_code;
+  DELETE FROM PriceMaterialDFS WHERE TreeID = p_TreeID;
+END
+GO
+CREATE PROCEDURE GS_FSpar_Select(p_GljCode varchar(20), p_Sort int)
+SELECT parID, GljCode, FldEle_ID, FldEle_Para, FldEle_Unit, FldEle_Num, FldEle_Memo, FldEle_SPell, sort
+FROM PriceMaterialDFSParMain WHERE GljCode = p_GljCode AND sort = p_Sort ORDER BY FldEle_ID
+GO
+CREATE PROCEDURE GS_DPar_Update(p_FldEle_Num decimal(18,4), p_parID int)
+UPDATE PriceMaterialDFSParMain SET FldEle_Num = IFNULL(p_FldEle_Num, 0) WHERE parID = p_parID
+GO
+CREATE PROCEDURE GS_WaterFee_SelectTOBasePrice(p_gljcode varchar(20), p_treeid int)
+SELECT d.TreeID, d.Name, d.Price, d.TreeCode FROM PriceMaterialDFS d
+WHERE d.Sort = 2 AND d.TreeID <> IFNULL(p_treeid, 0) AND CHAR_LENGTH(d.TreeCode) > 4 ORDER BY d.TreeCode
+GO
+CREATE PROCEDURE GS_ComputeDFS_Sort(p_Sort int)
+BEGIN
+  DECLARE v_total decimal(18,4);
+  DECLARE v_par decimal(18,4);
+  SELECT IFNULL(SUM(PriceTotol), 0) INTO v_total FROM PriceMaterialDFSMachine WHERE Sort IN (0, 1, 2)
+    AND GljCode = CASE p_Sort WHEN 0 THEN 'C110010' WHEN 3 THEN 'C110020' ELSE 'C110030' END;
+  SELECT IFNULL(SUM(FldEle_Num), 0) INTO v_par FROM PriceMaterialDFSParMain WHERE sort = p_Sort;
+  UPDATE PriceMaterialDFS SET Price = CASE WHEN v_par > 0 THEN ROUND(v_total / v_par, 4) ELSE BasePrice END
+  WHERE Sort = p_Sort AND IsByHand = 0 AND CHAR_LENGTH(TreeCode) > 4;
+  UPDATE PriceMaterialDFS SET baseAndPrice = Price * SJPercent / 100 WHERE Sort = p_Sort AND CHAR_LENGTH(TreeCode) > 4;
+  UPDATE PriceMaterialDFS r SET r.Price = IFNULL((SELECT SUM(c.baseAndPrice) FROM PriceMaterialDFS c WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) > 4), r.Price)
+  WHERE r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 4 AND r.IsByHand = 0
+    AND EXISTS (SELECT 1 FROM PriceMaterialDFS c WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) > 4);
+  UPDATE PriceMaterial m JOIN PriceMaterialDFS r ON r.GljCode = m.GljCode AND r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 4 SET m.Price = r.Price;
+  CALL GS_Detail_RefreshPrice();
+END
+GO
+CREATE PROCEDURE GS_ComputeDFS_D()
+CALL GS_ComputeDFS_Sort(0)
+GO
+CREATE PROCEDURE GS_ComputeDFS_S()
+CALL GS_ComputeDFS_Sort(2)
+GO
+CREATE PROCEDURE GS_ComputeDFS_F()
+CALL GS_ComputeDFS_Sort(3)
+GO
