@@ -13,19 +13,19 @@ Public Class ADLL
     ''' Declare without Unicode or Auto marshals strings as ANSI, and ByRef String lets the
     ''' native side hand back a changed string.
     ''' </summary>
-    Declare Function III Lib "A" (ByRef ServName As String, _
-                        ByRef UserName As String, _
-                        ByRef PassWord As String) As Integer
+    Declare Function III Lib "A" (<MarshalAs(UnmanagedType.LPStr)> ByRef ServName As String, _
+                        <MarshalAs(UnmanagedType.LPStr)> ByRef UserName As String, _
+                        <MarshalAs(UnmanagedType.LPStr)> ByRef PassWord As String) As Integer
     Declare Function AAA Lib "A" (ByVal iMasterBility As Integer, _
-                        ByRef strLoginName As String, _
-                        ByRef strItemName As String, _
-                        ByRef strDbName As String, _
+                        <MarshalAs(UnmanagedType.LPStr)> ByRef strLoginName As String, _
+                        <MarshalAs(UnmanagedType.LPStr)> ByRef strItemName As String, _
+                        <MarshalAs(UnmanagedType.LPStr)> ByRef strDbName As String, _
                         ByVal iRationSort As Integer, _
                         ByVal pFun As StepInFuc) As Integer
-    Declare Function C Lib "A" (ByRef strFormula As String) As Double
-    Declare Function T Lib "A" (ByRef dbName As String) As Integer
-    Declare Function M Lib "A" (ByRef dbName As String) As Integer
+    Declare Function C Lib "A" (<MarshalAs(UnmanagedType.LPStr)> ByRef strFormula As String) As Double
+    Declare Function T Lib "A" (<MarshalAs(UnmanagedType.LPStr)> ByRef dbName As String) As Integer
+    Declare Function M Lib "A" (<MarshalAs(UnmanagedType.LPStr)> ByRef dbName As String) As Integer
     Declare Function U Lib "A" () As Integer
-    Declare Function G Lib "A" (ByRef dbName As String) As Integer
+    Declare Function G Lib "A" (<MarshalAs(UnmanagedType.LPStr)> ByRef dbName As String) As Integer
     Declare Sub CL Lib "A" ()
 End Class
