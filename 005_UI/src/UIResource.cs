@@ -176,9 +176,9 @@ namespace UI
 
 
         /// <summary>
-        /// 资源管理器
+        /// 资源管理器：程序目录下的 image.resources
         /// </summary>
-        public static ResourceManager m_ResourceManager=ResourceManager.CreateFileBasedResourceManager("image", ".", null);
+        public static ResourceManager m_ResourceManager=ResourceManager.CreateFileBasedResourceManager("image", Application.StartupPath, null);
 
 
     }

@@ -1,4 +1,3 @@
-Imports AxCELL50Lib.AxCell
 Imports VbLibrary.DataLayer
 
 ''' <summary>

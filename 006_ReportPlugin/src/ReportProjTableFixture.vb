@@ -105,7 +105,7 @@ Public Class ReportProjTableFixture
                             Exit For
                         End If
                         sortID = CType(dr("Sortid"), Integer)
-                        Call ReportCommon.InsertCopy(cell, CurSheet, index, , TempletRowCount, TempletColCount, TempletRows, TempletCols, True)
+                        Call ReportCommon.InsertCopy(cell, CurSheet, index, -1, TempletRowCount, TempletColCount, TempletRows, TempletCols, True)
                         ' Block index spans rows index*TempletRowCount+1 to
                         ' (index+1)*TempletRowCount. For example, with TempletRowCount 20,
                         ' TempletRows 5, TempletColCount 10 and index 0, the arguments are 1, 5,

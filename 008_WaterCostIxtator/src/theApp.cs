@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using Microsoft.Win32;
 using System.Data.OleDb;
 using System.Data.SqlClient;
-using Business.Data;
 using VbLibrary.DataLayer;
 using VbLibrary;
 using WaterCost.Ixtator;

@@ -8,7 +8,6 @@ using System.Windows.Forms;
 
 using WaterCost.Ixtator;
 using VbLibrary;
-using WaterCost.RationManage;
 using VbLibrary.DataLayer;
 
 using Business.Static;

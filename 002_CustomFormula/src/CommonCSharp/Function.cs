@@ -268,6 +268,19 @@ namespace CommonCSharp
         }
 
         /// <summary>
+        /// 转换失败（含 null）时返回 defaultValue，不抛出异常
+        /// </summary>
+        public static double ToDouble(object o, double defaultValue)
+        {
+            return ToDouble(o, defaultValue, false);
+        }
+
+        public static int ToInt(object o, int defaultValue)
+        {
+            return ToInt(o, defaultValue, false);
+        }
+
+        /// <summary>
         /// 转换成Bool型的数值，如果转换失败，则该Exception是否能 throw
         /// </summary>
         /// <param name="o"></param>

@@ -16,11 +16,18 @@ Namespace DataLayer
         Private Shared m_DataDir As String
         Private Shared m_SqlUserName As String = ""
 
+        ''' <summary>
+        ''' Initial sets Ok, NoFoundation, LoginError and OtherError; the callers read the same values
+        ''' as Success, JudgeConnectError and JudgeSerialError.
+        ''' </summary>
         Public Enum DbConnetError
             Ok = 0
             NoFoundation = 1
             LoginError = 2
             OtherError = 3
+            Success = Ok
+            JudgeConnectError = LoginError
+            JudgeSerialError = OtherError
         End Enum
 
         Public Shared ReadOnly Property IsLocal() As Boolean
@@ -178,10 +185,11 @@ Namespace DataLayer
             Catch ex As Exception
             End Try
 
+            ' Mono's SqlClient refuses the keyword Connection Reset, so the pool's default applies.
             If sqlUser Is Nothing OrElse sqlUser.Length = 0 Then
-                connStr = String.Format("Server={0}; Database={1}; Integrated Security=SSPI; Connection Reset='false'; Max Pool Size=5", sqlServerName, dbBaseName)
+                connStr = String.Format("Server={0}; Database={1}; Integrated Security=SSPI; Max Pool Size=5", sqlServerName, dbBaseName)
             Else
-                connStr = String.Format("Server={0}; Database={1}; User Id={2}; Password={3}; Connection Reset='false'; Max Pool Size=5", sqlServerName, dbBaseName, sqlUser, sqlPW)
+                connStr = String.Format("Server={0}; Database={1}; User Id={2}; Password={3}; Max Pool Size=5", sqlServerName, dbBaseName, sqlUser, sqlPW)
             End If
 
             conn = New SqlConnection(connStr)

@@ -249,7 +249,7 @@ Namespace DataLayer
         ''' An unknown item name gives index -1 and throws. With repeated names the first match
         ''' wins. m_CanDo is filled only by Open, so this works only after Open.
         ''' </summary>
-        Default Public ReadOnly Property CanDo(ByVal itemName As String) As Integer
+        Public ReadOnly Property CanDo(ByVal itemName As String) As Integer
             Get
                 Return m_CanDo(m_itemNames.IndexOf(itemName))
             End Get

@@ -1,7 +1,6 @@
 using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
-using WaterCost.Function;
 using CommonCSharp;
 
 namespace Business.Dialog

@@ -6,7 +6,6 @@ using C1.Win.C1Command;
 using CommonCSharp;
 
 using VbLibrary;
-using VbLibrary.Function;
 using VbLibrary.DataLayer;
 using C1.Win.C1FlexGrid;
 using System.Drawing;

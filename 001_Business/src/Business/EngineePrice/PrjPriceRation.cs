@@ -128,7 +128,7 @@ namespace Business.EngineePrice
 				{
 					if(e.Row>=grid.Rows.Fixed)
 						if(!(bool)grid[e.Row,grid.Cols.Fixed+PrjPriceRationCols.AllowEdit])
-							e.Image = (Image)WaterCost.ResourceMange.Images[3];
+							e.Image = (Image)Business.ResourceMange.Images[3];
 				}
 				if(e.Col == grid.Cols.Fixed + PrjPriceRationCols.ChangeFormula)
 					e.Text=grid[e.Row,grid.Cols.Fixed + PrjPriceRationCols.Amount].ToString();
@@ -136,7 +136,7 @@ namespace Business.EngineePrice
 			catch (System.Exception ee)
 			{
 				TheGrid.UpdateData(true,null,null);
-				e.Image = (Image)WaterCost.ResourceMange.Images[3];
+				e.Image = (Image)Business.ResourceMange.Images[3];
 				ExceptionFinction.HandleOtherExption(ee,this);
 			}
 		}
@@ -674,7 +674,7 @@ namespace Business.EngineePrice
 				try
 				{
 					express=grid[e.Row,grid.ColFixed + PrjPriceRationCols.ChangeFormula].ToString();
-					grid[e.Row,grid.ColFixed + PrjPriceRationCols.Amount,true]= Business.CustomFormula.CalcluteNormalExpress.Calclute(express);
+					grid[e.Row,grid.ColFixed + PrjPriceRationCols.Amount,true]= CustomFormula.CalcluteNormalExpress.Calclute(express);
 				}
 				catch(Exception exp)
 				{

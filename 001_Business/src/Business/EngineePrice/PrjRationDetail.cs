@@ -8,13 +8,8 @@ using C1.Win.C1Command;
 using C1.Win.C1FlexGrid;
 
 using WaterCost.Ixtator;
-using WaterCost.Ixtator.Data;
 using WaterCost.Ixtator.Dialog.DlgInsertDetail;
-using WaterCost.Ixtator.Dialog.FrmChooseLinShi;
-using WaterCost.Ixtator.Data.Helper;
-using WaterCost.Ixtator.Protocol;
 using WaterCost.Ixtator.Dialog;
-using WaterCost.Ixtator.Data.GetFee;
 
 using FlexMultiColumnDropDown;
 using Business.Static;

@@ -7,7 +7,6 @@ using System.Windows.Forms;
 using System.Data;
 
 using WaterCost.Ixtator;
-using WaterCost.Ixtator.Function;
 
 namespace Business.Function
 {

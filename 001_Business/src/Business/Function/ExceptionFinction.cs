@@ -7,7 +7,7 @@ using WaterCost.Ixtator;
 
 namespace Business.Function
 {
-    public class ExceptionFinction
+    public partial class ExceptionFinction
     {
         public class ExceptionLevel
         {

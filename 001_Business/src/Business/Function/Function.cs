@@ -2,7 +2,6 @@ using System.Collections;
 using C1.Win.C1FlexGrid;
 using C1.Win.C1FlexGrid.Util;
 using System.Windows.Forms;
-using CommonCSharp.Function;
 
 namespace Business.Function
 {

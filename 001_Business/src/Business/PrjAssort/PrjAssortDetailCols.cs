@@ -5,7 +5,6 @@ using System.Windows.Forms;
 
 using Business.Static;
 using Business.Function;
-using VersionControl.Function;
 using WaterCost.Ixtator;
 namespace Business.PrjAssort
 {

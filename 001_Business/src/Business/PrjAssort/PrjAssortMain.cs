@@ -6,7 +6,6 @@ using WaterCost.Ixtator;
 
 using C1.Win.C1FlexGrid;
 
-using WaterCost.Ixtator.Function;
 using Business.Static;
 using Business.Function;
 using System.Windows.Forms;

@@ -5,7 +5,6 @@ using WaterCost.Ixtator;
 using C1.Win.C1FlexGrid;
 using System.Windows.Forms;
 
-using WaterCost.Ixtator.Function;
 using Business.Static;
 
 namespace Business.PrjDfShui

@@ -10,7 +10,6 @@ using Business.Function;
 using Business.Dialog;
 using Business.Dialog.Machine;
 using Business.Static;
-using MagicLibrary;
 using Business.Dialog.DlgInsertDetail;
 using Business.Dialog.Special;
 

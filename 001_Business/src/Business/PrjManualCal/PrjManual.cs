@@ -207,7 +207,7 @@ namespace Business.PrjManualCal
                 // canDelete as it was passed in.
                 allowDel = (bool)grid[row, grid.ColFixed + PrjManualCols.AllowDelete];
                 if (!allowDel)
-                    Resource.ShowWarning("WAR_CANNOT_DELETE");
+                    VbLibrary.Resource.ShowWarning("WAR_CANNOT_DELETE");
                 canDelete = allowDel;
             }
             catch (Exception exp)

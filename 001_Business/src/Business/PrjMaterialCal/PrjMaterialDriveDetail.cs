@@ -4,7 +4,6 @@ using VbLibrary;
 using System.Data ;
 using WaterCost.Ixtator;
 using C1.Win.C1FlexGrid;
-using WaterCost.Function ;
 using Business.Function;
 using Business.Static;
 namespace Business.PrjMaterialCal

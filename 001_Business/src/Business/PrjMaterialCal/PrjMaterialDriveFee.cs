@@ -2,11 +2,9 @@ using System;
 using System.Data.SqlClient ;
 using System.Data ;
 using Business.Function;
-using WaterCost.Void ;
 using VbLibrary ;
 using C1.Win.C1FlexGrid;
 using WaterCost.Ixtator;
-using WaterCost.Function ;
 using Business.Static;
 namespace Business.PrjMaterialCal
 {

@@ -1,14 +1,11 @@
 using System.Data.SqlClient ;
 using VbLibrary;
-using UI.Components.XmlUi.Cols;
 using WaterCost.Ixtator;
 using Business.Function;
-using WaterCost.Function;
 using Business.Static;
 
 using CustomFormula;
 using C1.Win.C1FlexGrid;
-using WaterCost.Void;
 namespace Business.PrjMaterialCal
 {
     #region Cols

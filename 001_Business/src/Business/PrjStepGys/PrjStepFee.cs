@@ -2,14 +2,10 @@ using System;
 using System.Data;
 using System.Windows.Forms;
 
-using Business.Function.DomainDataLogic.GetFormula;
 
 using CommonCSharp;
 using CustomFormula;
-using MagicLibrary;
-using MaterialCostLibAccess;
 using WaterCost.Ixtator;
-using PrjStructure;
 using Business.Static;
 
 namespace Business.PrjStepGys

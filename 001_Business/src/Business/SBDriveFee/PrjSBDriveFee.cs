@@ -1,6 +1,5 @@
 using System;
 using WaterCost.Ixtator;
-using MagicReportLocal;
 using System.Data;
 using System.Data.SqlClient;
 using Business.Function;

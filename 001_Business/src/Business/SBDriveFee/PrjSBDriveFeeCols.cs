@@ -1,14 +1,9 @@
-using Magic.Application;
 using System.Windows.Forms;
 using C1.Win.C1FlexGrid;
 using Business.Static;
 using Business.Function;
-using App.Static;
-using PowerCalculateDLL;
 using C1.Win.C1Command;
 using System.Data.SqlClient;
-using VBUtilityFunc;
-using Business.CfgVars;
 
 
 namespace Business.SBDriveFee

@@ -3,14 +3,14 @@ using System.Data;
 using System.Data.Common;
 using System.Data.SqlClient;
 using Business.Dialog;
-using VBLibrary;
+using ManualConst = Business.Dialog.ManualConst;
 
 namespace Business.Static
 {
     /// <summary>
     /// 参数定义
     /// </summary>
-    public class ParameterDefine
+    public partial class ParameterDefine
     {
         /// <summary>
         /// 修改工程量

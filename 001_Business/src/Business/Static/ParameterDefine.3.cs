@@ -7,7 +7,7 @@ namespace Business.Static
     /// Static factories that build a fresh SqlParameter array for one stored command each.
     /// Parameter names, types and sizes must match the command text, which lives elsewhere.
     /// </summary>
-    public class ParameterDefine
+    public partial class ParameterDefine
     {
         /// <summary>
         /// 更新地铁机械费

@@ -2,7 +2,6 @@ using System;
 using System.Data;
 using System.Data.SqlClient;
 using VersionControl;
-using MagicLocalLibrary;
 
 
 namespace Business.Static

@@ -2,11 +2,9 @@ using System;
 using System.Data.SqlClient;
 using System.Data;
 
-using Common.Static;
 using Business.AppendRation;
 using Business.PrjStone;
 using Business.SBDriveFee;
-using Business.CBGLNew;
 
 namespace Business.Static
 {

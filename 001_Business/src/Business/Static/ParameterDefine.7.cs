@@ -1,7 +1,6 @@
 using System;
 using System.Data.SqlClient;
 using System.Data;
-using Business.Resources;
 using WaterCost.Ixtator; 
 using Business.EngineePrice;
 using Business.MaterialFormal;
@@ -577,7 +576,7 @@ namespace Business.Static
         {
             // row must be a boxed DlgInsertDetail.StructForSelect, not a DataRow. Any other type
             // throws InvalidCastException on this unboxing cast.
-            DlgInsertDetail.StructForSelect select = (DlgInsertDetail.StructForSelect)row;
+            WaterCost.Ixtator.Dialog.DlgInsertDetail.StructForSelect select = (WaterCost.Ixtator.Dialog.DlgInsertDetail.StructForSelect)row;
 
             // The string fields are VarChar of size 20 or 100. Longer values are cut to that size
             // when sent, so a SelWhere over 100 characters reaches the procedure shortened.

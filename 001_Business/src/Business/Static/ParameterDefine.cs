@@ -3,16 +3,10 @@ using System.Data.SqlClient;
 using System.Data;
 using Business.PrjManage;
 using Business.FetchFee;
-using Business.US;
-using Business.US.Role;
-using Business.US.User;
-using Business.US.Branch;
-using Business.PrjSummary;
-using Business.FetchFee.FeeDetail;
 using Business.PrjManualCal;
 namespace Business.Static
 {
-    public class ParameterDefine
+    public partial class ParameterDefine
     {
         /// <summary>
         /// Builds one parameter per project property column. The SourceColumn argument is empty, so

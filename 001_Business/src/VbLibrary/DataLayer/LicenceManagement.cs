@@ -1,4 +1,3 @@
-using MagicLocalLibrary;
 
 namespace VbLibrary.DataLayer
 {

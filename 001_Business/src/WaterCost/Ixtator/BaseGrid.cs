@@ -183,6 +183,15 @@ namespace WaterCost.Ixtator
             }
         }
 
+        /// <summary>
+        /// 默认行高
+        /// </summary>
+        public int DefaultRowHeight
+        {
+            get { return Rows.DefaultSize; }
+            set { Rows.DefaultSize = value; }
+        }
+
         public virtual EnumGridType GridType
         {
             get
@@ -600,6 +609,19 @@ namespace WaterCost.Ixtator
             }
             return null;
         }
+        public System.Collections.IList UpdateData(bool read, object par)
+        {
+            return UpdateData(read, par, null);
+        }
+        public System.Collections.IList UpdateData(bool read)
+        {
+            return UpdateData(read, null, null);
+        }
+        //重新读取数据
+        public System.Collections.IList UpdateData()
+        {
+            return UpdateData(true, null, null);
+        }
         //读取数据
         virtual protected void DataFromSource2UI(object o)
         {
@@ -780,6 +802,11 @@ namespace WaterCost.Ixtator
             }//for
         }
 
+        //绑定数据集的第一个表
+        public void BindData()
+        {
+            BindData(null);
+        }
         //绑定数据
         virtual public void BindData(DataTable table)
         {

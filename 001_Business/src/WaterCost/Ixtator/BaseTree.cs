@@ -85,7 +85,7 @@ namespace WaterCost.Ixtator
                     continue;
                 }
                 if (!Business.Function.TreeFunction.NodeIsLeaf(node))
-                    node.Row.StyleNew.BackColor = UI.Setting.Colors.RowReadOblyBack;
+                    node.Row.StyleNew.BackColor = Colors.RowReadOblyBack;
             }
 
             if (_PrjDataAccess != null)
@@ -218,7 +218,7 @@ namespace WaterCost.Ixtator
                     continue;
                 }
                 if (!Business.Function.TreeFunction.NodeIsLeaf(node))
-                    node.Row.StyleNew.BackColor = UI.Setting.Colors.RowReadOblyBack;
+                    node.Row.StyleNew.BackColor = Colors.RowReadOblyBack;
             }
             this.Redraw = true;		
         }

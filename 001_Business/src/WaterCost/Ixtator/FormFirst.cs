@@ -1,6 +1,5 @@
 using System.Data.SqlClient;
 using System.Windows.Forms;
-using CommonCSharp.Function;
 
 namespace WaterCost.Ixtator
 {

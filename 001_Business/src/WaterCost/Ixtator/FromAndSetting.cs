@@ -6,9 +6,7 @@ using C1 .Win .C1FlexGrid ;
 using C1 .Win .C1FlexGrid .Util ;
 using System .Runtime .CompilerServices ;
 using System .Runtime .InteropServices ;
-using VBLibrary  ;
 using WaterCost .Ixtator;
-using WaterCost.Ixtator.ConstDefine;
 using WaterCost.Ixtator.Struct;
 
 

@@ -4,7 +4,6 @@ using C1.Win.C1FlexGrid;
 using C1.Win.C1FlexGrid.Util;
 using UI;
 using Business.Function;
-using CommonCSharp.Function;
 using C1.Win.C1FlexGrid.Calculator;
 
 namespace WaterCost.Ixtator

@@ -19,7 +19,11 @@ namespace WaterCost.Ixtator
 		/// <summary>
 		/// Hierarchical grid whose rows form a tree.
 		/// </summary>
-		TREE=1
+		TREE=1,
+		/// <summary>
+		/// Another name of GRID.
+		/// </summary>
+		COMMON=GRID
 	}
 	/// <summary>
 	/// 状态栏显示模式

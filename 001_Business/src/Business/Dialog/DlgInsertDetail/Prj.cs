@@ -4,7 +4,6 @@ using System.Data;
 using System.Data.SqlClient;
 using WaterCost.Ixtator.Dialog.DlgInsertDetail;
 using WaterCost.Ixtator;
-using MagicLocalLibrary.Dialog;
 using Business;
 using Business.Static;
 using Business.Dialog.DlgInsertDetail;

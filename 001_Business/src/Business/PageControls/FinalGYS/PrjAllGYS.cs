@@ -4,7 +4,6 @@ using System.Drawing;
 using System.Windows.Forms;
 
 using Business.Function;
-using Business.Function.Class;
 using Business.prjfinalGYS;
 using VbLibrary;
 using WaterCost.Enum;

@@ -4,14 +4,10 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.Data.SqlClient;
 
-using WaterCost.BLL;
 using WaterCost.Ixtator;
 using WaterCost.Ixtator.PageControls;
 using WaterCost.Enum;
-using WaterCost.Entities;
-using WaterCost.Services;
 using WaterCost.Ixtator.PageControls;
-using WaterCost.Ixtator.Funcs;
 using VbLibrary;
 
 

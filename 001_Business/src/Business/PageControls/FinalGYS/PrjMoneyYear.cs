@@ -2,18 +2,14 @@ using System;
 using System.Drawing ;
 
 using System.Data;
-using System.Data.SqlProvider ;
 using System.Windows.Forms ;
 
 using UI ;
-using VBMath;
 using System.Data.SqlClient ;
 
 using Business.Function ;
 using Business.prjfinalGYS;
-using WaterCost.prjShowGraph;
 using WaterCost.Ixtator.PageControls;
-using WaterCost.BaseManage ;
 using WaterCost.Enum;
 
 
@@ -308,7 +304,7 @@ namespace Business.PageControls.FinalGYS
             m_PageName = WaterCost.Enum.EnumPageName.MoneyYear;
             m_MoneyYear.GridName = m_PageName+"_MoneyYear";
             m_MoneyYear.UIElement = new UI.UIElement(m_ItemForm.c1CmdHolderItem);
-            System.Windows.Forms.ContextMenu treemenu;
+            C1.Win.C1Command.C1ToolBar treemenu;
             string customerString = "删除";
             treemenu = m_MoneyYear.UIElement.CustmerToolBar(customerString);
             m_MoneyYear.GridContextMenu = treemenu;

@@ -4,13 +4,10 @@ using System.ComponentModel ;
 using System.Windows.Forms ;
 
 using UI ;
-using WaterCost.prjShowGraph ;
-using System.Data.SqlProvider ;
 using System.Data.SqlClient ;
 using Business.Function ;
 using Business.prjfinalGYS ;
 using WaterCost.Ixtator.PageControls ;
-using UniWaterCommon.ComputerTimeAndChange;
 
 namespace Business.PageControls.FinalGYS
 {

@@ -7,8 +7,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using VbLibrary;
 using VbLibrary.DataLayer;
-using VbLibrary.KeyLogic;
-using WaterCost.Ixtator.Pub;
 using WaterCost.Ixtator.Struct;
 
 #endregion

@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using System.Data.SqlClient;
 using VbLibrary.DataLayer;
 using VbLibrary;
-using VbLibrary.Struct;
 
 namespace WaterCost.Ixtator.Dialog
 {

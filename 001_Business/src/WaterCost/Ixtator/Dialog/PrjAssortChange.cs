@@ -2,7 +2,6 @@ using System.Data;
 using System.Windows.Forms;
 using System.Data.SqlClient;
 using CommonCSharp;
-using LibraryCSharp;
 using C1.Win.C1FlexGrid;
 using Business;
 

@@ -2,7 +2,6 @@ using System;
 using WaterCost.Ixtator;
 using Business;
 using CommonCSharp;
-using MagicLocalLibrary;
 using System.Data;
 using System.Data.SqlClient;
 using C1.Win.C1FlexGrid;

@@ -1,7 +1,6 @@
 using System.Windows.Forms;
 using System.Data.SqlClient;
 using CommonCSharp;
-using LibraryCSharp;
 using C1.Win.C1FlexGrid;
 
 

@@ -4,7 +4,6 @@ using WaterCost.Ixtator.PageControls;
 using Business.PrjStepGys;
 using C1.Win.C1FlexGrid;
 using C1.Win.C1FlexGrid.Util;
-using MajorUI;
 using WaterCost.Ixtator.PageControls.StepGYS;
 using VbLibrary;
 

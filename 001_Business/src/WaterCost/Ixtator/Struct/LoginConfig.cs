@@ -4,9 +4,7 @@ using System.Windows.Forms;
 using C1 .Win .C1FlexGrid ;
 using C1 .Win .C1FlexGrid .Util ;
 using System.Runtime.CompilerServices ;
-using VBLibrary  ;
 using WaterCost.Ixtator;
-using WaterCost.Ixtator.ConstDefine;
 using WaterCost.Ixtator.Struct;
 
 

@@ -159,10 +159,10 @@ namespace Business.Dialog.DlgInsertDetail.AssortChange
 				// Grid cells are addressed by the column enum plus ColFixed, so the enum values
 				// count from the first non-fixed column.
 				object objCalSelect = m_Grid_ChangeMain[j,m_Grid_ChangeMain.ColFixed+(int)PrjAssortChangeCol.CalisSelect];
-				if (Function.ToBool(objCalSelect,false,false))
+				if (CommonCSharp.Function.ToBool(objCalSelect,false,false))
 				{
 					object objCalID= m_Grid_ChangeMain[j,m_Grid_ChangeMain.ColFixed+(int)PrjAssortChangeCol.CalID];
-					this.ChangeWayID =Function.ToInt(objCalID,-1,false);
+					this.ChangeWayID =CommonCSharp.Function.ToInt(objCalID,-1,false);
 					break;
 				}
 			}

@@ -429,7 +429,7 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
             this.PanelBottom = new System.Windows.Forms.Panel();
             this.panel2 = new System.Windows.Forms.Panel();
             this.panel4 = new System.Windows.Forms.Panel();
-            this.m_SelectedGrid = new WaterCost.Ixtator.Dialog.DlgInsertDetail.BaseGrid();
+            this.m_SelectedGrid = new WaterCost.Ixtator.BaseGrid();
             this.ButtonUnSel = new System.Windows.Forms.Button();
             this.panel5 = new System.Windows.Forms.Panel();
             this.ButtonOk = new System.Windows.Forms.Button();

@@ -107,12 +107,12 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
 		{
 			this.panel1 = new System.Windows.Forms.Panel();
 			this.panel4 = new System.Windows.Forms.Panel();
-			this.m_TreeChapter = new WaterCost.BaseTree();
+			this.m_TreeChapter = new WaterCost.Ixtator.BaseTree();
 			this.panel3 = new System.Windows.Forms.Panel();
 			this.comboRationSort = new System.Windows.Forms.ComboBox();
 			this.splitter1 = new System.Windows.Forms.Splitter();
 			this.panel2 = new System.Windows.Forms.Panel();
-			this.m_GridDetail = new WaterCost.BaseGrid();
+			this.m_GridDetail = new WaterCost.Ixtator.BaseGrid();
 			this.panel1.SuspendLayout();
 			this.panel4.SuspendLayout();
 			((System.ComponentModel.ISupportInitialize)(this.m_TreeChapter)).BeginInit();

@@ -2,7 +2,6 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 using System.Data.SqlClient;
-using MagicLocalLibrary;
 using Business.Dialog.DlgInsertDetail;
 
 namespace WaterCost.Ixtator.Dialog.DlgInsertDetail

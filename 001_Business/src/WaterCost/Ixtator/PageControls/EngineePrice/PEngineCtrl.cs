@@ -8,8 +8,6 @@ using C1.Win.C1Command;
 
 using Business.EngineePrice;
 using UI;
-using UI.ControlBase;
-using Business.Edit;
 using VersionControl;
 
 namespace WaterCost.Ixtator.PageControls.EngineePrice
@@ -84,7 +82,7 @@ namespace WaterCost.Ixtator.PageControls.EngineePrice
 			this.panel1 = new System.Windows.Forms.Panel();
 			this.splitter3 = new System.Windows.Forms.Splitter();
 			this.pnlEngineePrice = new System.Windows.Forms.Panel();
-			this.m_GridPrice = new Business.BaseGrid();
+			this.m_GridPrice = new WaterCost.Ixtator.BaseGrid();
 			this.label2 = new System.Windows.Forms.Label();
 			this.pnlPutmenu = new System.Windows.Forms.Panel();
 			this.ckbShowUsed = new System.Windows.Forms.CheckBox();
@@ -95,11 +93,11 @@ namespace WaterCost.Ixtator.PageControls.EngineePrice
 			this.label1 = new System.Windows.Forms.Label();
 			this.splitter1 = new System.Windows.Forms.Splitter();
 			this.pnlRation = new System.Windows.Forms.Panel();
-			this.m_GridPriceRation = new Business.BaseGrid();
+			this.m_GridPriceRation = new WaterCost.Ixtator.BaseGrid();
 			this.label3 = new System.Windows.Forms.Label();
 			this.splitter2 = new System.Windows.Forms.Splitter();
 			this.pnlRationDetail = new System.Windows.Forms.Panel();
-			this.m_GridRationDetail = new Business.BaseGrid();
+			this.m_GridRationDetail = new WaterCost.Ixtator.BaseGrid();
 			this.label4 = new System.Windows.Forms.Label();
 			this.panel2 = new System.Windows.Forms.Panel();
 			this.panel1.SuspendLayout();

@@ -48,9 +48,9 @@ namespace WaterCost.Ixtator.PageControls.FetchFee
 		private void InitializeComponent()
         {
             this.lblFeeMain = new System.Windows.Forms.Label();
-            this.m_FetchFeeTree = new Business.BaseTree();
+            this.m_FetchFeeTree = new WaterCost.Ixtator.BaseTree();
             this.label1 = new System.Windows.Forms.Label();
-            this.m_GridFetchFee = new Business.BaseGrid();
+            this.m_GridFetchFee = new WaterCost.Ixtator.BaseGrid();
             this.pnlFetchMain = new System.Windows.Forms.Panel();
             this.splitter1 = new System.Windows.Forms.Splitter();
             this.txtFormual = new System.Windows.Forms.TextBox();

@@ -16,8 +16,8 @@ namespace WaterCost.Ixtator.PageControls.Machine
 		private System.Windows.Forms.Splitter splitter1;
 		private System.Windows.Forms.Panel PnlMachineMain;
 		private System.Windows.Forms.Splitter splitter2;
-		public Business.BaseTree m_Machine_Tree;
-		public Business.BaseGrid m_Machine_Main;
+		public WaterCost.Ixtator.BaseTree m_Machine_Tree;
+		public WaterCost.Ixtator.BaseGrid m_Machine_Main;
 		public BaseGrid m_machine_Detail;
 		private Panel pnlmachineDetail;
 		private Panel pnlFind;
@@ -60,10 +60,10 @@ namespace WaterCost.Ixtator.PageControls.Machine
 		/// </summary>
 		private void InitializeComponent() {
 			this.PnlMachineTree = new System.Windows.Forms.Panel();
-			this.m_Machine_Tree = new Business.BaseTree();
+			this.m_Machine_Tree = new WaterCost.Ixtator.BaseTree();
 			this.splitter1 = new System.Windows.Forms.Splitter();
 			this.PnlMachineMain = new System.Windows.Forms.Panel();
-			this.m_Machine_Main = new Business.BaseGrid();
+			this.m_Machine_Main = new WaterCost.Ixtator.BaseGrid();
 			this.pnlFind = new System.Windows.Forms.Panel();
 			this.lblmaterialprice = new System.Windows.Forms.Label();
 			this.groupBox1 = new System.Windows.Forms.GroupBox();
@@ -74,7 +74,7 @@ namespace WaterCost.Ixtator.PageControls.Machine
 			this.txtResult = new System.Windows.Forms.TextBox();
 			this.lblfind = new System.Windows.Forms.Label();
 			this.splitter2 = new System.Windows.Forms.Splitter();
-			this.m_machine_Detail = new Business.BaseGrid();
+			this.m_machine_Detail = new WaterCost.Ixtator.BaseGrid();
 			this.pnlmachineDetail = new System.Windows.Forms.Panel();
 			this.label1 = new System.Windows.Forms.Label();
 			this.PnlMachineTree.SuspendLayout();

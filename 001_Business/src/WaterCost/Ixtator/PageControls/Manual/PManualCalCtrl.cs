@@ -2,17 +2,12 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 using VersionControl;
-using VersionControl.Message;
 using C1.Win.C1FlexGrid;
 using C1.Win.C1Command;
 using Business;
 
 using WaterCost.Ixtator.PageControls;
 using WaterCost.Enum;
-using WaterCost.Atom;
-using WaterCost.QueryObject;
-using WaterCost.ValueObject;
-using WaterCost.Parameter;
 
 
 namespace WaterCost.Ixtator.PageControls.Manual
@@ -63,8 +58,8 @@ namespace WaterCost.Ixtator.PageControls.Manual
 		/// </summary>
 		private void InitializeComponent()
 		{
-			this.m_Tree = new Business.BaseTree();
-			this.m_GridManual = new Business.BaseGrid();
+			this.m_Tree = new WaterCost.Ixtator.BaseTree();
+			this.m_GridManual = new WaterCost.Ixtator.BaseGrid();
 			this.splitter1 = new System.Windows.Forms.Splitter();
 			this.lblmanPrice = new System.Windows.Forms.Label();
 			this.pnlmanprice = new System.Windows.Forms.Panel();

@@ -13,7 +13,6 @@ using C1.Win.C1FlexGrid;
 using CommonCSharp;
 
 using UI;
-using UI.FlexGrid;
 using WaterCost.Enum;
 namespace WaterCost.Ixtator.PageControls.Material
 {

@@ -2,8 +2,7 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 
-using WaterCost.Business;
-using WaterCost.Ixtator.Compute;
+using Static = Business.Static;
 
 namespace WaterCost.Ixtator.PageControls.MaterialDrive
 {
@@ -58,15 +57,15 @@ namespace WaterCost.Ixtator.PageControls.MaterialDrive
         private void InitializeComponent()
         {
           this.pnlDriveFee = new System.Windows.Forms.Panel();
-          this.m_Grid_DriveFee = new WaterCost.Ixtator.PageControls.BaseGrid();
+          this.m_Grid_DriveFee = new WaterCost.Ixtator.BaseGrid();
           this.label1 = new System.Windows.Forms.Label();
           this.splitter1 = new System.Windows.Forms.Splitter();
           this.pnlDriveFeeMain = new System.Windows.Forms.Panel();
-          this.m_Grid_DriveMain = new WaterCost.Ixtator.PageControls.BaseGrid();
+          this.m_Grid_DriveMain = new WaterCost.Ixtator.BaseGrid();
           this.label2 = new System.Windows.Forms.Label();
           this.splitter2 = new System.Windows.Forms.Splitter();
           this.pnlDetail = new System.Windows.Forms.Panel();
-          this.m_Grid_DriveDetail = new WaterCost.Ixtator.PageControls.BaseGrid();
+          this.m_Grid_DriveDetail = new WaterCost.Ixtator.BaseGrid();
           this.label3 = new System.Windows.Forms.Label();
           this.pnlDriveFee.SuspendLayout();
           ((System.ComponentModel.ISupportInitialize)(this.m_Grid_DriveFee)).BeginInit();

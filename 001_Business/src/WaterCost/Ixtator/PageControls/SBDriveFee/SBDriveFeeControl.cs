@@ -46,7 +46,7 @@ namespace WaterCost.Ixtator.PageControls.SBDriveFee
         /// </summary>
         private void InitializeComponent()
         {
-          this.m_Grid_SBDriveFee = new WaterCost.Ixtator.PageControls.BaseGrid();
+          this.m_Grid_SBDriveFee = new WaterCost.Ixtator.BaseGrid();
           ((System.ComponentModel.ISupportInitialize)(this.m_Grid_SBDriveFee)).BeginInit();
           this.SuspendLayout();
           // 

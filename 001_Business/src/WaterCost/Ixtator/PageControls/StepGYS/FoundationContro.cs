@@ -204,10 +204,10 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
             if( this.ItemForm.m_PrjModule.m_PrjStepFundation.TheGrid == null )
             {
                 BaseTree bt = new BaseTree();
-                Business.PrjStepGys.PrjStepFundation psf = new WaterCost.Business.PrjStepGys.PrjStepFundation();
+                Business.PrjStepGys.PrjStepFundation psf = new Business.PrjStepGys.PrjStepFundation();
                 psf.TheModule = this.m_ItemForm.m_PrjModule;
                 bt.InitialBaseGrid( null , psf );
-                bt.UpdateData( true , WaterCost.Business.Static.EngineeListType.Foundation , null );
+                bt.UpdateData( true , Business.Static.EngineeListType.Foundation , null );
                 bt.BindData( null );
 
                 // Price differences are applied only when the project has LimitPrice set, and the

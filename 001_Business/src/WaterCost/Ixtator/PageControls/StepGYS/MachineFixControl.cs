@@ -8,14 +8,13 @@ using C1.Win.C1FlexGrid;
 using WaterCost.Ixtator;
 using Business.PrjStepGys;
 using System.Data;
-using Business.Base;
 
 namespace WaterCost.Ixtator.PageControls.StepGYS
 {
 	/// <summary>
 	/// MachineFixControl 的摘要说明。
 	/// </summary>
-	public class MachineFixControl : WaterCost.Ixtator.PageControlBase
+	public class MachineFixControl : WaterCost.Ixtator.PageControls.PageControlBase
 	{
         private System.Windows.Forms.Panel panelMain;
         public BaseTree m_StepGYSMachineFix;
@@ -48,7 +47,7 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
 		private void InitializeComponent()
 		{
             this.panelMain = new System.Windows.Forms.Panel();
-            this.m_StepGYSMachineFix = new Business.Base.BaseTree();
+            this.m_StepGYSMachineFix = new WaterCost.Ixtator.BaseTree();
             this.panelMain.SuspendLayout();
             ((System.ComponentModel.ISupportInitialize)(this.m_StepGYSMachineFix)).BeginInit();
             this.SuspendLayout();
@@ -276,7 +275,7 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
             }
         }
     
-        public override WaterCost.BaseGrid[] SortedBaseGrid
+        public override WaterCost.Ixtator.BaseGrid[] SortedBaseGrid
         {
             get 
             {                 

@@ -12,12 +12,12 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
 	/// <summary>
 	/// OtherFeeControl 的摘要说明。
 	/// </summary>
-	public class OtherFeeControl : WaterCost.Ixtator.PageControlBase
+	public class OtherFeeControl : WaterCost.Ixtator.PageControls.PageControlBase
 	{        
         #region 控件  
 
         private System.Windows.Forms.Panel panelMain;
-        public Business.Base.BaseTree m_StepGYSOtherFee;
+        public WaterCost.Ixtator.BaseTree m_StepGYSOtherFee;
         #endregion
 
         private System.ComponentModel.Container components = null;
@@ -47,7 +47,7 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
 		private void InitializeComponent()
 		{
             this.panelMain = new System.Windows.Forms.Panel();
-            this.m_StepGYSOtherFee = new Business.Base.BaseTree();
+            this.m_StepGYSOtherFee = new WaterCost.Ixtator.BaseTree();
             this.panelMain.SuspendLayout();
             ((System.ComponentModel.ISupportInitialize)(this.m_StepGYSOtherFee)).BeginInit();
             this.SuspendLayout();
@@ -194,7 +194,7 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
             // is built, loaded and bound only so the totals can be aggregated; it is never shown.
             if (this.ItemForm.m_PrjModule.m_PrjStepOtherFee.TheGrid == null)
             {
-                Business.Base.BaseTree basetree = new Business.Base.BaseTree();
+                WaterCost.Ixtator.BaseTree basetree = new WaterCost.Ixtator.BaseTree();
                 Business.PrjStepGys.PrjStepOtherFee ee = new Business.PrjStepGys.PrjStepOtherFee();
                 ee.TheModule = this.m_ItemForm.m_PrjModule;
                 basetree.InitialBaseGrid(null, ee);
@@ -212,7 +212,7 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
             }
         }
 
-        public override WaterCost.BaseGrid[] SortedBaseGrid
+        public override WaterCost.Ixtator.BaseGrid[] SortedBaseGrid
         {
             get 
             {                 

@@ -8,8 +8,6 @@ using WaterCost.Enum;
 using C1.Win.C1FlexGrid;
 using UI;
 using Business.Static;
-using PrjStepGys;
-using BO3;
  
 namespace WaterCost.Ixtator.PageControls.StepGYS
 {

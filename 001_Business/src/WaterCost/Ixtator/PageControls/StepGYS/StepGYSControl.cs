@@ -10,14 +10,12 @@ using C1.Win.C1Command;
 using C1.Win.C1FlexGrid;
 using Crownwood.Magic.Controls;
 
-using WaterCost.Ixtator.PageControls.StepGYS.MachineFix;
 using VbLibrary;
 
 using Business.Function;
 using Business.PrjStepGys;
 using Business.Static;
 using UI;
-using UI.GUIData;
 
 using VersionControl;
 

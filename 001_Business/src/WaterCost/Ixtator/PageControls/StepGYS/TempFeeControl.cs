@@ -55,7 +55,7 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
 		{
 			
 			this.panelMain = new System.Windows.Forms.Panel();
-			this.m_StepGYSStellFix = new UI.BaseTree();
+			this.m_StepGYSStellFix = new WaterCost.Ixtator.BaseTree();
 			this.panelMain.SuspendLayout();
 			((System.ComponentModel.ISupportInitialize)(this.m_StepGYSStellFix)).BeginInit();
 			this.SuspendLayout();
