@@ -46,11 +46,11 @@ namespace WaterCost.Tests
         }
 
         /// <summary>Makes a project database as the licence library's AAA would; returns its name.</summary>
-        public static string CreateProject(string name)
+        public static string CreateProject(string name, string user = "admin")
         {
             SignIn();
             string script = Path.Combine(RepoRoot(), "tests", "scripts", "create-project.sh");
-            ProcessStartInfo start = new ProcessStartInfo("bash", "\"" + script + "\" \"" + name + "\"");
+            ProcessStartInfo start = new ProcessStartInfo("bash", "\"" + script + "\" \"" + name + "\" \"" + user + "\"");
             start.UseShellExecute = false;
             start.RedirectStandardOutput = true;
             using (Process p = Process.Start(start))
