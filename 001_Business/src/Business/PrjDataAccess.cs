@@ -216,7 +216,7 @@ namespace Business
 				// read output parameters afterwards.
 				if (System.Data.DataRowState.Modified == rowState)
 				{
-					_Adapter.UpdateCommand = Get_UpdateCommand(row);
+					_Adapter.UpdateCommand = FitDecimals(Get_UpdateCommand(row));
 					if (_Adapter.UpdateCommand!=null)
 					{
 						foreach(SqlParameter param in _Adapter.UpdateCommand.Parameters)
@@ -241,7 +241,7 @@ namespace Business
 				else
 					if ((System.Data.DataRowState.Added)==rowState)
 				{
-					_Adapter.InsertCommand = Get_InsertCommand(row);
+					_Adapter.InsertCommand = FitDecimals(Get_InsertCommand(row));
 					if (_Adapter.InsertCommand!= null)
 					{
 						foreach(SqlParameter param in _Adapter.InsertCommand.Parameters)
@@ -266,7 +266,7 @@ namespace Business
 				else
 					if ((System.Data.DataRowState.Deleted)==rowState)
 				{
-					_Adapter.DeleteCommand = Get_DeleteCommand(row);
+					_Adapter.DeleteCommand = FitDecimals(Get_DeleteCommand(row));
 					if (_Adapter.DeleteCommand!=null)
 					{
 						foreach(SqlParameter param in _Adapter.DeleteCommand.Parameters)
@@ -298,8 +298,12 @@ namespace Business
 				
 				
 				// A database error whose message is exactly "used" means the record is still
-				// referenced; the user is told, and the error is rethrown either way.
-				if (e.Message.ToLower().Equals("used"))
+				// referenced; the user is told, and the error is rethrown either way. Mono's
+				// SqlException.Message repeats the text of its errors, so a single error is read
+				// by itself.
+				SqlException sqlError = e as SqlException;
+				string message = sqlError != null && sqlError.Errors.Count == 1 ? sqlError.Errors[0].Message : e.Message;
+				if (message.ToLower().Equals("used"))
 					System.Windows.Forms.MessageBox.Show( "该记录在项目中已经被使用，无法删除!",
 						"提示",MessageBoxButtons.OK,MessageBoxIcon.Information);
 				throw e;
@@ -307,6 +311,20 @@ namespace Business
 			finally
 			{
 			}
+		}
+
+		/// <summary>
+		/// Mono's SqlClient infers the precision of a decimal parameter declared with precision 0
+		/// from its value and then refuses the value once padded to the declared scale (100 at
+		/// scale 4); decimal parameters with a scale are given the largest precision instead.
+		/// </summary>
+		private static SqlCommand FitDecimals(SqlCommand cmd)
+		{
+			if (cmd != null)
+				foreach (SqlParameter p in cmd.Parameters)
+					if (p.SqlDbType == SqlDbType.Decimal && p.Scale > 0)
+						p.Precision = 38;
+			return cmd;
 		}
 
 		/// <summary>

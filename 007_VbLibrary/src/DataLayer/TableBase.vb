@@ -117,8 +117,9 @@ Namespace DataLayer
                     Case 17
                         strReason = ErrorString.SqlShutDown
                     Case Else
-                        ' A message of USED in any letter case gets its own code.
-                        If ex.Message.ToUpper = "USED" Then
+                        ' A message of USED in any letter case gets its own code (the error's own
+                        ' text: Mono's SqlException.Message repeats it).
+                        If ex.Errors(0).Message.ToUpper = "USED" Then
                             strReason = ErrorString.Used
                         Else
                             strReason = ErrorString.UnKnow
