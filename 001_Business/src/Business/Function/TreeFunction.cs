@@ -217,8 +217,10 @@ namespace Business.Function
 		}
 
 		/// <summary>
-		/// Removes the node in row with its subtree and returns their DataRows (row.UserData, null
-		/// where a row has none); the siblings after it move down one number. Null for a row that is not a node.
+		/// Removes the node in row with its subtree and returns their DataRows (row.UserData with
+		/// the row's cells mapped in, as a node inserted since the last load has its new ID only in
+		/// the grid; null where a row has none); the siblings after it move down one number. Null
+		/// for a row that is not a node.
 		/// </summary>
 		public static IList DeleteRow(BaseGrid grid, int row, int colTreeCode, ref IList changedList)
 		{
@@ -230,7 +232,12 @@ namespace Business.Function
 			int end = SubtreeEnd(grid, row);
 			IList deleted = new ArrayList();
 			for (int i = row; i <= end; i++)
-				deleted.Add(grid.Rows[i].UserData as DataRow);
+			{
+				DataRow data = grid.Rows[i].UserData as DataRow;
+				if (data != null && grid.PrjDataAccess != null)
+					grid.PrjDataAccess.MapC1Row2DataRow(grid.Rows[i], data, grid.ColFixed);
+				deleted.Add(data);
+			}
 			grid.Rows.RemoveRange(row, end - row + 1);
 			Renumber(grid, row, level, col, Prefix(code), Seg(code), changedList);
 			Notify(grid, parent < 0 ? null : GetTopMostParent(grid.Rows[parent].Node), EnumTreeOperate.DeleteRow);
