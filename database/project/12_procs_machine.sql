@@ -139,6 +139,10 @@ BEGIN
   INSERT INTO PriceMaterialDFS (TreeCode, GljCode, Sort, Unit) VALUES (p_TreeCode, p_GljCode, IFNULL(p_Sort, 0),
     (SELECT Unit FROM PriceMaterial WHERE GljCode = CASE IFNULL(p_Sort, 0) WHEN 0 THEN 'C110010' WHEN 3 THEN 'C110020' ELSE 'C110030' END));
   SET p_TreeID = LAST_INSERT_ID();
+  INSERT INTO PriceMaterialDFSParMain (GljCode, FldEle_ID, FldEle_Para, FldEle_Unit, FldEle_Num, FldEle_Memo, FldEle_SPell, sort)
+  SELECT p_GljCode, FldEle_ID, FldEle_Para, FldEle_Unit, FldEle_Num, FldEle_Memo, FldEle_SPell, sort FROM PriceMaterialDFSParMain
+  WHERE sort = IFNULL(p_Sort, 0) AND GljCode = CASE IFNULL(p_Sort, 0) WHEN 0 THEN 'C110010' WHEN 3 THEN 'C110020' ELSE 'C110030' END
+    AND IFNULL(p_GljCode, '') <> GljCode AND NOT EXISTS (SELECT 1 FROM (SELECT GljCode FROM PriceMaterialDFSParMain) x WHERE x.GljCode = p_GljCode);
 END
 GO
 CREATE PROCEDURE GS_FSTree_Update(p_TreeID int, p_MaterialCode varchar(20), p_Name varchar(100), p_unit varchar(50), p_price decimal(18,4), p_SJPercent decimal(18,4),
@@ -170,17 +174,16 @@ WHERE d.Sort = 2 AND d.TreeID <> IFNULL(p_treeid, 0) AND CHAR_LENGTH(d.TreeCode)
 GO
 CREATE PROCEDURE GS_ComputeDFS_Sort(p_Sort int)
 BEGIN
-  DECLARE v_total decimal(18,4);
-  DECLARE v_par decimal(18,4);
-  SELECT IFNULL(SUM(PriceTotol), 0) INTO v_total FROM PriceMaterialDFSMachine WHERE Sort IN (0, 1, 2)
-    AND GljCode = CASE p_Sort WHEN 0 THEN 'C110010' WHEN 3 THEN 'C110020' ELSE 'C110030' END;
-  SELECT IFNULL(SUM(FldEle_Num), 0) INTO v_par FROM PriceMaterialDFSParMain WHERE sort = p_Sort;
-  UPDATE PriceMaterialDFS SET Price = CASE WHEN v_par > 0 THEN ROUND(v_total / v_par, 4) ELSE BasePrice END
-  WHERE Sort = p_Sort AND IsByHand = 0 AND CHAR_LENGTH(TreeCode) > 4;
-  UPDATE PriceMaterialDFS SET baseAndPrice = Price * SJPercent / 100 WHERE Sort = p_Sort AND CHAR_LENGTH(TreeCode) > 4;
-  UPDATE PriceMaterialDFS r SET r.Price = IFNULL((SELECT SUM(c.baseAndPrice) FROM PriceMaterialDFS c WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) > 4), r.Price)
+  UPDATE PriceMaterialDFS r JOIN PriceMaterialDFSParMain p ON p.GljCode = r.GljCode AND p.sort = p_Sort
+    AND p.FldEle_SPell = CASE p_Sort WHEN 0 THEN '_DFeeAll' WHEN 2 THEN '_WaterFee' ELSE '_WindFee' END
+  SET r.Price = p.FldEle_Num WHERE r.Sort = p_Sort AND r.IsByHand = 0 AND (p_Sort = 0 OR CHAR_LENGTH(r.TreeCode) = 12);
+  UPDATE PriceMaterialDFS SET baseAndPrice = Price + BasePrice WHERE Sort = p_Sort AND CHAR_LENGTH(TreeCode) = 12;
+  UPDATE PriceMaterialDFS r SET r.baseAndPrice = IFNULL((SELECT SUM(c.baseAndPrice * c.SJPercent / 100) FROM (SELECT * FROM PriceMaterialDFS) c
+    WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) = 12 AND LEFT(c.TreeCode, 8) = r.TreeCode), 0) WHERE r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 8;
+  UPDATE PriceMaterialDFS r SET r.Price = (SELECT SUM(c.baseAndPrice * c.SJPercent / 100) FROM (SELECT * FROM PriceMaterialDFS) c
+    WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) = 8 AND LEFT(c.TreeCode, 4) = r.TreeCode)
   WHERE r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 4 AND r.IsByHand = 0
-    AND EXISTS (SELECT 1 FROM PriceMaterialDFS c WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) > 4);
+    AND EXISTS (SELECT 1 FROM (SELECT * FROM PriceMaterialDFS) c WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) = 8 AND LEFT(c.TreeCode, 4) = r.TreeCode);
   UPDATE PriceMaterial m JOIN PriceMaterialDFS r ON r.GljCode = m.GljCode AND r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 4 SET m.Price = r.Price;
   CALL GS_Detail_RefreshPrice();
 END

@@ -1,6 +1,9 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Reflection;
+using System.Windows.Forms;
+using WaterCost.Ixtator;
 using Business;
 using VbLibrary;
 using VbLibrary.DataLayer;
@@ -68,6 +71,48 @@ namespace WaterCost.Tests
             string db = CreateProject(name);
             LockItem.LockItemAnalyse(db);
             return new PrjModule(db, (int)CanDoEnum.SAAllDo);
+        }
+
+        /// <summary>A new project opened from the main window as FormMain.OpenProject does; its project window.</summary>
+        public static FormItem OpenWindow(string name)
+        {
+            string db = CreateProject(name);
+            FormMain main = FormMain.theMainForm;
+            if (!main.Visible) main.Show();
+            typeof(FormMain).GetMethod("OpenProject", BindingFlags.NonPublic | BindingFlags.Instance)
+                .Invoke(main, new object[] { db, (int)CanDoEnum.SAAllDo });
+            foreach (Form f in main.MdiChildren)
+                if (((FormItem)f).DbName == db) { Application.DoEvents(); return (FormItem)f; }
+            throw new InvalidOperationException("no project window for " + db);
+        }
+
+        /// <summary>A private member of a form or page, as the designer named it.</summary>
+        public static T Field<T>(object owner, string name)
+        {
+            for (Type t = owner.GetType(); t != null; t = t.BaseType)
+            {
+                FieldInfo f = t.GetField(name, BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance);
+                if (f != null) return (T)f.GetValue(owner);
+            }
+            throw new MissingFieldException(owner.GetType().Name, name);
+        }
+
+        /// <summary>Clicks a command as its menu item or tool bar button would.</summary>
+        public static void Click(C1.Win.C1Command.C1Command command)
+        {
+            typeof(C1.Win.C1Command.C1Command).GetMethod("Invoke", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(command, null);
+        }
+
+        /// <summary>Types text into a grid cell as the user would: the grid's editor opens, takes the text and closes.</summary>
+        public static void Edit(C1.Win.C1FlexGrid.C1FlexGridBase grid, int row, int col, string text)
+        {
+            grid.Row = row; grid.Col = col;
+            Type t = typeof(C1.Win.C1FlexGrid.C1FlexGridBase);
+            if (!(bool)t.GetMethod("StartEditing", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { row, col, null, false }))
+                throw new InvalidOperationException("cell " + row + "," + col + " cannot be edited");
+            Control editor = (Control)t.GetField("editor", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(grid);
+            if (editor != null) editor.Text = text;
+            grid.FinishEditing();
         }
 
         static string RepoRoot()
