@@ -5,7 +5,8 @@ set -e
 cd "$(dirname "$0")/.."
 bash scripts/build.sh
 . scripts/env.sh
-if [ -f stubs/SqlServer/start.sh ]; then bash stubs/SqlServer/start.sh; fi
+bash stubs/SqlServer/start.sh
+[ -f out/xunit.console.exe ] || cp "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net472/* out/
 passed=0; failed=0; status=0
 for t in out/*.Tests.dll; do
   [ -e "$t" ] || continue
