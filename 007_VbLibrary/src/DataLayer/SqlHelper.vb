@@ -143,6 +143,8 @@ Namespace DataLayer
                 For Each p As SqlParameter In commandParameters
                     If p Is Nothing Then Continue For
                     If (p.Direction = ParameterDirection.Input OrElse p.Direction = ParameterDirection.InputOutput) AndAlso p.Value Is Nothing Then p.Value = DBNull.Value
+                    ' Mono refuses a decimal declared with precision 0 and a scale once its value is padded to that scale.
+                    If p.SqlDbType = SqlDbType.Decimal AndAlso p.Precision = 0 AndAlso p.Scale > 0 Then p.Precision = 38
                     cmd.Parameters.Add(p)
                 Next
             End If
