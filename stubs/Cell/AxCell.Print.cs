@@ -11,12 +11,16 @@ using NPOI.SS.Util;
 using HorizontalAlignment = NPOI.SS.UserModel.HorizontalAlignment;
 using BorderStyle = NPOI.SS.UserModel.BorderStyle;
 using PaperSize = System.Drawing.Printing.PaperSize;
+using BorderStyle2 = System.Windows.Forms.BorderStyle;
+using System.Drawing.Drawing2D;
 
 namespace AxCELL50Lib
 {
 	public partial class AxCell
 	{
 		#region printing
+		static bool HasPrinter { get { try { return PrinterSettings.InstalledPrinters.Count > 0; } catch { return false; } } }
+
 		PrintDocument MakeDocument(Sheet s)
 		{
 			PrintDocument doc = new PrintDocument { DocumentName = s.Label };
@@ -25,32 +29,35 @@ namespace AxCELL50Lib
 			if (!string.IsNullOrEmpty(s.Paper))
 				try { foreach (PaperSize p in doc.PrinterSettings.PaperSizes) if (p.PaperName == s.Paper) doc.DefaultPageSettings.PaperSize = p; }
 				catch { }
-			List<int> cols = new List<int>(), titles = new List<int>();
-			for (int c = 1; c < s.ColCount; c++) if (!s.Cols[c].Hidden) cols.Add(c);
-			if (s.BTitle1 > 0) for (int r = s.BTitle1; r <= s.BTitle2 && r < s.RowCount; r++) if (!s.Rows[r].Hidden) titles.Add(r);
 			List<List<int>> pages = null;
 			int page = 0;
 			doc.BeginPrint += (o, e) => { pages = null; page = 0; };
-			doc.PrintPage += (o, e) =>
-			{
-				RectangleF mb = e.MarginBounds;
-				float width = 0, titleH = 0;
-				foreach (int c in cols) width += s.Cols[c].W;
-				foreach (int r in titles) titleH += s.Rows[r].H;
-				float k = 100f / 96f;
-				if (width * k > mb.Width) k = mb.Width / width;
-				if (pages == null) pages = Paginate(s, titles, Math.Max(s.Rows.Count > 1 ? 1 : 0, mb.Height / k - titleH));
-				Graphics g = e.Graphics;
-				g.TranslateTransform(mb.Left, mb.Top);
-				g.ScaleTransform(k, k);
-				List<int> rows = pages.Count > 0 ? pages[page] : new List<int>();
-				DrawCells(g, s, cols, rows, 0, 0, false);
-				float y = 0;
-				foreach (int r in rows) y += s.Rows[r].H;
-				if (titles.Count > 0) DrawCells(g, s, cols, titles, 0, y, false);
-				e.HasMorePages = ++page < pages.Count;
-			};
+			doc.PrintPage += (o, e) => { e.HasMorePages = DrawPage(e.Graphics, s, e.MarginBounds, ref pages, page++); };
 			return doc;
+		}
+
+		/// <summary>Draws one page of a sheet in 1/100 inch units: its rows, scaled down to the page width if wider, then the bottom title rows; true if more pages follow.</summary>
+		static bool DrawPage(Graphics g, Sheet s, RectangleF mb, ref List<List<int>> pages, int page)
+		{
+			List<int> cols = new List<int>(), titles = new List<int>();
+			for (int c = 1; c < s.ColCount; c++) if (!s.Cols[c].Hidden) cols.Add(c);
+			if (s.BTitle1 > 0) for (int r = s.BTitle1; r <= s.BTitle2 && r < s.RowCount; r++) if (!s.Rows[r].Hidden) titles.Add(r);
+			float width = 0, titleH = 0;
+			foreach (int c in cols) width += s.Cols[c].W;
+			foreach (int r in titles) titleH += s.Rows[r].H;
+			float k = 100f / 96f;
+			if (width * k > mb.Width) k = mb.Width / width;
+			if (pages == null) pages = Paginate(s, titles, mb.Height / k - titleH);
+			if (page >= pages.Count) return false;
+			GraphicsState st = g.Save();
+			g.TranslateTransform(mb.Left, mb.Top);
+			g.ScaleTransform(k, k);
+			DrawCells(g, s, cols, pages[page], 0, 0, false);
+			float y = 0;
+			foreach (int r in pages[page]) y += s.Rows[r].H;
+			if (titles.Count > 0) DrawCells(g, s, cols, titles, 0, y, false);
+			g.Restore(st);
+			return page + 1 < pages.Count;
 		}
 
 		/// <summary>Splits the visible rows (without the bottom title rows) into pages of the given height, honouring page breaks.</summary>
@@ -70,36 +77,56 @@ namespace AxCELL50Lib
 			return pages;
 		}
 
-		/// <summary>Shows the print preview of a sheet; printing starts from its print button.</summary>
+		/// <summary>Shows the print preview of a sheet; printing starts from its print button. Without an installed printer the pages are shown on an A4 (or the saved paper) page of the control's own.</summary>
 		public int PrintPreview(int type, int sheet)
 		{
 			if (Sh(sheet) == null) return 0;
 			EndEdit(true);
 			try
 			{
-				using (PrintPreviewDialog d = new PrintPreviewDialog())
-				{
-					d.Document = MakeDocument(book[sheet]);
-					d.Width = 800; d.Height = 600;
-					d.ShowDialog(this);
-				}
+				if (HasPrinter)
+					using (PrintPreviewDialog d = new PrintPreviewDialog { Width = 800, Height = 600 })
+					{
+						d.Document = MakeDocument(book[sheet]);
+						d.ShowDialog(this);
+					}
+				else OwnPreview(book[sheet]);
 				return 1;
 			}
 			catch (Exception ex) { MessageBox.Show(ex.Message); return 0; }
 		}
 
-		public int PrintSheet(int showDialog, int sheet)
+		void OwnPreview(Sheet s)
 		{
-			if (Sh(sheet) == null) return 0;
-			try
+			Size paper = s.Paper == "A3" ? new Size(1169, 1654) : new Size(827, 1169);
+			if (s.Landscape) paper = new Size(paper.Height, paper.Width);
+			RectangleF mb = RectangleF.FromLTRB(s.ML, s.MT, paper.Width - s.MR, paper.Height - s.MB);
+			List<Bitmap> images = new List<Bitmap>();
+			List<List<int>> pages = null;
+			for (bool more = true; more; )
 			{
-				PrintDocument doc = MakeDocument(book[sheet]);
-				if (showDialog != 0)
-					using (PrintDialog d = new PrintDialog { Document = doc }) if (d.ShowDialog(this) != DialogResult.OK) return 0;
-				doc.Print();
-				return 1;
+				Bitmap b = new Bitmap(paper.Width, paper.Height);
+				using (Graphics g = Graphics.FromImage(b)) { g.Clear(Color.White); more = DrawPage(g, s, mb, ref pages, images.Count); }
+				images.Add(b);
 			}
-			catch (Exception ex) { MessageBox.Show(ex.Message); return 0; }
+			using (Form f = new Form { Text = "打印预览 - " + s.Label, Width = 900, Height = 700, StartPosition = FormStartPosition.CenterParent, ShowInTaskbar = false })
+			{
+				Panel top = new Panel { Dock = DockStyle.Top, Height = 30 };
+				Panel view = new Panel { Dock = DockStyle.Fill, AutoScroll = true, BackColor = Color.Gray };
+				PictureBox pic = new PictureBox { SizeMode = PictureBoxSizeMode.AutoSize, Location = new Point(10, 10), BorderStyle = BorderStyle2.FixedSingle };
+				Label lbl = new Label { Bounds = new Rectangle(180, 8, 200, 20) };
+				Button prev = new Button { Text = "上一页", Bounds = new Rectangle(5, 3, 80, 24) }, next = new Button { Text = "下一页", Bounds = new Rectangle(90, 3, 80, 24) };
+				int n = 0;
+				Action show = () => { pic.Image = images[n]; lbl.Text = "第 " + (n + 1) + " 页 / 共 " + images.Count + " 页"; prev.Enabled = n > 0; next.Enabled = n + 1 < images.Count; };
+				prev.Click += (o, e) => { n--; show(); };
+				next.Click += (o, e) => { n++; show(); };
+				view.Controls.Add(pic);
+				top.Controls.AddRange(new Control[] { prev, next, lbl });
+				f.Controls.Add(view); f.Controls.Add(top);
+				show();
+				f.ShowDialog(this);
+			}
+			foreach (Bitmap b in images) b.Dispose();
 		}
 
 		/// <summary>Page setup (paper, orientation, margins) of the current sheet.</summary>
@@ -108,6 +135,7 @@ namespace AxCELL50Lib
 			Sheet s = S;
 			try
 			{
+				if (!HasPrinter) throw new InvalidOperationException("no printer");
 				PageSettings ps = MakeDocument(s).DefaultPageSettings;
 				using (PageSetupDialog d = new PageSetupDialog { PageSettings = ps, EnableMetric = false })
 				{

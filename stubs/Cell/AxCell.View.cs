@@ -28,7 +28,7 @@ namespace AxCELL50Lib
 		{
 			SetStyle(ControlStyles.AllPaintingInWmPaint | ControlStyles.OptimizedDoubleBuffer | ControlStyles.UserPaint | ControlStyles.ResizeRedraw | ControlStyles.Selectable, true);
 			BackColor = Color.White;
-			vsb = new VScrollBar { Dock = DockStyle.Right, Minimum = 1 };
+			vsb = new VScrollBar { Minimum = 1 };
 			hsb = new HScrollBar { Minimum = 1 };
 			vsb.Scroll += (s, e) => { topRow = Math.Max(1, e.NewValue); Invalidate(); };
 			hsb.Scroll += (s, e) => { leftCol = Math.Max(1, e.NewValue); Invalidate(); };
@@ -76,7 +76,7 @@ namespace AxCELL50Lib
 			Area a = Selection;
 			col1 = a.C1; row1 = a.R1; col2 = a.C2; row2 = a.R2;
 		}
-		public void SetSelectRange(int col1, int row1, int col2, int row2)
+		void SetSelectRange(int col1, int row1, int col2, int row2)
 		{
 			ac = Clamp(col1, S.ColCount); ar = Clamp(row1, S.RowCount); ec = Clamp(col2, S.ColCount); er = Clamp(row2, S.RowCount);
 			Changed();
@@ -202,15 +202,22 @@ namespace AxCELL50Lib
 			return list;
 		}
 
+		protected override void OnLayout(LayoutEventArgs e)
+		{
+			base.OnLayout(e);
+			int w = ClientSize.Width, vw = SystemInformation.VerticalScrollBarWidth;
+			vsb.SetBounds(w - vw, 0, vw, Math.Max(0, ClientSize.Height - TabH));
+			hsb.SetBounds(w / 2, ClientSize.Height - TabH, Math.Max(10, w / 2 - vw), TabH);
+		}
+
 		void UpdateScroll()
 		{
-			int w = ClientSize.Width;
-			hsb.SetBounds(w / 2, ClientSize.Height - TabH, Math.Max(10, w / 2 - vsb.Width), TabH);
-			vsb.Height = ClientSize.Height - TabH;
-			vsb.Maximum = Math.Max(1, S.RowCount - 1 + vsb.LargeChange - 1);
-			hsb.Maximum = Math.Max(1, S.ColCount - 1 + hsb.LargeChange - 1);
-			vsb.Value = Math.Min(Math.Max(1, topRow), vsb.Maximum);
-			hsb.Value = Math.Min(Math.Max(1, leftCol), hsb.Maximum);
+			int vm = Math.Max(1, S.RowCount - 1 + vsb.LargeChange - 1), hm = Math.Max(1, S.ColCount - 1 + hsb.LargeChange - 1);
+			if (vsb.Maximum != vm) vsb.Maximum = vm;
+			if (hsb.Maximum != hm) hsb.Maximum = hm;
+			int tv = Math.Min(Math.Max(1, topRow), vm), lv = Math.Min(Math.Max(1, leftCol), hm);
+			if (vsb.Value != tv) vsb.Value = tv;
+			if (hsb.Value != lv) hsb.Value = lv;
 		}
 
 		static Font GetFont(CellData d, Font def)
@@ -318,6 +325,7 @@ namespace AxCELL50Lib
 			{
 				if (p.X < BtnW) return 6;
 				if (p.X >= hsb.Left) return 0;
+				col = -1;
 				using (Graphics g = CreateGraphics())
 					foreach (KeyValuePair<int, Rectangle> t in TabRects(g)) if (t.Value.Contains(p)) { col = t.Key; return 5; }
 				return 5;
@@ -365,7 +373,15 @@ namespace AxCELL50Lib
 				}
 				Invalidate();
 			}
-			else if (e.Button == MouseButtons.Right && sec == 1 && !Selection.Contains(c, r)) { ac = ec = c; ar = er = r; Invalidate(); }
+			else if (e.Button == MouseButtons.Right)
+			{
+				// A right click outside the selection selects the cell, row or column under the mouse first.
+				Area a = Selection;
+				if (sec == 1 && !a.Contains(c, r)) { ac = ec = c; ar = er = r; }
+				else if (sec == 2 && (r < a.R1 || r > a.R2 || a.C1 > 1 || a.C2 < S.ColCount - 1)) { ac = 1; ec = S.ColCount - 1; ar = er = r; }
+				else if (sec == 3 && (c < a.C1 || c > a.C2 || a.R1 > 1 || a.R2 < S.RowCount - 1)) { ar = 1; er = S.RowCount - 1; ac = ec = c; }
+				Invalidate();
+			}
 		}
 
 		protected override void OnMouseMove(MouseEventArgs e)

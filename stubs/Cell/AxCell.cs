@@ -203,7 +203,6 @@ namespace AxCELL50Lib
 		public int GetRows(int sheet) { return Sh(sheet) == null ? 0 : book[sheet].RowCount; }
 		public int GetCols(int sheet) { return Sh(sheet) == null ? 0 : book[sheet].ColCount; }
 		public void SetCols(int cols, int sheet) { if (Sh(sheet) != null) { book[sheet].SetCols(cols); ClampSel(); Changed(); } }
-		public void SetRows(int rows, int sheet) { if (Sh(sheet) != null) { book[sheet].SetRows(rows); ClampSel(); Changed(); } }
 		public void InsertRow(int row, int count, int sheet) { if (Sh(sheet) != null) { book[sheet].InsertRows(row, count); Changed(); } }
 		public void DeleteRow(int row, int count, int sheet) { if (Sh(sheet) != null) { book[sheet].DeleteRows(row, count); ClampSel(); Changed(); } }
 		public void InsertCol(int col, int count, int sheet) { if (Sh(sheet) != null) { book[sheet].InsertCols(col, count); Changed(); } }
@@ -220,17 +219,6 @@ namespace AxCELL50Lib
 			Sheet s = Sh(sheet);
 			return s != null && row >= 1 && row < s.RowCount ? s.Rows[row].H : 0;
 		}
-		public void SetColWidth(int type, int width, int col, int sheet)
-		{
-			Sheet s = Sh(sheet);
-			if (s != null && col >= 1 && col < s.ColCount && width >= 0) { s.Cols[col].W = width; Changed(); }
-		}
-		public int GetColWidth(int type, int col, int sheet)
-		{
-			Sheet s = Sh(sheet);
-			return s != null && col >= 1 && col < s.ColCount ? s.Cols[col].W : 0;
-		}
-
 		/// <summary>The height that shows every cell of the row on the current sheet in full, or 0 if the row is empty.</summary>
 		public int GetRowBestHeight(int row) { return BestHeight(S, row); }
 
@@ -295,17 +283,6 @@ namespace AxCELL50Lib
 			CellData d = Sh(sheet) == null ? null : book[sheet].Get(col, row);
 			return d == null ? 2 : d.Digits;
 		}
-		public void SetCellNumType(int col, int row, int sheet, int type)
-		{
-			CellData d = Sh(sheet) == null ? null : book[sheet].At(col, row);
-			if (d != null) { d.NumType = type; Changed(); }
-		}
-		public void SetCellDigital(int col, int row, int sheet, int digits)
-		{
-			CellData d = Sh(sheet) == null ? null : book[sheet].At(col, row);
-			if (d != null) { d.Digits = digits; Changed(); }
-		}
-
 		/// <summary>Alignment bits: 1 left, 2 right, 4 centre, 8 top, 16 bottom, 32 middle (36 = centred both ways).</summary>
 		public void SetCellAlign(int col, int row, int sheet, int align)
 		{
@@ -313,7 +290,7 @@ namespace AxCELL50Lib
 			if (d != null) { d.Align = align; Changed(); }
 		}
 
-		public void SetFormula(int col, int row, int sheet, string formula)
+		void SetFormula(int col, int row, int sheet, string formula)
 		{
 			CellData d = Sh(sheet) == null ? null : book[sheet].At(col, row);
 			if (d == null) return;
@@ -321,7 +298,7 @@ namespace AxCELL50Lib
 			d.Text = null; d.Num = null;
 			Changed();
 		}
-		public string GetFormula(int col, int row, int sheet)
+		string GetFormula(int col, int row, int sheet)
 		{
 			CellData d = Sh(sheet) == null ? null : book[sheet].Get(col, row);
 			return d == null || d.Formula == null ? "" : d.Formula;
@@ -341,14 +318,6 @@ namespace AxCELL50Lib
 			Area a = new Area(col1, row1, col2, row2);
 			S.Merges.RemoveAll(m => m.Intersects(a));
 			Changed();
-		}
-		/// <summary>The merged range holding the cell, or the cell itself; returns 1 if it is merged.</summary>
-		public int GetMergeRange(int col, int row, ref int col1, ref int row1, ref int col2, ref int row2)
-		{
-			Area m = S.MergeAt(col, row);
-			if (m == null) { col1 = col2 = col; row1 = row2 = row; return 0; }
-			col1 = m.C1; row1 = m.R1; col2 = m.C2; row2 = m.R2;
-			return 1;
 		}
 		#endregion
 
