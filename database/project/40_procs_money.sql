@@ -151,3 +151,63 @@ CREATE PROCEDURE GS_MoneyFinalInfor_Update(p_CaptionPercent decimal(18,4), p_Ban
 UPDATE ProjMoneyFinalInfor SET CaptionPercent = IFNULL(p_CaptionPercent, 0), BankMoneyPercent = IFNULL(p_BankMoneyPercent, 0), baseFeeP = IFNULL(p_basefeeP, 0),
   PriceDiffFee = IFNULL(p_pricedifffee, 0), IsByhand = IFNULL(p_IsByhand, 0)
 GO
+CREATE PROCEDURE GS_MoneyYearInfor_Select()
+SELECT YearSum, NodeLevel FROM ProjTableYearSetup
+GO
+CREATE PROCEDURE GS_MoneyYearInfor_Update(p_level int, p_yearsum int)
+UPDATE ProjTableYearSetup SET NodeLevel = IFNULL(p_level, NodeLevel), YearSum = IFNULL(p_yearsum, YearSum)
+GO
+CREATE PROCEDURE GS_MoneyFlow_Select()
+SELECT SortID, TreeID, TreeCode, Code, Name, TotalMoney FROM ProjMoneyFlowdetail WHERE MoneySort = 1 ORDER BY SortID, TreeCode
+GO
+CREATE PROCEDURE GS_MoneyFinal_Select()
+SELECT TreeID, Code, Name, Total, YP1, YP2, YP3, YP4, YP5, YP6, YP7, YP8, YP9, YP10, YP11, YP12, YP13, YP14, YP15, YP16, YP17, YP18, YP19, YP20, YP21, YP22, YP23, YP24, YP25, Memo FROM PrjMoneyFinal ORDER BY TreeID
+GO
+CREATE PROCEDURE GS_MoneyFinal_Update(p_TreeID int,
+  p_YP1 decimal(18,4), p_YP2 decimal(18,4), p_YP3 decimal(18,4), p_YP4 decimal(18,4), p_YP5 decimal(18,4), p_YP6 decimal(18,4), p_YP7 decimal(18,4), p_YP8 decimal(18,4), p_YP9 decimal(18,4),
+  p_YP10 decimal(18,4), p_YP11 decimal(18,4), p_YP12 decimal(18,4), p_YP13 decimal(18,4), p_YP14 decimal(18,4), p_YP15 decimal(18,4), p_YP16 decimal(18,4), p_YP17 decimal(18,4), p_YP18 decimal(18,4),
+  p_YP19 decimal(18,4), p_YP20 decimal(18,4), p_YP21 decimal(18,4), p_YP22 decimal(18,4), p_YP23 decimal(18,4), p_YP24 decimal(18,4), p_YP25 decimal(18,4),
+  p_Memo varchar(100), p_name varchar(100), p_usercode varchar(20), p_total decimal(18,4))
+UPDATE PrjMoneyFinal SET YP1 = IFNULL(p_YP1, 0), YP2 = IFNULL(p_YP2, 0), YP3 = IFNULL(p_YP3, 0), YP4 = IFNULL(p_YP4, 0), YP5 = IFNULL(p_YP5, 0), YP6 = IFNULL(p_YP6, 0),
+  YP7 = IFNULL(p_YP7, 0), YP8 = IFNULL(p_YP8, 0), YP9 = IFNULL(p_YP9, 0), YP10 = IFNULL(p_YP10, 0), YP11 = IFNULL(p_YP11, 0), YP12 = IFNULL(p_YP12, 0),
+  YP13 = IFNULL(p_YP13, 0), YP14 = IFNULL(p_YP14, 0), YP15 = IFNULL(p_YP15, 0), YP16 = IFNULL(p_YP16, 0), YP17 = IFNULL(p_YP17, 0), YP18 = IFNULL(p_YP18, 0),
+  YP19 = IFNULL(p_YP19, 0), YP20 = IFNULL(p_YP20, 0), YP21 = IFNULL(p_YP21, 0), YP22 = IFNULL(p_YP22, 0), YP23 = IFNULL(p_YP23, 0), YP24 = IFNULL(p_YP24, 0),
+  YP25 = IFNULL(p_YP25, 0),
+  Memo = p_Memo, Name = p_name, Code = p_usercode, Total = IFNULL(p_total, 0)
+WHERE TreeID = p_TreeID
+GO
+-- Rows of PrjMoneyFinal: 1 engineering (top items of the money flow), 2 resettlement and environment (spread over the years
+-- like 1), 3 basic contingency, 4 price contingency ((1 + index)^year - 1), 5 interest on the loan part (1 - capital share),
+-- half a year on the year's loan, kept as typed when IsByhand, 6 total.
+CREATE PROCEDURE GS_MoneyFinal_ComputeEnd()
+BEGIN
+  DECLARE n int DEFAULT 1;
+  DECLARE v_years, v_byhand int DEFAULT 1;
+  DECLARE v_base, v_index, v_capital, v_rate, v_t1, v_t2, a1, a2, a3, a4, a5, v_loan double DEFAULT 0;
+  SELECT baseFeeP / 100, PriceDiffFee / 100, CaptionPercent / 100, BankMoneyPercent / 100, IsByhand
+    INTO v_base, v_index, v_capital, v_rate, v_byhand FROM ProjMoneyFinalInfor ORDER BY Id LIMIT 1;
+  SELECT LEAST(GREATEST(YearSum, 1), 25) INTO v_years FROM ProjTableYearSetup LIMIT 1;
+  SELECT IFNULL(SUM(TotalMoney), 0) INTO v_t1 FROM ProjMoneyFlowdetail WHERE MoneySort = 1 AND CHAR_LENGTH(TreeCode) = 4;
+  SELECT IFNULL(SUM(Totol), 0) INTO v_t2 FROM ProjMoneyPeopleMove WHERE CHAR_LENGTH(TreeCode) = 4;
+  WHILE n <= 25 DO
+    SET @mf_sql = CONCAT('SELECT IFNULL(SUM(YP', n, '), 0), (SELECT YP', n, ' FROM PrjMoneyFinal WHERE TreeID = 5) INTO @mf_a1, @mf_a5',
+      ' FROM ProjMoneyFlowdetail WHERE MoneySort = 1 AND CHAR_LENGTH(TreeCode) = 4');
+    PREPARE mf_stmt FROM @mf_sql;
+    EXECUTE mf_stmt;
+    DEALLOCATE PREPARE mf_stmt;
+    SET a1 = IF(n <= v_years, @mf_a1, 0);
+    SET a2 = IF(n > v_years, 0, IF(v_t1 = 0, IF(n = 1, v_t2, 0), v_t2 * a1 / v_t1));
+    SET a3 = (a1 + a2) * v_base;
+    SET a4 = (a1 + a2 + a3) * (POW(1 + v_index, n) - 1);
+    SET a5 = IF(n > v_years, 0, IF(v_byhand = 1, IFNULL(@mf_a5, 0), (v_loan + (a1 + a2 + a3 + a4) * (1 - v_capital) / 2) * v_rate));
+    SET v_loan = v_loan + (a1 + a2 + a3 + a4) * (1 - v_capital) + a5;
+    SET @mf_sql = CONCAT('UPDATE PrjMoneyFinal SET YP', n, ' = ROUND(CASE TreeID WHEN 1 THEN ? WHEN 2 THEN ? WHEN 3 THEN ? WHEN 4 THEN ? WHEN 5 THEN ? ',
+      'WHEN 6 THEN ? ELSE YP', n, ' END, 4)');
+    PREPARE mf_stmt FROM @mf_sql;
+    EXECUTE mf_stmt USING a1, a2, a3, a4, a5, a1 + a2 + a3 + a4 + a5;
+    DEALLOCATE PREPARE mf_stmt;
+    SET n = n + 1;
+  END WHILE;
+  UPDATE PrjMoneyFinal SET Total = CASE TreeID WHEN 1 THEN ROUND(v_t1, 4) WHEN 2 THEN ROUND(v_t2, 4) ELSE YP1 + YP2 + YP3 + YP4 + YP5 + YP6 + YP7 + YP8 + YP9 + YP10 + YP11 + YP12 + YP13 + YP14 + YP15 + YP16 + YP17 + YP18 + YP19 + YP20 + YP21 + YP22 + YP23 + YP24 + YP25 END WHERE TreeID BETWEEN 1 AND 5;
+  UPDATE PrjMoneyFinal SET Total = (SELECT SUM(Total) FROM (SELECT Total FROM PrjMoneyFinal WHERE TreeID BETWEEN 1 AND 5) t) WHERE TreeID = 6;
+END

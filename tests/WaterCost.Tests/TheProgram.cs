@@ -1,9 +1,13 @@
 using System;
 using System.Diagnostics;
+using System.Collections.Generic;
 using System.IO;
+using System.Reflection;
+using System.Windows.Forms;
 using Business;
 using VbLibrary;
 using VbLibrary.DataLayer;
+using WaterCost.Ixtator;
 using WaterCost.Ixtator.Dialog;
 using WaterCost.Ixtator.Struct;
 
@@ -68,6 +72,64 @@ namespace WaterCost.Tests
             string db = CreateProject(name);
             LockItem.LockItemAnalyse(db);
             return new PrjModule(db, (int)CanDoEnum.SAAllDo);
+        }
+
+        /// <summary>A new project in its window, shown in the main window as FormMain.OpenProject does.</summary>
+        public static FormItem OpenWindow(string name)
+        {
+            PrjModule module = OpenProject(name);
+            FormItem win = new FormItem(module);
+            win.DbName = module.Connection.Database;
+            module.TheItemForm = win;
+            win.MdiParent = FormMain.theMainForm;
+            FormMain.theMainForm.Show();
+            win.Show();
+            Application.DoEvents();
+            return win;
+        }
+
+        /// <summary>Runs what a click runs; each dialog or message box it opens is answered with
+        /// <paramref name="answer"/>. Returns the texts of the message boxes.</summary>
+        public static List<string> Answer(DialogResult answer, Action click)
+        {
+            List<string> texts = new List<string>();
+            Timer timer = new Timer();
+            timer.Interval = 50;
+            timer.Tick += delegate
+            {
+                foreach (Form form in Application.OpenForms)
+                    if (form.Modal && form.Visible)
+                    {
+                        FieldInfo text = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
+                        texts.Add(text != null ? (string)text.GetValue(form) : form.Text);
+                        form.DialogResult = answer;
+                        break;
+                    }
+            };
+            timer.Start();
+            try { click(); }
+            finally { timer.Stop(); timer.Dispose(); }
+            return texts;
+        }
+
+        /// <summary>Clicks the tool bar button that shows <paramref name="text"/>.</summary>
+        public static void Press(ToolStrip bar, string text)
+        {
+            foreach (ToolStripItem item in bar.Items)
+                if (item.Text == text) { item.PerformClick(); Application.DoEvents(); return; }
+            throw new ArgumentException("no button " + text);
+        }
+
+        /// <summary>Types <paramref name="text"/> into a grid cell and presses Enter, as the user edits.</summary>
+        public static void Type(C1.Win.C1FlexGrid.C1FlexGrid grid, int row, int col, string text)
+        {
+            grid.Row = row; grid.Col = col;
+            MethodInfo start = typeof(C1.Win.C1FlexGrid.C1FlexGridBase).GetMethod("StartEditing", BindingFlags.NonPublic | BindingFlags.Instance);
+            if (!(bool)start.Invoke(grid, new object[] { row, col, null, false })) throw new InvalidOperationException("cell " + row + "," + col + " is not editable" + grid.Rows[row].Visible + grid.Rows[row].HeightDisplay + grid.Rows[row-1].Node.Collapsed);
+            foreach (Control c in grid.Controls)
+                if (c.Visible && (c is TextBox || c is ComboBox)) c.Text = text;
+            grid.FinishEditing();
+            Application.DoEvents();
         }
 
         static string RepoRoot()

@@ -216,7 +216,7 @@ namespace Business
 				// read output parameters afterwards.
 				if (System.Data.DataRowState.Modified == rowState)
 				{
-					_Adapter.UpdateCommand = Get_UpdateCommand(row);
+					_Adapter.UpdateCommand = FitDecimals(Get_UpdateCommand(row));
 					if (_Adapter.UpdateCommand!=null)
 					{
 						foreach(SqlParameter param in _Adapter.UpdateCommand.Parameters)
@@ -241,7 +241,7 @@ namespace Business
 				else
 					if ((System.Data.DataRowState.Added)==rowState)
 				{
-					_Adapter.InsertCommand = Get_InsertCommand(row);
+					_Adapter.InsertCommand = FitDecimals(Get_InsertCommand(row));
 					if (_Adapter.InsertCommand!= null)
 					{
 						foreach(SqlParameter param in _Adapter.InsertCommand.Parameters)
@@ -266,7 +266,7 @@ namespace Business
 				else
 					if ((System.Data.DataRowState.Deleted)==rowState)
 				{
-					_Adapter.DeleteCommand = Get_DeleteCommand(row);
+					_Adapter.DeleteCommand = FitDecimals(Get_DeleteCommand(row));
 					if (_Adapter.DeleteCommand!=null)
 					{
 						foreach(SqlParameter param in _Adapter.DeleteCommand.Parameters)
@@ -382,6 +382,19 @@ namespace Business
 		public virtual SqlCommand Get_SelectCommand(object row)
 		{
 			return null;
+		}
+		/// <summary>
+		/// Decimal parameters are declared with precision 0, which .NET takes from the value; Mono's
+		/// SqlClient refuses such a value once the scale adds digits (and reports the value's own
+		/// precision for 0), so they get the columns' 18.
+		/// </summary>
+		static SqlCommand FitDecimals(SqlCommand command)
+		{
+			if (command != null)
+				foreach (SqlParameter param in command.Parameters)
+					if (param.SqlDbType == SqlDbType.Decimal && param.Precision < 18)
+						param.Precision = 18;
+			return command;
 		}
 		public virtual SqlCommand Get_InsertCommand(object row)
 		{

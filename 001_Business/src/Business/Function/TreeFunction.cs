@@ -420,6 +420,13 @@ namespace Business.Function
 
 		private static void Notify(BaseGrid grid, Node node, EnumTreeOperate op)
 		{
+			// A new row is shown and selected, ready for typing (the trial limit removes the selected row).
+			if (op == EnumTreeOperate.NewRow || op == EnumTreeOperate.InsertBrother || op == EnumTreeOperate.InsertChild)
+			{
+				for (Node parent = node.Parent; parent != null; parent = parent.Parent)
+					parent.Expanded = true;
+				grid.Row = node.Row.Index;
+			}
 			BaseTree tree = grid as BaseTree;
 			if (tree != null)
 				tree.OnAfterTreeStructChanged(GetTopMostParent(node), op);
