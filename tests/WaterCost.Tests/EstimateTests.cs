@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using System.Windows.Forms;
 using Business;
 using Business.PrjStepGys;
@@ -21,6 +22,50 @@ namespace WaterCost.Tests
             return win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, sql);
         }
 
+        static void Sql(FormItem win, string sql)
+        {
+            win.m_PrjModule.ExecuteNonQuery(System.Data.CommandType.Text, sql);
+        }
+
+        /// <summary>Adds a leaf under the first item of 建筑工程 and types its name, unit and quantity.</summary>
+        static int AddLeaf(FormItem win, BaseTree grid, string name, string unit, string quantity)
+        {
+            int c = grid.ColFixed;
+            Pick(grid, grid.Rows.Fixed);
+            Assert.Empty(TheProgram.Answer(DialogResult.OK, () => TheProgram.Press((ToolStrip)grid.UserData4, "下级插入")));
+            int row = grid.Row;
+            TheProgram.Type(grid, row, c + PrjStepGysCols.colName, name);
+            TheProgram.Type(grid, row, c + PrjStepGysCols.colUnit, unit);
+            TheProgram.Type(grid, row, c + PrjStepGysCols.colCalBase, quantity);
+            Pick(grid, row);
+            return row;
+        }
+
+        /// <summary>Selects a row as a click does; the tool bar follows when the program is idle.</summary>
+        static void Pick(BaseGrid grid, int row)
+        {
+            grid.Row = row;
+            Application.RaiseIdle(System.EventArgs.Empty);
+        }
+
+        static List<string> Suit(FormItem win)
+        {
+            Button suit = null;
+            foreach (Control c in win.ctrlStepGYS.Controls)
+                foreach (Control b in c.Controls)
+                    if (b is Button && b.Text == "套价(&T)") suit = (Button)b;
+            return TheProgram.Answer(DialogResult.OK, () => suit.PerformClick());
+        }
+
+        /// <summary>Selects the row of the unit-price list that shows the code.</summary>
+        static void PickPrice(FormItem win, string code)
+        {
+            BaseGrid prices = win.m_PrjModule.m_PrjLstPrice.TheGrid;
+            for (int r = prices.Rows.Fixed; r < prices.Rows.Count; r++)
+                if (code.Equals(prices[r, prices.ColFixed + Business.EngineePrice.PrjPriceCols.PriceCode]))
+                    Pick(prices, r);
+        }
+
         [Fact]
         public void AListRowIsInsertedUnderAnItemEditedAndSaved()
         {
@@ -29,7 +74,7 @@ namespace WaterCost.Tests
             {
                 BaseTree grid = Fundation(win);
                 int c = grid.ColFixed;
-                grid.Row = grid.Rows.Fixed;
+                Pick(grid, grid.Rows.Fixed);
                 Assert.Empty(TheProgram.Answer(DialogResult.OK, () => TheProgram.Press((ToolStrip)grid.UserData4, "下级插入")));
                 int row = grid.Row;
                 TheProgram.Type(grid, row, c + PrjStepGysCols.colName, "土方开挖");
@@ -37,6 +82,123 @@ namespace WaterCost.Tests
                 TheProgram.Type(grid, row, c + PrjStepGysCols.colCalBase, "120");
                 Assert.Equal("00010001", grid[row, c + PrjStepGysCols.colTreeCode]);
                 Assert.Equal(120m, Scalar(win, "SELECT Amount FROM ProjTable WHERE Name = '土方开挖' AND SortID = 1 AND TreeCode = '00010001'"));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
+        public void TheTrialVersionStopsTheListBeforeItsThirtiethGridRow()
+        {
+            FormItem win = TheProgram.OpenWindow("清单条数");
+            try
+            {
+                BaseTree grid = Fundation(win);
+                ToolStrip bar = (ToolStrip)grid.UserData4;
+                Pick(grid, grid.Rows.Count - 1);
+                while (grid.Rows.Count < 29)
+                    Assert.Empty(TheProgram.Answer(DialogResult.OK, () => TheProgram.Press(bar, "同级插入")));
+                Assert.Equal(new[] { "试用版清单条数限制,请购买正版!" }, TheProgram.Answer(DialogResult.OK, () => TheProgram.Press(bar, "同级插入")));
+                Assert.Equal(29, grid.Rows.Count);
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
+        public void ANewUnitPriceIsMadeForALeafAndBoundToIt()
+        {
+            FormItem win = TheProgram.OpenWindow("新建单价");
+            try
+            {
+                BaseTree grid = Fundation(win);
+                int row = AddLeaf(win, grid, "混凝土浇筑", "m3", "10");
+                Assert.Empty(TheProgram.Answer(DialogResult.OK, () => TheProgram.Press((ToolStrip)grid.UserData4, "新建单价")));
+                Assert.Equal("C0001", grid[row, grid.ColFixed + PrjStepGysCols.colPriceCode]);
+                Assert.Equal("混凝土浇筑", Scalar(win, "SELECT Name FROM ProjPrice WHERE PriceCode = 'C0001' AND PriceSort = 1"));
+                Assert.Equal(Scalar(win, "SELECT PriceID FROM ProjPrice WHERE PriceCode = 'C0001'"),
+                    Scalar(win, "SELECT PriceID FROM ProjTable WHERE Name = '混凝土浇筑'"));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
+        public void NewUnitPricesAreRefusedOnParentsAndPastTheTrialLimit()
+        {
+            FormItem win = TheProgram.OpenWindow("单价限制");
+            try
+            {
+                BaseTree grid = Fundation(win);
+                int leaf = AddLeaf(win, grid, "钢筋制安", "t", "2");
+                ToolStrip bar = (ToolStrip)grid.UserData4;
+                Pick(grid, leaf);
+                TheProgram.Press(bar, "下级插入");
+                Pick(grid, leaf);
+                Assert.Equal(new[] { "父节点不允许直接新建单价" }, TheProgram.Answer(DialogResult.OK, () => TheProgram.Press(bar, "新建单价")));
+                for (int i = 1; i <= 10; i++)
+                    Sql(win, "INSERT INTO ProjPrice (PriceCode, Name, PriceSort) VALUES ('C90" + i.ToString("00") + "', '单价', 1)");
+                Pick(grid, leaf + 1);
+                Assert.Equal(new[] { "试用版单价条数限制,请购买正版!" }, TheProgram.Answer(DialogResult.OK, () => TheProgram.Press(bar, "新建单价")));
+                Assert.Equal(10L, System.Convert.ToInt64(Scalar(win, "SELECT COUNT(*) FROM ProjPrice")));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
+        public void AUnitPriceAppliedPerBatchUnitGivesTheItemsPriceAndTotal()
+        {
+            FormItem win = TheProgram.OpenWindow("套价");
+            try
+            {
+                Sql(win, "INSERT INTO ProjPrice (PriceCode, Name, Unit, Price, PriceSort) VALUES ('C0001', '土方开挖', '100m3', 500, 1)");
+                BaseTree grid = Fundation(win);
+                int row = AddLeaf(win, grid, "土方开挖", "m3", "120");
+                PickPrice(win, "C0001");
+                Assert.Empty(Suit(win));
+                int c = grid.ColFixed;
+                Assert.Equal(5m, System.Convert.ToDecimal(grid[row, c + PrjStepGysCols.colPrice]));
+                Assert.Equal(600m, System.Convert.ToDecimal(grid[row, c + PrjStepGysCols.colTotal]));
+                Assert.Equal("C0001", Scalar(win, "SELECT PriceCode FROM ProjTable WHERE Name = '土方开挖'"));
+                Pick(grid, grid.Rows.Fixed);
+                PickPrice(win, "C0001");
+                Assert.Equal(new[] { "父节点不能套价！" }, Suit(win));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
+        public void ComputingTheListTotalsItsItemsAndPart()
+        {
+            FormItem win = TheProgram.OpenWindow("计算清单");
+            try
+            {
+                Sql(win, "INSERT INTO ProjPrice (PriceCode, Name, Unit, Price, PriceSort) VALUES ('C0001', '土方开挖', 'm3', 8, 1)");
+                BaseTree grid = Fundation(win);
+                AddLeaf(win, grid, "土方开挖", "m3", "100");
+                PickPrice(win, "C0001");
+                Assert.Empty(Suit(win));
+                AddLeaf(win, grid, "石方开挖", "m3", "50");
+                Sql(win, "UPDATE ProjPrice SET Price = 10");
+                TheProgram.Press(FormMain.theMainForm.c1ToolBar, "计算当前(&C)");
+                Assert.Equal(1000m, Scalar(win, "SELECT Total FROM ProjTable WHERE Name = '土方开挖'"));
+                Assert.Equal(1000m, Scalar(win, "SELECT Total FROM ProjTable WHERE SortID = 1 AND TreeCode = '0001'"));
+                Assert.Equal(1000m, Scalar(win, "SELECT SortTotal FROM ProjTableSort WHERE SortID = 1"));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
+        public void ASumRowIsMarkedOnALeafOnlyAndLosesItsPrice()
+        {
+            FormItem win = TheProgram.OpenWindow("汇总行");
+            try
+            {
+                BaseTree grid = Fundation(win);
+                int row = AddLeaf(win, grid, "小计", "m3", "5");
+                TheProgram.Press((ToolStrip)grid.UserData4, "汇总");
+                Assert.Equal(1L, System.Convert.ToInt64(Scalar(win, "SELECT COUNT(*) FROM ProjTable WHERE Name = '小计' AND IsSum = 1")));
+                Assert.Equal(0m, Scalar(win, "SELECT Amount FROM ProjTable WHERE Name = '小计'"));
+                Pick(grid, grid.Rows.Fixed);
+                TheProgram.Press((ToolStrip)grid.UserData4, "汇总");
+                Assert.Equal(0L, System.Convert.ToInt64(Scalar(win, "SELECT COUNT(*) FROM ProjTable WHERE IsSum = 1 AND TreeCode = '0001'")));
             }
             finally { win.Close(); }
         }

@@ -125,7 +125,7 @@ namespace WaterCost.Tests
         {
             grid.Row = row; grid.Col = col;
             MethodInfo start = typeof(C1.Win.C1FlexGrid.C1FlexGridBase).GetMethod("StartEditing", BindingFlags.NonPublic | BindingFlags.Instance);
-            if (!(bool)start.Invoke(grid, new object[] { row, col, null, false })) throw new InvalidOperationException("cell " + row + "," + col + " is not editable" + grid.Rows[row].Visible + grid.Rows[row].HeightDisplay + grid.Rows[row-1].Node.Collapsed);
+            if (!(bool)start.Invoke(grid, new object[] { row, col, null, false })) throw new InvalidOperationException("cell " + row + "," + col + " is not editable");
             foreach (Control c in grid.Controls)
                 if (c.Visible && (c is TextBox || c is ComboBox)) c.Text = text;
             grid.FinishEditing();
