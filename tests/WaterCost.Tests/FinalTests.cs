@@ -1,0 +1,150 @@
+using System;
+using System.Windows.Forms;
+using Business.PrjMoneyYyear;
+using WaterCost.Ixtator;
+using Xunit;
+
+namespace WaterCost.Tests
+{
+    /// <summary>Page 概算汇总: annual investment, money flow, resettlement and the total estimate.</summary>
+    public class FinalTests
+    {
+        const string FirstItem = "(SELECT TreeID FROM ProjTable WHERE SortID = 1 AND TreeCode = '0001')";
+
+        /// <summary>Opens a project whose first building item totals 1000, on a tab of 概算汇总.</summary>
+        static FormItem Open(string name, int tab)
+        {
+            FormItem win = TheProgram.OpenWindow(name);
+            Sql(win, "UPDATE ProjTable SET Total = 1000 WHERE SortID = 1 AND TreeCode = '0001'");
+            win.tabControl.SelectedIndex = 4;
+            Application.DoEvents();
+            Tab(win, tab);
+            return win;
+        }
+
+        static void Tab(FormItem win, int tab)
+        {
+            ((Crownwood.Magic.Controls.TabControl)win.ctrlPrjFinalGYS.Controls[0]).SelectedIndex = tab;
+            Application.DoEvents();
+        }
+
+        static void Sql(FormItem win, string sql)
+        {
+            win.m_PrjModule.ExecuteNonQuery(System.Data.CommandType.Text, sql);
+        }
+
+        static decimal Scalar(FormItem win, string sql)
+        {
+            return Convert.ToDecimal(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, sql));
+        }
+
+        /// <summary>生成 on 分年度投资 with the given period; returns the messages it shows.</summary>
+        static System.Collections.Generic.List<string> Build(FormItem win, int years, DialogResult answer)
+        {
+            BaseGrid grid = win.m_PrjModule.m_PrjMoneyYyear.TheGrid;
+            ((NumericUpDown)grid.UserData3).Value = years;
+            return TheProgram.Answer(answer, () => ((Button)grid.UserData).PerformClick());
+        }
+
+        static void Press(string button)
+        {
+            TheProgram.Press(FormMain.theMainForm.c1ToolBar, button);
+        }
+
+        [Fact]
+        public void TheAnnualPlanPutsTheWholeInvestmentInItsOnlyYear()
+        {
+            FormItem win = Open("分年度投资", 0);
+            try
+            {
+                Assert.Empty(Build(win, 1, DialogResult.OK));
+                BaseGrid grid = win.m_PrjModule.m_PrjMoneyYyear.TheGrid;
+                Assert.Equal(16, grid.Rows.Count - grid.Rows.Fixed);
+                Assert.Equal(1000m, Scalar(win, "SELECT Y1 FROM ProjTableYear WHERE TreeID = " + FirstItem));
+                Assert.Equal(100m, Scalar(win, "SELECT YP1 FROM ProjTableYear WHERE TreeID = " + FirstItem));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
+        public void ANewPeriodIsConfirmedFirstAndThenClearsThePercentages()
+        {
+            FormItem win = Open("建设工期", 0);
+            try
+            {
+                Build(win, 1, DialogResult.OK);
+                NumericUpDown years = (NumericUpDown)win.m_PrjModule.m_PrjMoneyYyear.TheGrid.UserData3;
+                Assert.Equal(new[] { "生成级别会导致以前输入无效，是否继续？" }, Build(win, 3, DialogResult.Cancel));
+                Assert.Equal(1m, years.Value);
+                Assert.Equal(100m, Scalar(win, "SELECT YP1 FROM ProjTableYear WHERE TreeID = " + FirstItem));
+                Build(win, 3, DialogResult.OK);
+                Assert.Equal(3m, Scalar(win, "SELECT YearSum FROM ProjTableYearSetup"));
+                Assert.Equal(0m, Scalar(win, "SELECT SUM(YP1) FROM ProjTableYear"));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
+        public void TheMoneyFlowTakesItsYearsFromTheAnnualPlan()
+        {
+            FormItem win = Open("资金流量", 0);
+            try
+            {
+                Build(win, 1, DialogResult.OK);
+                Tab(win, 1);
+                Press("刷新");
+                Press("计算当前(&C)");
+                BaseGrid tree = win.m_PrjModule.m_PrjmoneyFlow.TheGrid;
+                Assert.Equal(16, tree.Rows.Count - tree.Rows.Fixed);
+                Assert.Equal(1000m, Convert.ToDecimal(tree[tree.Rows.Fixed, tree.ColFixed + PrjMoneyFlowCols.coltotalMoney]));
+                Assert.Equal(1000m, Scalar(win, "SELECT YP1 FROM ProjMoneyFlowdetail WHERE MoneySort = 1 AND TreeID = " + FirstItem));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
+        public void AResettlementItemTotalsAmountTimesPriceUpToItsParent()
+        {
+            FormItem win = Open("移民环境", 2);
+            try
+            {
+                BaseGrid grid = win.m_PrjModule.m_prjMoneyPeopleMove.TheGrid;
+                grid.Row = grid.Rows.Fixed;
+                Application.RaiseIdle(EventArgs.Empty);
+                TheProgram.Answer(DialogResult.OK, () => TheProgram.Press(grid.UIElement.COMM_TREETOOLBAR, "下级插入"));
+                int row = grid.Row;
+                TheProgram.Type(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colname, "房屋补偿");
+                TheProgram.Type(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colamount, "3");
+                TheProgram.Type(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colprice, "12.5");
+                Assert.Equal(37.5m, Scalar(win, "SELECT Totol FROM ProjMoneyPeopleMove WHERE Name = '房屋补偿'"));
+                Assert.Equal(37.5m, Scalar(win, "SELECT Totol FROM ProjMoneyPeopleMove WHERE TreeCode = '0001'"));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
+        public void TheTotalEstimateAddsContingenciesAndInterestToTheInvestment()
+        {
+            FormItem win = Open("工程总概算", 0);
+            try
+            {
+                Build(win, 1, DialogResult.OK);
+                Tab(win, 1);
+                Press("刷新");
+                Press("计算当前(&C)");
+                Tab(win, 3);
+                Control[] boxes = (Control[])win.m_PrjModule.m_prjMoneyFinal.TheGrid.UserData4;
+                boxes[1].Text = "6";    // 建设期贷款利率
+                boxes[2].Text = "20";   // 资本金比例
+                boxes[3].Text = "10";   // 基本预备费率
+                boxes[4].Text = "5";    // 年物价指数
+                Press("计算当前(&C)");
+                BaseGrid grid = win.m_PrjModule.m_prjMoneyFinal.TheGrid;
+                decimal[] expected = { 1000m, 0m, 100m, 55m, 27.72m, 1182.72m };
+                for (int i = 0; i < 6; i++)
+                    Assert.Equal(expected[i], Convert.ToDecimal(grid[grid.Rows.Fixed + i, grid.ColFixed + PrjMoneyFinalCol.coltotalMoney]));
+            }
+            finally { win.Close(); }
+        }
+    }
+}
