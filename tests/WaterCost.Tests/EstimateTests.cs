@@ -202,5 +202,37 @@ namespace WaterCost.Tests
             }
             finally { win.Close(); }
         }
+
+        [Fact]
+        public void AListImportedFromExcelIsAddedUnderTheFirstItem()
+        {
+            FormItem win = TheProgram.OpenWindow("导入清单");
+            string xls = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.Guid.NewGuid().ToString("N") + ".xls");
+            try
+            {
+                BaseTree grid = Fundation(win);
+                AxCELL50Lib.AxCell book = new AxCELL50Lib.AxCell();
+                book.SetCellString(1, 1, 0, "1");
+                book.SetCellString(2, 1, 0, "基础开挖");
+                book.SetCellString(1, 2, 0, "2");
+                book.SetCellString(2, 2, 0, "基础回填");
+                Assert.Equal(1, book.ExportExcelFile(xls));
+                Business.Dialog.StepGys.ImportExcelDlg dlg = new Business.Dialog.StepGys.ImportExcelDlg();
+                dlg.ImportFile = xls;
+                dlg.TheStepGys = win.m_PrjModule.m_PrjStepFundation;
+                List<string> texts = TheProgram.Answer(delegate(Form form)
+                {
+                    string next = form is Business.Dialog.StepGys.ImportExcelDlg ? "下一步" : "确定";
+                    if (next == "下一步")
+                        TheProgram.Find<AxCELL50Lib.AxCell>(form, x => true).SetSelectRange(1, 1, 2, 2);
+                    form.BeginInvoke((MethodInvoker)TheProgram.Find<Button>(form, b => b.Text == next).PerformClick);
+                }, () => dlg.ShowDialog());
+                Assert.Empty(texts);
+                grid.UpdateData(true, null, null);
+                Assert.Equal("基础开挖,基础回填", Scalar(win, "SELECT GROUP_CONCAT(Name ORDER BY TreeCode) FROM ProjTable WHERE SortID = 1 AND TreeCode LIKE '0001____' AND Code IN ('1', '2')"));
+                Assert.Equal(7, grid.Rows.Count);
+            }
+            finally { win.Close(); System.IO.File.Delete(xls); }
+        }
     }
 }

@@ -92,17 +92,26 @@ namespace WaterCost.Tests
         /// <paramref name="answer"/>. Returns the texts of the message boxes.</summary>
         public static List<string> Answer(DialogResult answer, Action click)
         {
+            return Answer(delegate(Form form) { form.DialogResult = answer; }, click);
+        }
+
+        /// <summary>Runs what a click runs; each dialog or message box it opens is handed once to
+        /// <paramref name="user"/>, who works it as the user would. Returns the texts of the message boxes.</summary>
+        public static List<string> Answer(Action<Form> user, Action click)
+        {
             List<string> texts = new List<string>();
+            List<Form> seen = new List<Form>();
             Timer timer = new Timer();
             timer.Interval = 50;
             timer.Tick += delegate
             {
                 foreach (Form form in Application.OpenForms)
-                    if (form.Modal && form.Visible)
+                    if (form.Modal && form.Visible && !seen.Contains(form))
                     {
+                        seen.Add(form);
                         FieldInfo text = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
-                        texts.Add(text != null ? (string)text.GetValue(form) : form.Text);
-                        form.DialogResult = answer;
+                        if (text != null) texts.Add((string)text.GetValue(form));
+                        user(form);
                         break;
                     }
             };
@@ -110,6 +119,19 @@ namespace WaterCost.Tests
             try { click(); }
             finally { timer.Stop(); timer.Dispose(); }
             return texts;
+        }
+
+        /// <summary>The control of type T on a form, searched through its children.</summary>
+        public static T Find<T>(Control parent, Func<T, bool> match) where T : Control
+        {
+            foreach (Control c in parent.Controls)
+            {
+                T found = c as T;
+                if (found != null && match(found)) return found;
+                found = Find(c, match);
+                if (found != null) return found;
+            }
+            return null;
         }
 
         /// <summary>Clicks the tool bar button that shows <paramref name="text"/>.</summary>
