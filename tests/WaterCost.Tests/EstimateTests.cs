@@ -234,5 +234,35 @@ namespace WaterCost.Tests
             }
             finally { win.Close(); System.IO.File.Delete(xls); }
         }
+
+        [Fact]
+        public void ATransportFeeRowTakesItsClassRateOnTheEquipmentAboveIt()
+        {
+            FormItem win = TheProgram.OpenWindow("运杂费");
+            try
+            {
+                Sql(win, "INSERT INTO PriceFeeForSBDrive (SBUserCode, SBName, SBAllFee) VALUES ('1', '铁路运输', 5)");
+                Fundation(win);
+                TheProgram.Find<Crownwood.Magic.Controls.TabControl>(win.ctrlStepGYS, x => true).SelectedIndex = 1;
+                Application.DoEvents();
+                BaseTree grid = (BaseTree)win.m_PrjModule.m_PrjStepMachineFix.TheGrid;
+                ToolStrip bar = (ToolStrip)grid.UserData4;
+                win.ctrlStepGYS.checkBoxRealTime.Checked = true;   // 实时计算
+                int row = AddLeaf(win, grid, "水轮机", "台", "2");
+                TheProgram.Type(grid, row, grid.ColFixed + PrjStepGysCols.colFixturePrice, "1000");
+                TheProgram.Press(bar, "同级插入");
+                ToolStripDropDownItem fees = null;
+                foreach (ToolStripItem item in bar.Items)
+                    if (item.Text == "运杂费") fees = (ToolStripDropDownItem)item;
+                fees.DropDownItems[0].PerformClick();
+                Assert.Equal("铁路运输", fees.DropDownItems[0].Text);
+                Assert.Equal("%", Scalar(win, "SELECT Unit FROM ProjTable WHERE SortID = 2 AND Name = '运杂费'"));
+                Assert.Equal(2000m, Scalar(win, "SELECT Amount FROM ProjTable WHERE SortID = 2 AND Name = '运杂费'"));
+                Assert.Equal(5m, Scalar(win, "SELECT FixturePrice FROM ProjTable WHERE SortID = 2 AND Name = '运杂费'"));
+                Assert.Equal(2100m, Scalar(win, "SELECT FixtureTotal FROM ProjTable WHERE SortID = 2 AND TreeCode = '0001'"));
+                Assert.Equal(Scalar(win, "SELECT SBDriveID FROM PriceFeeForSBDrive"), Scalar(win, "SELECT SBdriveID FROM ProjTable WHERE Name = '运杂费'"));
+            }
+            finally { win.Close(); }
+        }
     }
 }
