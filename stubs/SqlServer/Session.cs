@@ -440,7 +440,7 @@ sealed partial class Session
         for (int j = 0; j < meta.Count; j++)
         {
             var m = meta[j];
-            var p = ps.FirstOrDefault(x => x.Name.TrimStart('@').Equals(m.Name, StringComparison.OrdinalIgnoreCase)) ?? (j < positional.Count ? positional[j] : null);
+            var p = ps.FirstOrDefault(x => x.Name.TrimStart('@').TrimEnd().Equals(m.Name, StringComparison.OrdinalIgnoreCase)) ?? (j < positional.Count ? positional[j] : null);
             mps.Add(P("@__p" + j, p?.Value));
             if (m.Mode == "IN") args.Add("@__p" + j);
             else
