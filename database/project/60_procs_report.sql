@@ -1,5 +1,5 @@
 CREATE PROCEDURE PR_Report_AssortSelectDistinctDetail()
-SELECT DISTINCT d.DetailCode AS code, g.Name AS name, g.Unit AS unit FROM PriceAssortDetail d LEFT JOIN GS_Glj g ON g.GljCode = d.DetailCode ORDER BY d.DetailCode
+SELECT DISTINCT d.DetailCode AS detailcode, IFNULL(g.Name, d.Name) AS name, d.Unit AS unit FROM PriceAssortDetail d LEFT JOIN GS_Glj g ON g.GljCode = d.DetailCode ORDER BY d.DetailCode
 GO
 CREATE PROCEDURE PR_Report_AssortDetail_SelectALL(p_AssortCode varchar(20))
 SELECT d.AssortCode, d.DetailCode, IFNULL(g.Name, d.Name) AS name, d.Unit, d.Price, d.NewAmount, ROUND(d.Price * d.NewAmount, 4) AS total
@@ -52,7 +52,24 @@ WHERE p_TreeID IS NULL OR t.TreeID = p_TreeID
 GROUP BY d.GljCode ORDER BY MAX(d.GljSort), d.GljCode
 GO
 CREATE PROCEDURE PR_Report_SumGlj()
-CALL GS_Report_GljAmount(NULL)
+BEGIN
+  -- One result set per sheet of 人材机汇总表: labour, main and other materials, machines, mixes, intermediate prices, the rest.
+  DROP TEMPORARY TABLE IF EXISTS tmp_SumGlj;
+  CREATE TEMPORARY TABLE tmp_SumGlj AS
+  SELECT d.GljCode AS gljcode, MAX(g.Name) AS name, MAX(d.Unit) AS unit, MAX(d.Price) AS price, MAX(d.GljSort) AS GljSort,
+    SUM(t.Amount / FUN_GetUnitPreNum(p.Unit) * pr.Amount * d.NewAmount) AS amount
+  FROM ProjTable t JOIN ProjPrice p ON p.PriceID = t.PriceID JOIN ProjPriceAndRation pr ON pr.PriceID = p.PriceID
+  JOIN ProjRationDetail d ON d.RationID = pr.RationID LEFT JOIN GS_Glj g ON g.GljCode = d.GljCode
+  GROUP BY d.GljCode;
+  SELECT * FROM tmp_SumGlj WHERE GljSort = 1 ORDER BY gljcode;
+  SELECT * FROM tmp_SumGlj WHERE GljSort = 2 AND gljcode IN (SELECT GljCode FROM PriceMaterial WHERE IsMainMaterial = 1) ORDER BY gljcode;
+  SELECT * FROM tmp_SumGlj WHERE GljSort = 2 AND gljcode NOT IN (SELECT GljCode FROM PriceMaterial WHERE IsMainMaterial = 1) ORDER BY gljcode;
+  SELECT * FROM tmp_SumGlj WHERE GljSort = 4 ORDER BY gljcode;
+  SELECT * FROM tmp_SumGlj WHERE GljSort = 256 ORDER BY gljcode;
+  SELECT * FROM tmp_SumGlj WHERE GljSort = 16 ORDER BY gljcode;
+  SELECT * FROM tmp_SumGlj WHERE GljSort NOT IN (1, 2, 4, 16, 256) ORDER BY gljcode;
+  DROP TEMPORARY TABLE tmp_SumGlj;
+END
 GO
 CREATE PROCEDURE PR_Report_TableSumGLj(p_TreeID int)
 CALL GS_Report_GljAmount(p_TreeID)
