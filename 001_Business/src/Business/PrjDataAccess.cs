@@ -401,19 +401,6 @@ namespace Business
 		{
 			return null;
 		}
-		/// <summary>
-		/// Decimal parameters are declared with precision 0, which .NET takes from the value; Mono's
-		/// SqlClient refuses such a value once the scale adds digits (and reports the value's own
-		/// precision for 0), so they get the columns' 18.
-		/// </summary>
-		static SqlCommand FitDecimals(SqlCommand command)
-		{
-			if (command != null)
-				foreach (SqlParameter param in command.Parameters)
-					if (param.SqlDbType == SqlDbType.Decimal && param.Precision < 18)
-						param.Precision = 18;
-			return command;
-		}
 		public virtual SqlCommand Get_InsertCommand(object row)
 		{
 			return null;
