@@ -119,7 +119,6 @@ namespace WaterCost.Tests
             Assert.Equal(new[] { Resource.Items["KEY_WAR_LOGINTEST"] }, Run(() => Click(dlg, "Button_ConfigOk_Click")));
             Click(dlg, "Button_SqlConfig_Click");
             Assert.Equal(cfg.MIN_HEIGHT, dlg.Height);
-            dlg.Dispose();
             TheProgram.SignIn();
             Assert.Equal(FoundationConnstr.DbConnetError.Success, FoundationConnstr.Initial(TheProgram.Server, TheProgram.SqlUser, TheProgram.SqlPassword, "GsFoundation"));
         }
