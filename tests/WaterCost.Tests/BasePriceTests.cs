@@ -1,0 +1,197 @@
+using System;
+using System.Data;
+using System.Reflection;
+using System.Windows.Forms;
+using Business;
+using Business.PrjManualCal;
+using C1.Win.C1Command;
+using WaterCost.Ixtator;
+using Xunit;
+
+namespace WaterCost.Tests
+{
+    /// <summary>The 基础价格 page's sub-tabs driven as the user clicks and edits them, and 计算全部.</summary>
+    public class BasePriceTests
+    {
+        /// <summary>A new project's window on 基础价格 with the sub-tab at index shown.</summary>
+        static FormItem Open(string name, int index)
+        {
+            FormItem item = TheProgram.OpenWindow(name);
+            item.tabControl.SelectedIndex = 1;
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = index;
+            return item;
+        }
+
+        /// <summary>Runs action; when it opens DlgInsertDetail, double-clicks the rows of the page's grid
+        /// (ctrl: manualCtrl/materialCtrl/machineCtrl, grid: its property) whose code is in codes, then 确定.</summary>
+        static void Pick(string ctrl, string grid, Action action, params string[] codes)
+        {
+            Timer timer = new Timer();
+            timer.Interval = 50;
+            timer.Tick += delegate
+            {
+                Form dlg = null;
+                                foreach (Form f in Application.OpenForms)
+                    if (f is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail && f.Visible) dlg = f;
+                if (dlg == null) return;
+                timer.Stop();
+                object page = TheProgram.Field<object>(dlg, ctrl);
+                BaseGrid source = (BaseGrid)page.GetType().GetProperty(grid).GetValue(page, null);
+                foreach (string code in codes)
+                {
+                    source.Row = FindRow(source, code);
+                    source.GetType().GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(source, new object[] { EventArgs.Empty });
+                }
+                dlg.GetType().GetMethod("ButtonOk_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(dlg, new object[] { null, EventArgs.Empty });
+            };
+            timer.Start();
+            try { action(); }
+            finally { timer.Stop(); timer.Dispose(); }
+        }
+
+        static int FindRow(BaseGrid grid, string text)
+        {
+            for (int r = grid.Rows.Fixed; r < grid.Rows.Count; r++)
+                for (int c = 0; c < grid.Cols.Count; c++)
+                    if (text.Equals(Convert.ToString(grid[r, c]))) return r;
+            throw new InvalidOperationException(text + " is not offered");
+        }
+
+        static string Query(FormItem item, string sql)
+        {
+            return GridPages.Column(item.m_PrjModule, sql);
+        }
+
+        [Fact]
+        public void ALabourRowGetsTheNextCodeAndLosesItsBreakdownWhenItsUnitIsPercent()
+        {
+            FormItem item = Open("人工单价", 0);
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PrjManCtl, "m_GridManual");
+            string last = Query(item, "SELECT MAX(GljCode) FROM PriceManual");
+            GridPages.Click(grid, grid.UIElement.COMM_ADD, grid.Rows.Count - 1);
+            string code = "A" + (int.Parse(last.Substring(1)) + 1).ToString("0000");
+            Assert.Equal("工时,6,1", Query(item, "SELECT CONCAT_WS(',', Unit, AreaKind, AllowDelete + 0) FROM PriceManual WHERE GljCode = '" + code + "'"));
+            Assert.Equal(code, grid[grid.Row, grid.ColFixed + PrjManualCols.GljCode]);
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "INSERT INTO PriceManualCAL (GljCode, TreeCode, Name) VALUES ('" + code + "', '0001', '基本工资')");
+            TheProgram.Edit(grid, grid.Row, grid.ColFixed + PrjManualCols.Unit, "%");
+            Assert.Equal("0", Query(item, "SELECT COUNT(*) FROM PriceManualCAL WHERE GljCode = '" + code + "'"));
+            Assert.Equal("%,1", Query(item, "SELECT CONCAT_WS(',', Unit, IsByHand + 0) FROM PriceManual WHERE GljCode = '" + code + "'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void ABreakdownFormulaPricesItsLabourRow()
+        {
+            FormItem item = Open("人工明细", 0);
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PrjManCtl, "m_GridManual");
+            BaseTree tree = TheProgram.Field<BaseTree>(item.ctrlBasePrice.PrjManCtl, "m_Tree");
+            GridPages.Click(grid, grid.UIElement.COMM_ADD, grid.Rows.Count - 1);
+            string code = Convert.ToString(grid[grid.Row, grid.ColFixed + PrjManualCols.GljCode]);
+            GridPages.Click(tree, tree.UIElement.COMM_ADD, tree.Rows.Fixed);
+            int row = tree.Rows.Count - 1;
+            tree[row, tree.ColFixed + PrjManualCalCols.ColIsPrice] = true;
+            GridPages.Edit(tree, row, tree.ColFixed + PrjManualCalCols.ColFormula, "8*1.5");
+            Assert.Equal("8*1.5,12.0000,1", Query(item, "SELECT CONCAT_WS(',', Formula, Price, IsPrice + 0) FROM PriceManualCAL WHERE GljCode = '" + code + "'"));
+            Assert.Equal("12.0000", Query(item, "SELECT Price FROM PriceManual WHERE GljCode = '" + code + "'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void ElectricityParametersGiveTheCombinedPrice()
+        {
+            FormItem item = Open("电价计算", 3);
+            var page = item.ctrlBasePrice.PDFSCalCtrl;
+            BaseGrid grid = TheProgram.Field<BaseGrid>(page, "m_DPar_grid");
+            int row = ((Business.PrjDfShui.PrjDParCal)grid.PrjDataAccess).getRow("_baseDFee", grid);
+            GridPages.Edit(grid, row, grid.Cols.Fixed + Business.PrjDfShui.PrjDParCalCols.ColFldEle_Num, "0.6");
+            Assert.Equal("0.6000,0.6879,0.6879", Query(item, "SELECT GROUP_CONCAT(FldEle_Num ORDER BY FldEle_ID) FROM PriceMaterialDFSParMain WHERE FldEle_SPell IN ('_baseDFee', '_DnetFee', '_DFeeAll')"));
+            Assert.Equal("0.688", TheProgram.Field<TextBox>(page, "txtEndDnum").Text);
+            Assert.Equal("0.6880,0.6880", Query(item, "SELECT CONCAT_WS(',', d.Price, m.Price) FROM PriceMaterialDFS d JOIN PriceMaterial m ON m.GljCode = d.GljCode WHERE d.Sort = 0"));
+            item.Close();
+        }
+
+        /// <summary>Types value into the parameter row named by spell on a DFS parameter grid.</summary>
+        static void SetParameter(BaseGrid grid, string spell, string value)
+        {
+            int col = grid.Cols.Fixed + Business.PrjDfShui.PrjDParCalCols.ColFldEle_Num;
+            for (int r = grid.Rows.Fixed; r < grid.Rows.Count; r++)
+                if (spell.Equals(Convert.ToString(grid[r, col + 2]).Trim())) { TheProgram.Edit(grid, r, col, value); return; }
+            throw new InvalidOperationException(spell);
+        }
+
+        [Fact]
+        public void WaterParametersPriceTheWaterRow()
+        {
+            FormItem item = Open("水价计算", 3);
+            var page = item.ctrlBasePrice.PDFSCalCtrl;
+            BaseGrid tree = TheProgram.Field<BaseGrid>(page, "m_SCal_tree");
+            tree.Row = tree.Rows.Fixed;
+            SetParameter(TheProgram.Field<BaseGrid>(page, "m_SPar_grid"), "_MachineRepareFee", "0.05");
+            BaseGrid pumps = TheProgram.Field<BaseGrid>(page, "m_SMachine_grid");
+            Pick("machineCtrl", "MachineGrid", () => TheProgram.Click(pumps.UIElement.COMM_ADD), "J4002");
+            TheProgram.Edit(pumps, pumps.Rows.Fixed, pumps.ColFixed + Business.PrjDfShui.PrjDMachineCalCols.ColNumberGG, "22");
+            Assert.Equal("18.7360,22.0000,1.2071", Query(item, "SELECT GROUP_CONCAT(FldEle_Num ORDER BY FldEle_ID) FROM PriceMaterialDFSParMain WHERE FldEle_SPell IN ('_BengMachineFee', '_BengNum', '_WaterFee')"));
+            Assert.Equal("1.2071", Query(item, "SELECT Price FROM PriceMaterialDFS WHERE GljCode = 'C110030'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void AirParametersPriceTheAirRow()
+        {
+            FormItem item = Open("风价计算", 3);
+            var page = item.ctrlBasePrice.PDFSCalCtrl;
+            BaseGrid tree = TheProgram.Field<BaseGrid>(page, "m_FCal_tree");
+            tree.Row = tree.Rows.Fixed;
+            SetParameter(TheProgram.Field<BaseGrid>(page, "m_FPar_grid"), "_WindForCoolfee", "0.01");
+            Assert.Equal("0.0130,0.0130", Query(item, "SELECT CONCAT_WS(',', p.FldEle_Num, d.Price) FROM PriceMaterialDFSParMain p JOIN PriceMaterialDFS d ON d.GljCode = p.GljCode WHERE p.FldEle_SPell = '_WindFee'"));
+            item.Close();
+        }
+
+
+        /// <summary>Clicks 添加 on the page's grid field; returns the code column of the row it selects.</summary>
+        static string Add(object page, string field, int codeCol)
+        {
+            BaseGrid grid = TheProgram.Field<BaseGrid>(page, field);
+            GridPages.Click(grid, grid.UIElement.COMM_ADD, Math.Max(grid.Rows.Fixed, grid.Rows.Count - 1));
+            return Convert.ToString(grid[grid.Row, grid.ColFixed + codeCol]);
+        }
+
+        [Fact]
+        public void EachListAddsARowUnderItsNextCode()
+        {
+            FormItem item = Open("添加", 1);
+            var b = item.ctrlBasePrice;
+            Add(b.PrjMaterialDrive, "m_Grid_DriveFee", 0);
+            Assert.Equal("1", Query(item, "SELECT COUNT(*) FROM priceMaterialDriveSort"));
+            b.CrownBasePrice.SelectedIndex = 2;
+            Assert.Equal("CV1004", Add(b.PMaterialCalControl, "m_Grid_Material", Business.PrjMaterialCal.PrjMaterialDetailCols.ColGLjCode));
+            b.CrownBasePrice.SelectedIndex = 4;
+            Assert.Equal("JV0001", Add(b.PMachineControl, "m_Machine_Main", Business.PrjMachine.PrjMachineMainCols.ColGLjCode));
+            b.CrownBasePrice.SelectedIndex = 6;
+            Assert.Equal("C06SSL001", Add(b.StoneCalControl, "m_Stone_maingrid", 0));
+            b.CrownBasePrice.SelectedIndex = 7;
+            Assert.Equal("CHNT0003", Add(b.PAssortCtrl, "m_GridMain", 0));
+            b.CrownBasePrice.SelectedIndex = 8;
+            Add(b.SBDriveFeeControl, "m_Grid_SBDriveFee", 0);
+            Assert.Equal("CV1004,JV0001,C06SSL001,CHNT0003,1", Query(item, "SELECT CONCAT_WS(',', (SELECT MAX(GljCode) FROM PriceMaterial WHERE GljCode LIKE 'CV%'), "
+                + "(SELECT MAX(GljCode) FROM PriceMachine), (SELECT MAX(GljCode) FROM PriceMaterial WHERE GljCode LIKE 'C06SSL%'), (SELECT MAX(AssortCode) FROM PriceAssort), (SELECT COUNT(*) FROM PriceFeeForSBDrive))"));
+            item.Close();
+        }
+
+        [Fact]
+        public void CalculateAllRepricesMachinesAndMixesAndReloadsThePage()
+        {
+            FormItem item = Open("计算全部", 4);
+            string mixes = Query(item, "SELECT SUM(Price) FROM PriceAssort");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE PriceManual SET Price = Price + 1 WHERE GljCode = 'A0003'");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE PriceMaterial SET Price = Price + 1 WHERE GljCode = 'C00006'");
+            TheProgram.Click(TheProgram.Field<C1Command>(item, "ITEM_Func_All"));
+            // J1001 takes 2.7 h of A0003 and 14.9 of C00006.
+            Assert.Equal("135.4240", Query(item, "SELECT Price FROM PriceMachine WHERE GljCode = 'J1001'"));
+            Assert.NotEqual(mixes, Query(item, "SELECT SUM(Price) FROM PriceAssort"));
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+            Assert.Equal(135.424m, Convert.ToDecimal(grid[grid.Rows.Fixed, grid.Cols.Fixed + Business.PrjMachine.PrjMachineMainCols.ColPrice]));
+            item.Close();
+        }
+    }
+}
