@@ -1,5 +1,14 @@
+using System;
 using System.Data;
+using System.Drawing;
+using System.IO;
+using System.Reflection;
+using System.Runtime.Serialization;
+using System.Runtime.Serialization.Formatters.Binary;
 using System.Windows.Forms;
+using Business.Dialog.Special;
+using UI.Setting;
+using VbLibrary;
 using Business;
 using Business.FetchFee;
 using Business.Function;
@@ -64,6 +73,189 @@ namespace WaterCost.Tests
             GridPages.Click(grid, grid.UIElement.COMM_ADD, grid.Rows.Fixed);
             Assert.Equal(3, GridPages.Column(module, Classes).Split(',').Length);
             Assert.Equal(grid.Rows.Count - 1, grid.Row);
+        }
+
+        [Fact]
+        public void ADraggedColumnWidthIsSavedAndTheGridOpensWithItNextTime()
+        {
+            string config = Application.StartupPath + "\\ApplicationConfig.xml";
+            byte[] saved = File.ReadAllBytes(config);
+            try
+            {
+                PrjModule module = GridPages.Open("列宽测试");
+                BaseTree tree;
+                BaseGrid grid = GridPages.FetchFee(module, out tree);
+                int c = grid.ColFixed + PrjFetchFeeCols.ColFeeSort;
+                Rectangle rc = grid.GetCellRect(0, c);
+                Mouse(grid, "OnMouseDown", rc.Right, rc.Top + 3);
+                Mouse(grid, "OnMouseMove", rc.Right + 40, rc.Top + 3);
+                Mouse(grid, "OnMouseUp", rc.Right + 40, rc.Top + 3);
+                Assert.Equal(rc.Width + 40, ((GridStatus)ConfigManager.Read(grid.GridName)).colWidths[c]);
+
+                BaseGrid again = GridPages.FetchFee(module, out tree);
+                Assert.Equal(rc.Width + 40, again.Cols[c].Width);
+            }
+            finally { File.WriteAllBytes(config, saved); }
+        }
+
+        [Fact]
+        public void FeeClassesAreExportedWithTheProjectsNormLibraryAndVersion()
+        {
+            PrjModule module = GridPages.Open("导出测试");
+            BaseTree tree;
+            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".FetchFee");
+            Answering(() => TheProgram.Click(grid.UIElement.COMM_EXPORT), FileName(file));
+            using (FileStream s = File.OpenRead(file))
+            {
+                BinaryReader r = new BinaryReader(s);
+                Assert.Equal(module.m_PrjProperty.RationSortID, r.ReadInt32());
+                Assert.Equal(module.m_PrjProperty.VerInfo, r.ReadInt32());
+                DataSet ds = (DataSet)new BinaryFormatter().Deserialize(s);
+                Assert.Equal(2, ds.Tables[0].Rows.Count);
+                Assert.Equal(Convert.ToInt32(GridPages.Column(module, "SELECT COUNT(*) FROM ItemFetchFee")), ds.Tables[1].Rows.Count);
+            }
+            File.Delete(file);
+        }
+
+        [Fact]
+        public void LabourPricesImportedFromAFileReplaceTheClashingOnesAfterOneQuestion()
+        {
+            PrjModule from = GridPages.Open("导入来源");
+            BaseGrid source = GridPages.Manual(from);
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".Manual");
+            Answering(() => TheProgram.Click(source.UIElement.COMM_EXPORT), FileName(file));
+
+            PrjModule module = GridPages.Open("导入测试");
+            BaseGrid grid = GridPages.Manual(module);
+            module.ExecuteNonQuery(CommandType.Text, "UPDATE PriceManual SET Name = CONCAT(Name, '改')");
+            int asked = 0;
+            Answering(() => TheProgram.Click(grid.UIElement.COMM_IMPORT), FileName(file), Press("ImportPre", "确 定"),
+                Press("ImportActionOption", "确定"), f => f is ImportErrorAction && ++asked > 0 && Press("ImportErrorAction", "以后都这样处理", "覆盖")(f));
+            File.Delete(file);
+            Assert.Equal(1, asked);
+            Assert.Equal(GridPages.Column(from, "SELECT Name FROM PriceManual ORDER BY GljCode"), GridPages.Column(module, "SELECT Name FROM PriceManual ORDER BY GljCode"));
+        }
+
+        [Fact]
+        public void FeeClassesImportedFromAnotherProjectComeWithTheirItems()
+        {
+            PrjModule from = GridPages.Open("项目来源");
+            PrjModule module = GridPages.Open("项目导入");
+            BaseTree tree;
+            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            Answering(() => TheProgram.Click(grid.UIElement.COMM_IMPORTOTHER), f =>
+            {
+                if (!(f is OtemItemDlg)) return false;
+                C1.Win.C1FlexGrid.C1FlexGrid items = TheProgram.Field<C1.Win.C1FlexGrid.C1FlexGrid>(f, "gridItems");
+                items.Row = items.FindRow(from.Connection.Database, items.Rows.Fixed, items.Cols["DbName"].Index, false, true, false);
+                return Press("OtemItemDlg", "确定")(f);
+            }, Press("ImportActionOption", "确定"));
+            Assert.Equal("建筑工程,安装工程,建筑工程,安装工程", GridPages.Column(module, Classes));
+            Assert.Equal(GridPages.Column(module, "SELECT CONCAT(TreeCode, Name) FROM ItemFetchFee WHERE FeeSortID = 1 ORDER BY TreeCode"),
+                GridPages.Column(module, "SELECT CONCAT(TreeCode, Name) FROM ItemFetchFee WHERE FeeSortID = 3 ORDER BY TreeCode"));
+            Assert.Equal(grid.Rows.Fixed + 4, grid.Rows.Count);
+        }
+
+        [Fact]
+        public void AClashIsSkippedReplacedOrGivenANewCodeAsTheImportOptionSays()
+        {
+            PrjModule module = GridPages.Open("导入选项测试");
+            Func<string, System.Data.SqlClient.SqlCommand> cmd = sql => new System.Data.SqlClient.SqlCommand(sql, module.Connection);
+            var insert = cmd("INSERT INTO ItemFetchFeeSort (FeeSortID, FeeSort) VALUES (1, '重复')");
+            var replace = cmd("UPDATE ItemFetchFeeSort SET FeeSort = CONCAT(FeeSort, '+') WHERE FeeSortID = 1");
+            var newCode = cmd("INSERT INTO ItemFetchFeeSort (FeeSort) VALUES ('新编号')");
+            int option = 0;
+            Assert.Equal(ImportAction.Skip, ImportExportFunction.ImportRecord(insert, replace, newCode, ref option));
+            option = 3;
+            Assert.Equal(ImportAction.Replace, ImportExportFunction.ImportRecord(insert, replace, newCode, ref option));
+            option = 1;
+            int result = 0;
+            Answering(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), Press("ImportErrorAction", "以后都这样处理", "跳过"));
+            Assert.Equal(ImportAction.Skip, result);
+            Assert.Equal(1, option);
+            Answering(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), Press("ImportErrorAction", "以后都这样处理", "取新编号"));
+            Assert.Equal(ImportAction.New, result);
+            Assert.Equal(2, option);
+            Answering(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option));
+            Assert.Equal(ImportAction.New, result);
+            Assert.Equal("建筑工程+,安装工程,新编号,新编号", GridPages.Column(module, Classes));
+        }
+
+        [Fact]
+        public void AFileHoldingOtherTypesThanDataIsRefusedBeforeAnythingIsImported()
+        {
+            PrjModule module = GridPages.Open("导入拒绝测试");
+            BaseTree tree;
+            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".FetchFee");
+            using (FileStream s = File.Create(file))
+            {
+                BinaryWriter w = new BinaryWriter(s);
+                w.Write(1); w.Write(module.m_PrjProperty.VerInfo);
+                new BinaryFormatter().Serialize(s, new Uri("http://127.0.0.1/"));
+            }
+            TargetInvocationException e = Assert.Throws<TargetInvocationException>(() =>
+                Answering(() => TheProgram.Click(grid.UIElement.COMM_IMPORT), FileName(file), Press("ImportActionOption", "确定")));
+            File.Delete(file);
+            Assert.IsType<SerializationException>(e.InnerException);
+            Assert.Equal("建筑工程,安装工程", GridPages.Column(module, Classes));
+        }
+
+        static void Mouse(Control control, string what, int x, int y)
+        {
+            typeof(Control).GetMethod(what, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control,
+                new object[] { new MouseEventArgs(what == "OnMouseMove" ? MouseButtons.Left : MouseButtons.Left, 1, x, y, 0) });
+        }
+
+        /// <summary>Runs action; each dialog it opens is answered by the first answer that takes it, or cancelled.</summary>
+        static void Answering(Action action, params Func<Form, bool>[] answers)
+        {
+            Timer timer = new Timer();
+            timer.Interval = 50;
+            timer.Tick += delegate
+            {
+                foreach (Form f in new System.Collections.ArrayList(Application.OpenForms))
+                    if (f.Visible && f.Modal)
+                    {
+                        foreach (Func<Form, bool> answer in answers)
+                            if (answer(f)) return;
+                        f.DialogResult = DialogResult.Cancel;
+                    }
+            };
+            timer.Start();
+            try { action(); }
+            finally { timer.Stop(); timer.Dispose(); }
+        }
+
+        /// <summary>Types a file name into the open or save dialog and presses its button.</summary>
+        static Func<Form, bool> FileName(string file)
+        {
+            return f =>
+            {
+                FieldInfo owner = f.GetType().GetField("owner", BindingFlags.NonPublic | BindingFlags.Instance);
+                if (!(owner != null && owner.GetValue(f) is FileDialog)) return false;
+                FileDialog dialog = (FileDialog)owner.GetValue(f);
+                TheProgram.Field<ComboBox>(dialog, "fileNameComboBox").Text = file;
+                TheProgram.Field<Button>(dialog, "openSaveButton").PerformClick();
+                return true;
+            };
+        }
+
+        /// <summary>Ticks or clicks the controls with these texts on a dialog of this type.</summary>
+        static Func<Form, bool> Press(string type, params string[] texts)
+        {
+            return f =>
+            {
+                if (f.GetType().Name != type) return false;
+                foreach (string text in texts)
+                    foreach (Control c in f.Controls)
+                        if (c.Text == text)
+                        {
+                            if (c is CheckBox) ((CheckBox)c).Checked = true; else ((Button)c).PerformClick();
+                        }
+                return true;
+            };
         }
     }
 }

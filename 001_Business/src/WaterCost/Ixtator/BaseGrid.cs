@@ -1912,7 +1912,7 @@ namespace WaterCost.Ixtator
                     if (checkType.Assembly == typeof(object).Assembly
                         && (checkType.IsPrimitive || checkType.IsEnum
                             || checkType == typeof(string) || checkType == typeof(decimal)
-                            || checkType == typeof(DateTime) || checkType == typeof(TimeSpan) || checkType == typeof(Guid)
+                            || checkType == typeof(DateTime) || checkType == typeof(TimeSpan) || checkType == typeof(Guid) || checkType == typeof(Version)
                             || checkType == typeof(System.Collections.ArrayList)
                             || checkType == typeof(System.Collections.Hashtable)
                             || checkType == typeof(System.Collections.BitArray)))
