@@ -150,7 +150,7 @@ sealed partial class Session
         }
     }
 
-    /// <summary>Writes the database as a MariaDB script: tables, data, views, functions, procedures, triggers, GO-separated.</summary>
+    /// <summary>Writes the database as a MariaDB script: tables, data, functions, procedures, views (which may call the functions), triggers, GO-separated.</summary>
     void Dump(string db, string file)
     {
         db = db.ToLowerInvariant();
@@ -175,9 +175,9 @@ sealed partial class Session
             }
             if (vals.Count > 0) Add($"INSERT INTO {n} ({cols}) VALUES\n" + string.Join(",\n", vals));
         }
-        foreach (var v in tables.Where(x => x[1].ToString() == "VIEW")) Add(Strip(Q2($"SHOW CREATE VIEW `{v[0]}`")[0][1].ToString()));
         foreach (var r in Q2($"SELECT ROUTINE_NAME, ROUTINE_TYPE FROM information_schema.ROUTINES WHERE ROUTINE_SCHEMA = {Lit(db)} ORDER BY ROUTINE_TYPE DESC, ROUTINE_NAME"))
             Add(Strip(Q2($"SHOW CREATE {r[1]} `{r[0]}`")[0][2].ToString()));
+        foreach (var v in tables.Where(x => x[1].ToString() == "VIEW")) Add(Strip(Q2($"SHOW CREATE VIEW `{v[0]}`")[0][1].ToString()));
         foreach (var r in Q2($"SELECT TRIGGER_NAME FROM information_schema.TRIGGERS WHERE TRIGGER_SCHEMA = {Lit(db)} ORDER BY TRIGGER_NAME"))
             Add(Strip(Q2($"SHOW CREATE TRIGGER `{r[0]}`")[0][2].ToString()));
         var path = ToLocal(file);
