@@ -1,5 +1,6 @@
 using System;
 using System.Diagnostics;
+using System.Collections.Generic;
 using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
@@ -7,6 +8,7 @@ using WaterCost.Ixtator;
 using Business;
 using VbLibrary;
 using VbLibrary.DataLayer;
+using WaterCost.Ixtator;
 using WaterCost.Ixtator.Dialog;
 using WaterCost.Ixtator.Struct;
 
@@ -49,11 +51,11 @@ namespace WaterCost.Tests
         }
 
         /// <summary>Makes a project database as the licence library's AAA would; returns its name.</summary>
-        public static string CreateProject(string name)
+        public static string CreateProject(string name, string user = "admin")
         {
             SignIn();
             string script = Path.Combine(RepoRoot(), "tests", "scripts", "create-project.sh");
-            ProcessStartInfo start = new ProcessStartInfo("bash", "\"" + script + "\" \"" + name + "\"");
+            ProcessStartInfo start = new ProcessStartInfo("bash", "\"" + script + "\" \"" + name + "\" \"" + user + "\"");
             start.UseShellExecute = false;
             start.RedirectStandardOutput = true;
             using (Process p = Process.Start(start))
@@ -113,6 +115,72 @@ namespace WaterCost.Tests
             Control editor = (Control)t.GetField("editor", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(grid);
             if (editor != null) editor.Text = text;
             grid.FinishEditing();
+        }
+
+        /// <summary>Runs what a click runs; each dialog or message box it opens is answered with
+        /// <paramref name="answer"/>. Returns the texts of the message boxes.</summary>
+        public static List<string> Answer(DialogResult answer, Action click)
+        {
+            return Answer(delegate(Form form) { form.DialogResult = answer; }, click);
+        }
+
+        /// <summary>Runs what a click runs; each dialog or message box it opens is handed once to
+        /// <paramref name="user"/>, who works it as the user would. Returns the texts of the message boxes.</summary>
+        public static List<string> Answer(Action<Form> user, Action click)
+        {
+            List<string> texts = new List<string>();
+            List<Form> seen = new List<Form>();
+            Timer timer = new Timer();
+            timer.Interval = 50;
+            timer.Tick += delegate
+            {
+                foreach (Form form in Application.OpenForms)
+                    if (form.Modal && form.Visible && !seen.Contains(form))
+                    {
+                        seen.Add(form);
+                        FieldInfo text = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
+                        if (text != null) texts.Add((string)text.GetValue(form));
+                        user(form);
+                        break;
+                    }
+            };
+            timer.Start();
+            try { click(); }
+            finally { timer.Stop(); timer.Dispose(); }
+            return texts;
+        }
+
+        /// <summary>The control of type T on a form, searched through its children.</summary>
+        public static T Find<T>(Control parent, Func<T, bool> match) where T : Control
+        {
+            foreach (Control c in parent.Controls)
+            {
+                T found = c as T;
+                if (found != null && match(found)) return found;
+                found = Find(c, match);
+                if (found != null) return found;
+            }
+            return null;
+        }
+
+        /// <summary>Clicks the tool bar button that shows <paramref name="text"/>.</summary>
+        public static void Press(ToolStrip bar, string text)
+        {
+            foreach (ToolStripItem item in bar.Items)
+                if (item.Text == text) { item.PerformClick(); Application.DoEvents(); return; }
+            throw new ArgumentException("no button " + text);
+        }
+
+        /// <summary>Types <paramref name="text"/> into a grid cell and presses Enter, as the user edits.</summary>
+        public static void Type(C1.Win.C1FlexGrid.C1FlexGrid grid, int row, int col, string text)
+        {
+            grid.Row = row; grid.Col = col;
+            MethodInfo start = typeof(C1.Win.C1FlexGrid.C1FlexGridBase).GetMethod("StartEditing", BindingFlags.NonPublic | BindingFlags.Instance);
+            if (!(bool)start.Invoke(grid, new object[] { row, col, null, false })) throw new InvalidOperationException("cell " + row + "," + col + " is not editable");
+            foreach (Control c in grid.Controls)
+                if (c.Visible && (c is TextBox || c is ComboBox)) c.Text = text;
+            grid.FinishEditing();
+            Application.DoEvents();
         }
 
         static string RepoRoot()
