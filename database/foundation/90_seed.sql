@@ -95,7 +95,7 @@ INSERT INTO RationChangeRange (MainID, RationSort, RationCode1, RationCode2) VAL
 GO
 INSERT INTO RationChangeWay (ChangeWayID, MainID, RationSort, WayName, Number, IsSelect) VALUES (1, 1, 1, 'Ⅲ类土', 1, 0)
 GO
-INSERT INTO RationChangeDetail (ChangeWayID, RationSort, GljCode, ChangeCode, Number) VALUES (1, 1, 'A0004', '*1.3', 1.3)
+INSERT INTO RationChangeDetail (ChangeWayID, RationSort, GljCode, ChangeCode, Number) VALUES (1, 1, 'A0004', '*', 1.3)
 GO
 INSERT INTO PriceMaterialDFSparaDetail (FldEle_ID, FldEle_Para, FldEle_Unit, FldEle_Num, FldEle_Memo, FldEle_SPell, sort) VALUES
   (1, '基本电价', '元/kW·h', 0.55, '', 'JBDJ', 0), (2, '高压输电线路损耗率', '%', 5, '', 'SHL', 0), (3, '供电设施维修摊销费', '元/kW·h', 0.03, '', 'TXF', 0),

@@ -146,7 +146,7 @@ CREATE PROCEDURE GS_InsertRationDetail_Base(p_RationId int, p_RationSort int, p_
 BEGIN
   UPDATE ProjRation SET RationSort = p_RationSort, GljType = 128 WHERE RationID = p_RationId;
   INSERT INTO ProjRationDetail (RationID, SmallOrder, GljCode, Unit, Price, LimitPrice, OldAmount, ChangeFormula, NewAmount, GljSort)
-  SELECT p_RationId, 0, f.DetailCode, IFNULL(g.Unit, f.Unit), IFNULL(g.Price, 0), IFNULL(g.LimitPrice, 0), f.Amount, '', f.Amount, IFNULL(g.GljSort, f.GljType)
+  SELECT p_RationId, 0, f.DetailCode, IFNULL(g.Unit, f.Unit), IFNULL(g.Price, 0), IFNULL(g.LimitPrice, 0), f.Amount, '*1', f.Amount, IFNULL(g.GljSort, f.GljType)
   FROM gsfoundation.FoundationRationDetail f LEFT JOIN GS_Glj g ON g.GljCode = f.DetailCode
   WHERE f.RationSort = p_RationSort AND f.RationCode = p_RationCode
   ORDER BY f.GljType, f.DetailCode;
@@ -156,7 +156,7 @@ CREATE PROCEDURE GS_InsertRationDetail_Append(p_RationId int, p_RationCode varch
 BEGIN
   UPDATE ProjRation SET GljType = 512 WHERE RationID = p_RationId;
   INSERT INTO ProjRationDetail (RationID, SmallOrder, GljCode, Unit, Price, LimitPrice, OldAmount, ChangeFormula, NewAmount, GljSort)
-  SELECT p_RationId, 0, a.DetailCode, IFNULL(g.Unit, a.Unit), IFNULL(g.Price, 0), IFNULL(g.LimitPrice, 0), a.Amount, '', a.Amount, IFNULL(g.GljSort, a.GljType)
+  SELECT p_RationId, 0, a.DetailCode, IFNULL(g.Unit, a.Unit), IFNULL(g.Price, 0), IFNULL(g.LimitPrice, 0), a.Amount, '*1', a.Amount, IFNULL(g.GljSort, a.GljType)
   FROM AppendRationDetail a LEFT JOIN GS_Glj g ON g.GljCode = a.DetailCode
   WHERE a.AppendRationCode = p_RationCode ORDER BY a.GljID;
 END
@@ -171,7 +171,7 @@ END
 GO
 CREATE PROCEDURE GS_InsertRationDetail_Replaced()
 INSERT INTO ProjRationDetail (RationID, SmallOrder, GljCode, Unit, Price, LimitPrice, OldAmount, ChangeFormula, NewAmount, GljSort)
-SELECT t.RationID, 0, t.DetailCode, IFNULL(g.Unit, t.Unit), IFNULL(g.Price, 0), IFNULL(g.LimitPrice, 0), t.Amount, '', t.Amount, IFNULL(g.GljSort, t.GljType)
+SELECT t.RationID, 0, t.DetailCode, IFNULL(g.Unit, t.Unit), IFNULL(g.Price, 0), IFNULL(g.LimitPrice, 0), t.Amount, '*1', t.Amount, IFNULL(g.GljSort, t.GljType)
 FROM `#T` t LEFT JOIN GS_Glj g ON g.GljCode = t.DetailCode
 GO
 CREATE PROCEDURE GS_Replace_GetNeedReplace(p_RationSortNew int)

@@ -634,11 +634,10 @@ namespace Business.Static
         /// </summary>
         public static SqlParameter[] get_SELECT_RationSort_Chapter(object row)
         {
-            // Builds the single @RationSort parameter. The cast to int throws InvalidCastException
-            // when row is null or any type other than a boxed int, so callers must pass exactly an
-            // int.
+            // Builds the single @RationSort parameter. A null row (the empty first load of 选择组成)
+            // sends int.MinValue, so no chapter is read; otherwise row must be a boxed int.
             SqlParameter[] param = new SqlParameter[] { 
-                new SqlParameter("@RationSort", SqlDbType.Int, 10, ParameterDirection.Input, true, 0, 0, string.Empty, DataRowVersion.Proposed, (int)row)
+                new SqlParameter("@RationSort", SqlDbType.Int, 10, ParameterDirection.Input, true, 0, 0, string.Empty, DataRowVersion.Proposed, row == null ? int.MinValue : (int)row)
                                                 };
             return param;
         }

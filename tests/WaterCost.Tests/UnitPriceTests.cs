@@ -1,0 +1,167 @@
+using System;
+using System.Collections.Generic;
+using System.Reflection;
+using System.Windows.Forms;
+using Business;
+using Business.EngineePrice;
+using WaterCost.Ixtator;
+using BaseGrid = WaterCost.Ixtator.BaseGrid;
+using Xunit;
+
+namespace WaterCost.Tests
+{
+    public class UnitPriceTests
+    {
+        /// <summary>Opens a new project into a FormItem as FormMain.OpenProject does and shows the 工程单价 page.</summary>
+        static FormItem OpenPricePage(string name)
+        {
+            PrjModule module = TheProgram.OpenProject(name);
+            FormItem win = new FormItem(module);
+            win.DbName = module.Connection.Database;
+            module.TheItemForm = win;
+            win.Show();
+            win.tabControl.SelectedIndex = 2;
+            Application.DoEvents();
+            return win;
+        }
+
+        /// <summary>Clicks a command as its tool bar button would.</summary>
+        static void Click(C1.Win.C1Command.C1Command cmd)
+        {
+            typeof(C1.Win.C1Command.C1Command).GetMethod("Invoke", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(cmd, null);
+        }
+
+        /// <summary>Answers every modal window that opens while action runs: handler gets it; returns the message boxes' texts.</summary>
+        static List<string> Answering(Action action, Func<Form, bool> handler = null)
+        {
+            List<string> said = new List<string>();
+            FieldInfo text = typeof(MessageBox).GetNestedType("MessageBoxForm", BindingFlags.NonPublic).GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
+            HashSet<Form> seen = new HashSet<Form>();
+            Timer t = new Timer { Interval = 50 };
+            t.Tick += delegate
+            {
+                foreach (Form f in new List<Form>(System.Linq.Enumerable.Cast<Form>(Application.OpenForms)))
+                {
+                    if (!f.Modal || !f.Visible || !seen.Add(f)) continue;
+                    if (text.DeclaringType.IsInstanceOfType(f)) { said.Add((string)text.GetValue(f)); f.DialogResult = DialogResult.Yes; }
+                    // Answered after the tick returns, so that a dialog the answer opens gets its own tick.
+                    else f.BeginInvoke((Action)delegate { if (handler == null || !handler(f)) f.Close(); });
+                }
+            };
+            t.Start();
+            try { action(); } finally { t.Stop(); t.Dispose(); }
+            return said;
+        }
+
+        /// <summary>Picks the norm code in 选择组成's 基础定额 tab (chapter, then a double-click on the norm) and presses 确定.</summary>
+        static bool PickNorm(Form f, string chapter, string code)
+        {
+            if (!(f is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)) return false;
+            var select = (WaterCost.Ixtator.Dialog.DlgInsertDetail.FoundationRationSelect)typeof(WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)
+                .GetField("rationSelect", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
+            BaseGrid tree = select.m_TreeChapter, norms = select.m_GridDetail;
+            tree.Row = tree.FindRow(chapter, tree.Rows.Fixed, tree.ColFixed + Business.Dialog.DlgInsertDetail.PrjRationChapterCols.TreeCode, false);
+            norms.Row = norms.FindRow(code, norms.Rows.Fixed, norms.ColFixed + (int)Business.Dialog.DlgInsertDetail.PrjRationCols.RationCode, false);
+            select.funcGridDetail_DoubleClick(norms, EventArgs.Empty);
+            ((Button)f.Controls.Find("ButtonOk", true)[0]).PerformClick();
+            return true;
+        }
+
+        static void Edit(BaseGrid grid, int row, int col, object value)
+        {
+            grid.Row = row;
+            grid[row, col] = value;
+            grid.BaseGrid_AfterEdit(grid, new C1.Win.C1FlexGrid.RowColEventArgs(row, col));
+        }
+
+        static object Cell(BaseGrid grid, int row, int col) { return grid[row, grid.ColFixed + col]; }
+
+        static int RowOf(BaseGrid grid, int col, string value)
+        {
+            for (int r = grid.Rows.Fixed; r < grid.Rows.Count; r++)
+                if (Convert.ToString(Cell(grid, r, col)) == value) return r;
+            return -1;
+        }
+
+        /// <summary>新建单价 then 选择定额 with the given norm; the change dialog is answered by change.</summary>
+        static FormItem PriceWithNorm(string project, string chapter, string code, Func<Form, bool> change = null)
+        {
+            FormItem win = OpenPricePage(project);
+            Click(win.m_PrjModule.m_prjPriceFoundation.TheGrid.UIElement.COMM_ADD);
+            Answering(() => Click(win.m_PrjModule.m_prjPriceRationFoundation.TheGrid.UIElement.COMM_ADD),
+                f => PickNorm(f, chapter, code) || (change != null && change(f)));
+            return win;
+        }
+
+        [Fact]
+        public void NewUnitPricesTakeTheNextCodeOfTheirKind()
+        {
+            FormItem win = OpenPricePage("新建单价");
+            BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid;
+            Click(prices.UIElement.COMM_ADD);
+            Click(prices.UIElement.COMM_ADD);
+            Assert.Equal(new object[] { "C0001", "C0002" }, new[] { Cell(prices, 1, PrjPriceCols.PriceCode), Cell(prices, 2, PrjPriceCols.PriceCode) });
+            Assert.Equal(2L, Convert.ToInt64(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, "SELECT COUNT(*) FROM ProjPrice WHERE PriceSort=1")));
+        }
+
+        [Fact]
+        public void TheTrialRefusesUnitPricesBeyondItsCap()
+        {
+            FormItem win = OpenPricePage("单价上限");
+            BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid;
+            List<string> said = new List<string>();
+            for (int i = 0; i < 11; i++) said.AddRange(Answering(() => Click(prices.UIElement.COMM_ADD)));
+            Assert.Equal("试用版单价条数限制,请购买正版!", Assert.Single(new HashSet<string>(said)));
+            long stored = Convert.ToInt64(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, "SELECT COUNT(*) FROM ProjPrice WHERE PriceSort=1"));
+            Assert.Equal(prices.Rows.Count - prices.Rows.Fixed, (int)stored);
+            Assert.True(stored <= 10);
+        }
+
+        [Fact]
+        public void ANormFromTheLibraryBringsItsResourcesAndChapter()
+        {
+            FormItem win = PriceWithNorm("插入定额", "00040001", "40001");
+            BaseGrid rations = win.m_PrjModule.m_prjPriceRationFoundation.TheGrid, details = win.m_PrjModule.m_prjRationDetailFoundation.TheGrid;
+            Assert.Equal("40001", Cell(rations, rations.Rows.Count - 1, PrjPriceRationCols.RationCode));
+            Assert.Equal(8, details.Rows.Count - details.Rows.Fixed);
+            Assert.Equal(259.3m, Convert.ToDecimal(Cell(details, RowOf(details, PrjRationFetailCols.GljCode, "A0003"), PrjRationFetailCols.NewAmount)));
+            Assert.Equal("混凝土浇筑;", Cell(win.m_PrjModule.m_prjPriceFoundation.TheGrid, 1, PrjPriceCols.ConstructPlan));
+        }
+
+        [Fact]
+        public void AChosenNormChangeScalesItsResources()
+        {
+            List<string> asked = new List<string>();
+            FormItem win = PriceWithNorm("定额调整", "00010001", "10001", f =>
+            {
+                asked.Add(f.Text);
+                if (f is Business.Dialog.DlgInsertDetail.DlgRationChangeAction)
+                {
+                    BaseGrid ways = ((Business.Dialog.DlgInsertDetail.DlgRationChangeAction)f).m_GridWay;
+                    Edit(ways, ways.Rows.Fixed, ways.ColFixed + WaterCost.Ixtator.Dialog.PrjRationChangeWayCol.calISselect, true);
+                    ((Button)f.Controls.Find("btnOK", true)[0]).PerformClick();
+                    return true;
+                }
+                if (f is Business.Dialog.DlgInsertDetail.DlgRationChangeModel) { ((Button)f.Controls.Find("btnOK", true)[0]).PerformClick(); return true; }
+                return false;
+            });
+            Assert.Equal(new[] { "定额调整 - 10001", "输入数量" }, asked);
+            BaseGrid details = win.m_PrjModule.m_prjRationDetailFoundation.TheGrid;
+            int labour = RowOf(details, PrjRationFetailCols.GljCode, "A0004");
+            Assert.Equal(101.66, Convert.ToDouble(Cell(details, labour, PrjRationFetailCols.NewAmount)), 4);
+        }
+
+        [Fact]
+        public void AFeeClassPricesTheUnitAndAmountsRescaleIt()
+        {
+            FormItem win = PriceWithNorm("取费计算", "00010001", "10001");
+            BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid, rations = win.m_PrjModule.m_prjPriceRationFoundation.TheGrid;
+            Edit(prices, 1, prices.ColFixed + PrjPriceCols.FeeSortID, 1);
+            Assert.Equal(306.15, Convert.ToDouble(Cell(prices, 1, PrjPriceCols.Price)), 2);
+            Edit(rations, rations.Rows.Count - 1, rations.ColFixed + PrjPriceRationCols.ChangeFormula, "1+1");
+            Assert.Equal(2m, Convert.ToDecimal(Cell(rations, rations.Rows.Count - 1, PrjPriceRationCols.Amount)));
+            Assert.Equal(612.30, Convert.ToDouble(Cell(prices, 1, PrjPriceCols.Price)), 2);
+            Assert.Equal(612.30, Convert.ToDouble(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, "SELECT Price FROM ProjPrice")), 2);
+        }
+    }
+}
