@@ -12,45 +12,26 @@ namespace WaterCost.Tests
 {
     public class UnitPriceTests
     {
-        /// <summary>Opens a new project into a FormItem as FormMain.OpenProject does and shows the 工程单价 page.</summary>
+        /// <summary>A new project's window on its 工程单价 page, 建筑工程单价 tab.</summary>
         static FormItem OpenPricePage(string name)
         {
-            PrjModule module = TheProgram.OpenProject(name);
-            FormItem win = new FormItem(module);
-            win.DbName = module.Connection.Database;
-            module.TheItemForm = win;
-            win.Show();
+            FormItem win = TheProgram.OpenWindow(name);
             win.tabControl.SelectedIndex = 2;
             Application.DoEvents();
             return win;
         }
 
-        /// <summary>Clicks a command as its tool bar button would.</summary>
-        static void Click(C1.Win.C1Command.C1Command cmd)
-        {
-            typeof(C1.Win.C1Command.C1Command).GetMethod("Invoke", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(cmd, null);
-        }
+        static void Click(C1.Win.C1Command.C1Command cmd) { TheProgram.Click(cmd); }
 
-        /// <summary>Answers every modal window that opens while action runs: handler gets it; returns the message boxes' texts.</summary>
+        /// <summary>Runs action; each dialog it opens is handed to handler after the opening tick (so that a dialog the
+        /// handler opens is seen too) and closed if the handler does not take it; message boxes are answered Yes.</summary>
         static List<string> Answering(Action action, Func<Form, bool> handler = null)
         {
-            List<string> said = new List<string>();
-            FieldInfo text = typeof(MessageBox).GetNestedType("MessageBoxForm", BindingFlags.NonPublic).GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
-            HashSet<Form> seen = new HashSet<Form>();
-            Timer t = new Timer { Interval = 50 };
-            t.Tick += delegate
+            return TheProgram.Answer(delegate(Form f)
             {
-                foreach (Form f in new List<Form>(System.Linq.Enumerable.Cast<Form>(Application.OpenForms)))
-                {
-                    if (!f.Modal || !f.Visible || !seen.Add(f)) continue;
-                    if (text.DeclaringType.IsInstanceOfType(f)) { said.Add((string)text.GetValue(f)); f.DialogResult = DialogResult.Yes; }
-                    // Answered after the tick returns, so that a dialog the answer opens gets its own tick.
-                    else f.BeginInvoke((Action)delegate { if (handler == null || !handler(f)) f.Close(); });
-                }
-            };
-            t.Start();
-            try { action(); } finally { t.Stop(); t.Dispose(); }
-            return said;
+                if (f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance) != null) f.DialogResult = DialogResult.Yes;
+                else f.BeginInvoke((Action)delegate { if (handler == null || !handler(f)) f.Close(); });
+            }, action);
         }
 
         /// <summary>Picks the norm code in 选择组成's 基础定额 tab (chapter, then a double-click on the norm) and presses 确定.</summary>
