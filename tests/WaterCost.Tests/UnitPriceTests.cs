@@ -144,5 +144,39 @@ namespace WaterCost.Tests
             Assert.Equal(612.30, Convert.ToDouble(Cell(prices, 1, PrjPriceCols.Price)), 2);
             Assert.Equal(612.30, Convert.ToDouble(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, "SELECT Price FROM ProjPrice")), 2);
         }
+
+        [Fact]
+        public void PriceAnalysisNeedsAFeeClassThenShowsTheFees()
+        {
+            FormItem win = PriceWithNorm("单价分析", "00010001", "10001");
+            BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid;
+            C1.Win.C1Command.C1Command analyse = (C1.Win.C1Command.C1Command)prices.UIElement.CommandsTable["单价分析"];
+            List<string> opened = new List<string>();
+            Answering(() => Click(analyse), f => { opened.Add(f.Text); return false; });
+            Assert.Empty(opened);
+            Edit(prices, 1, prices.ColFixed + PrjPriceCols.FeeSortID, 1);
+            List<string> rows = new List<string>();
+            Answering(() => Click(analyse), f =>
+            {
+                BaseGrid tree = TheProgram.Field<BaseGrid>(f, "m_GridAnalyseGrid");
+                for (int r = tree.Rows.Fixed; r < tree.Rows.Count; r++)
+                    for (int c = tree.Cols.Fixed; c < tree.Cols.Count; c++) rows.Add(Convert.ToString(tree[r, c]));
+                return false;
+            });
+            Assert.Contains("人工费", rows);
+            Assert.Contains("税金", rows);
+        }
+
+        [Fact]
+        public void CalculatingThePageRepricesAfterAFeeRateChange()
+        {
+            FormItem win = PriceWithNorm("单价计算", "00010001", "10001");
+            BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid;
+            Edit(prices, 1, prices.ColFixed + PrjPriceCols.FeeSortID, 1);
+            win.m_PrjModule.ExecuteNonQuery(System.Data.CommandType.Text, "UPDATE ItemFetchFee SET Fee=0 WHERE FeeSortID=1 AND Name='税金'");
+            win.ActivePage.CalcluteAll();
+            // 306.15 less the 3.28% tax on 296.43
+            Assert.Equal(296.43, Convert.ToDouble(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, "SELECT Price FROM ProjPrice")), 2);
+        }
     }
 }
