@@ -178,5 +178,19 @@ namespace WaterCost.Tests
             // 306.15 less the 3.28% tax on 296.43
             Assert.Equal(296.43, Convert.ToDouble(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, "SELECT Price FROM ProjPrice")), 2);
         }
+
+        [Fact]
+        public void ANewFeeClassIsOfferedToUnitPrices()
+        {
+            FormItem win = OpenPricePage("取费类别");
+            TheProgram.Field<Crownwood.Magic.Controls.TabControl>(win.ctrlPrjEngineerMain, "CrownEngineerMain").SelectedIndex = 3;
+            Application.DoEvents();
+            BaseGrid classes = win.m_PrjModule.m_PrjFetchfee.TheGrid;
+            int before = classes.Rows.Count;
+            Answering(() => Click(classes.UIElement.COMM_ADD));
+            Assert.Equal(before + 1, classes.Rows.Count);
+            Assert.Equal(3L, Convert.ToInt64(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, "SELECT COUNT(*) FROM ItemFetchFeeSort")));
+            Assert.Equal(4, new Business.Static.FetchFeeSort(win.m_PrjModule).dic.Count); // with the blank "none" entry
+        }
     }
 }
