@@ -1049,7 +1049,8 @@ namespace C1.Win.C1FlexGrid
                 {
                     var be = new RowColEventArgs(r, c);
                     BeforeEdit?.Invoke(this, be);
-                    if (!be.Cancel) CellButtonClick?.Invoke(this, new RowColEventArgs(r, c));
+                    // The button belongs to the cell's edit, which ends (AfterEdit) once the click is handled.
+                    if (!be.Cancel) { CellButtonClick?.Invoke(this, new RowColEventArgs(r, c)); AfterEdit?.Invoke(this, new RowColEventArgs(r, c)); }
                 }
                 else StartEditing(r, c, null, true);
             }

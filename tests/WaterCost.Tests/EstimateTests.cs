@@ -264,5 +264,27 @@ namespace WaterCost.Tests
             }
             finally { win.Close(); }
         }
+
+        [Fact]
+        public void APriceBindingIsCancelledFromItsCodeCellAfterConfirmation()
+        {
+            FormItem win = TheProgram.OpenWindow("取消套价");
+            try
+            {
+                Sql(win, "INSERT INTO ProjPrice (PriceCode, Name, Unit, Price, PriceSort) VALUES ('C0001', '土方开挖', 'm3', 8, 1)");
+                BaseTree grid = Fundation(win);
+                int row = AddLeaf(win, grid, "土方开挖", "m3", "100");
+                PickPrice(win, "C0001");
+                Suit(win);
+                int code = grid.ColFixed + PrjStepGysCols.colPriceCode;
+                TheProgram.Click(grid, row, code, false);
+                Assert.Equal(new[] { "是否确定要取消单价绑定？" }, TheProgram.Answer(DialogResult.Cancel, () => TheProgram.Click(grid, row, code, true)));
+                Assert.Equal(8m, Scalar(win, "SELECT Price FROM ProjTable WHERE Name = '土方开挖'"));
+                TheProgram.Answer(DialogResult.OK, () => TheProgram.Click(grid, row, code, true));
+                Assert.Equal(-1, Scalar(win, "SELECT PriceID FROM ProjTable WHERE Name = '土方开挖'"));
+                Assert.Equal(0m, Scalar(win, "SELECT Price FROM ProjTable WHERE Name = '土方开挖'"));
+            }
+            finally { win.Close(); }
+        }
     }
 }

@@ -154,6 +154,16 @@ namespace WaterCost.Tests
             Application.DoEvents();
         }
 
+        /// <summary>Clicks a grid cell with the mouse; <paramref name="button"/> clicks its cell button at the right edge.</summary>
+        public static void Click(C1.Win.C1FlexGrid.C1FlexGrid grid, int row, int col, bool button)
+        {
+            System.Drawing.Rectangle rc = grid.GetCellRect(row, col, true);
+            MouseEventArgs e = new MouseEventArgs(MouseButtons.Left, 1, button ? rc.Right - 8 : rc.Left + 4, rc.Top + rc.Height / 2, 0);
+            foreach (string name in new[] { "OnMouseDown", "OnMouseUp" })
+                typeof(Control).GetMethod(name, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { e });
+            Application.DoEvents();
+        }
+
         static string RepoRoot()
         {
             string dir = AppDomain.CurrentDomain.BaseDirectory;
