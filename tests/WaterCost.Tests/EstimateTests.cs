@@ -286,5 +286,30 @@ namespace WaterCost.Tests
             }
             finally { win.Close(); }
         }
+
+        [Fact]
+        public void ANewPriceTypeIsAddedFromTheTypeColumnAndGivenToTheRow()
+        {
+            FormItem win = TheProgram.OpenWindow("工程类别");
+            try
+            {
+                BaseTree grid = Fundation(win);
+                int row = AddLeaf(win, grid, "围堰填筑", "m3", "10");
+                TheProgram.Answer(delegate(Form form)
+                {
+                    form.BeginInvoke((MethodInvoker)delegate
+                    {
+                        C1.Win.C1FlexGrid.C1FlexGrid types = TheProgram.Find<C1.Win.C1FlexGrid.C1FlexGrid>(form, x => true);
+                        TheProgram.Find<Button>(form, b => b.Text == "新建").PerformClick();
+                        TheProgram.Type(types, types.Rows.Count - 1, 3, "围堰工程");
+                        types.Row = types.Rows.Count - 1;
+                        TheProgram.Find<Button>(form, b => b.Text == "确定").PerformClick();
+                    });
+                }, () => TheProgram.Type(grid, row, grid.ColFixed + PrjStepGysCols.colTypeName, "..."));
+                Assert.Equal(6m, System.Convert.ToDecimal(Scalar(win, "SELECT SmallOrder FROM PriceType WHERE TypeName = '围堰工程'")));
+                Assert.Equal(6, Scalar(win, "SELECT TypeName FROM ProjTable WHERE Name = '围堰填筑'"));
+            }
+            finally { win.Close(); }
+        }
     }
 }

@@ -122,27 +122,56 @@ namespace WaterCost.Tests
             finally { win.Close(); }
         }
 
+        /// <summary>A project with a planned and computed money flow, on 工程总概算 with rates 6% loan interest,
+        /// 20% capital, 10% basic contingency and a 5% price index.</summary>
+        static FormItem OpenFinal(string name)
+        {
+            FormItem win = Open(name, 0);
+            Build(win, 1, DialogResult.OK);
+            Tab(win, 1);
+            Press("刷新");
+            Press("计算当前(&C)");
+            Tab(win, 3);
+            Control[] boxes = (Control[])win.m_PrjModule.m_prjMoneyFinal.TheGrid.UserData4;
+            boxes[1].Text = "6";    // 建设期贷款利率
+            boxes[2].Text = "20";   // 资本金比例
+            boxes[3].Text = "10";   // 基本预备费率
+            boxes[4].Text = "5";    // 年物价指数
+            return win;
+        }
+
+        static decimal Total(BaseGrid grid, int row)
+        {
+            return Convert.ToDecimal(grid[grid.Rows.Fixed + row, grid.ColFixed + PrjMoneyFinalCol.coltotalMoney]);
+        }
+
         [Fact]
         public void TheTotalEstimateAddsContingenciesAndInterestToTheInvestment()
         {
-            FormItem win = Open("工程总概算", 0);
+            FormItem win = OpenFinal("工程总概算");
             try
             {
-                Build(win, 1, DialogResult.OK);
-                Tab(win, 1);
-                Press("刷新");
-                Press("计算当前(&C)");
-                Tab(win, 3);
-                Control[] boxes = (Control[])win.m_PrjModule.m_prjMoneyFinal.TheGrid.UserData4;
-                boxes[1].Text = "6";    // 建设期贷款利率
-                boxes[2].Text = "20";   // 资本金比例
-                boxes[3].Text = "10";   // 基本预备费率
-                boxes[4].Text = "5";    // 年物价指数
                 Press("计算当前(&C)");
                 BaseGrid grid = win.m_PrjModule.m_prjMoneyFinal.TheGrid;
                 decimal[] expected = { 1000m, 0m, 100m, 55m, 27.72m, 1182.72m };
                 for (int i = 0; i < 6; i++)
-                    Assert.Equal(expected[i], Convert.ToDecimal(grid[grid.Rows.Fixed + i, grid.ColFixed + PrjMoneyFinalCol.coltotalMoney]));
+                    Assert.Equal(expected[i], Total(grid, i));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
+        public void InterestTypedByHandIsKeptWhenTheEstimateIsComputed()
+        {
+            FormItem win = OpenFinal("手填利息");
+            try
+            {
+                ((CheckBox)((Control[])win.m_PrjModule.m_prjMoneyFinal.TheGrid.UserData4)[0]).Checked = true;
+                BaseGrid grid = win.m_PrjModule.m_prjMoneyFinal.TheGrid;
+                TheProgram.Type(grid, grid.Rows.Fixed + 4, grid.ColFixed + PrjMoneyFinalCol.colYP1, "50");
+                Press("计算当前(&C)");
+                Assert.Equal(50m, Total(grid, 4));
+                Assert.Equal(1205m, Total(grid, 5));
             }
             finally { win.Close(); }
         }
