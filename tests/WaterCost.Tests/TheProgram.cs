@@ -4,6 +4,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
+using WaterCost.Ixtator;
 using Business;
 using VbLibrary;
 using VbLibrary.DataLayer;
@@ -50,11 +51,11 @@ namespace WaterCost.Tests
         }
 
         /// <summary>Makes a project database as the licence library's AAA would; returns its name.</summary>
-        public static string CreateProject(string name)
+        public static string CreateProject(string name, string user = "admin")
         {
             SignIn();
             string script = Path.Combine(RepoRoot(), "tests", "scripts", "create-project.sh");
-            ProcessStartInfo start = new ProcessStartInfo("bash", "\"" + script + "\" \"" + name + "\"");
+            ProcessStartInfo start = new ProcessStartInfo("bash", "\"" + script + "\" \"" + name + "\" \"" + user + "\"");
             start.UseShellExecute = false;
             start.RedirectStandardOutput = true;
             using (Process p = Process.Start(start))
@@ -74,18 +75,46 @@ namespace WaterCost.Tests
             return new PrjModule(db, (int)CanDoEnum.SAAllDo);
         }
 
-        /// <summary>A new project in its window, shown in the main window as FormMain.OpenProject does.</summary>
+        /// <summary>A new project opened from the main window as FormMain.OpenProject does; its project window.</summary>
         public static FormItem OpenWindow(string name)
         {
-            PrjModule module = OpenProject(name);
-            FormItem win = new FormItem(module);
-            win.DbName = module.Connection.Database;
-            module.TheItemForm = win;
-            win.MdiParent = FormMain.theMainForm;
-            FormMain.theMainForm.Show();
-            win.Show();
-            Application.DoEvents();
-            return win;
+            string db = CreateProject(name);
+            FormMain main = FormMain.theMainForm;
+            if (!main.Visible) main.Show();
+            typeof(FormMain).GetMethod("OpenProject", BindingFlags.NonPublic | BindingFlags.Instance)
+                .Invoke(main, new object[] { db, (int)CanDoEnum.SAAllDo });
+            foreach (Form f in main.MdiChildren)
+                if (((FormItem)f).DbName == db) { Application.DoEvents(); return (FormItem)f; }
+            throw new InvalidOperationException("no project window for " + db);
+        }
+
+        /// <summary>A private member of a form or page, as the designer named it.</summary>
+        public static T Field<T>(object owner, string name)
+        {
+            for (Type t = owner.GetType(); t != null; t = t.BaseType)
+            {
+                FieldInfo f = t.GetField(name, BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance);
+                if (f != null) return (T)f.GetValue(owner);
+            }
+            throw new MissingFieldException(owner.GetType().Name, name);
+        }
+
+        /// <summary>Clicks a command as its menu item or tool bar button would.</summary>
+        public static void Click(C1.Win.C1Command.C1Command command)
+        {
+            typeof(C1.Win.C1Command.C1Command).GetMethod("Invoke", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(command, null);
+        }
+
+        /// <summary>Types text into a grid cell as the user would: the grid's editor opens, takes the text and closes.</summary>
+        public static void Edit(C1.Win.C1FlexGrid.C1FlexGridBase grid, int row, int col, string text)
+        {
+            grid.Row = row; grid.Col = col;
+            Type t = typeof(C1.Win.C1FlexGrid.C1FlexGridBase);
+            if (!(bool)t.GetMethod("StartEditing", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { row, col, null, false }))
+                throw new InvalidOperationException("cell " + row + "," + col + " cannot be edited");
+            Control editor = (Control)t.GetField("editor", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(grid);
+            if (editor != null) editor.Text = text;
+            grid.FinishEditing();
         }
 
         /// <summary>Runs what a click runs; each dialog or message box it opens is answered with

@@ -298,8 +298,12 @@ namespace Business
 				
 				
 				// A database error whose message is exactly "used" means the record is still
-				// referenced; the user is told, and the error is rethrown either way.
-				if (e.Message.ToLower().Equals("used"))
+				// referenced; the user is told, and the error is rethrown either way. Mono's
+				// SqlException.Message repeats the text of its errors, so a single error is read
+				// by itself.
+				SqlException sqlError = e as SqlException;
+				string message = sqlError != null && sqlError.Errors.Count == 1 ? sqlError.Errors[0].Message : e.Message;
+				if (message.ToLower().Equals("used"))
 					System.Windows.Forms.MessageBox.Show( "该记录在项目中已经被使用，无法删除!",
 						"提示",MessageBoxButtons.OK,MessageBoxIcon.Information);
 				throw e;
@@ -307,6 +311,20 @@ namespace Business
 			finally
 			{
 			}
+		}
+
+		/// <summary>
+		/// Mono's SqlClient infers the precision of a decimal parameter declared with precision 0
+		/// from its value and then refuses the value once padded to the declared scale (100 at
+		/// scale 4); decimal parameters with a scale are given the largest precision instead.
+		/// </summary>
+		private static SqlCommand FitDecimals(SqlCommand cmd)
+		{
+			if (cmd != null)
+				foreach (SqlParameter p in cmd.Parameters)
+					if (p.SqlDbType == SqlDbType.Decimal && p.Scale > 0)
+						p.Precision = 38;
+			return cmd;
 		}
 
 		/// <summary>
@@ -382,19 +400,6 @@ namespace Business
 		public virtual SqlCommand Get_SelectCommand(object row)
 		{
 			return null;
-		}
-		/// <summary>
-		/// Decimal parameters are declared with precision 0, which .NET takes from the value; Mono's
-		/// SqlClient refuses such a value once the scale adds digits (and reports the value's own
-		/// precision for 0), so they get the columns' 18.
-		/// </summary>
-		static SqlCommand FitDecimals(SqlCommand command)
-		{
-			if (command != null)
-				foreach (SqlParameter param in command.Parameters)
-					if (param.SqlDbType == SqlDbType.Decimal && param.Precision < 18)
-						param.Precision = 18;
-			return command;
 		}
 		public virtual SqlCommand Get_InsertCommand(object row)
 		{
