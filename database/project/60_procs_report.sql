@@ -21,10 +21,10 @@ CREATE PROCEDURE PR_Report_PriceMachineDetail_SelectAllSumManualMaterial(p_GljCo
 SELECT d.GljCode, d.DetailCode, SUM(d.NewAmount) AS total FROM PriceMachineDetail d WHERE d.GljCode = p_GljCode GROUP BY d.GljCode, d.DetailCode
 GO
 CREATE PROCEDURE PR_Report_ProjPrice(p_Report int, p_Code varchar(50), p_Kind int)
-SELECT p.PriceID AS priceid, p.PriceCode AS pricecode, p.Name AS name, p.Unit AS unit, p.Price AS price, p.FeeSortID AS feesortid, p.ConstructPlan AS constructplan,
+SELECT p.PriceID AS priceid, p.PriceCode AS pricecode, p.Name AS name, p.Unit AS unit, p.Unit AS deunit, p.Price AS price, p.FeeSortID AS feesortid, p.ConstructPlan AS constructplan,
   r.RationID, r.RationCode, r.Name AS rationname, r.Unit AS rationunit, pr.Amount AS amount
 FROM ProjPrice p LEFT JOIN ProjPriceAndRation pr ON pr.PriceID = p.PriceID LEFT JOIN ProjRation r ON r.RationID = pr.RationID
-WHERE (IFNULL(p_Code, '') = '' OR p.PriceCode = p_Code) AND (IFNULL(p_Kind, 0) = 0 OR p.PriceSort & p_Kind <> 0 OR p_Kind = 2 AND p.PriceSort & 3 <> 0)
+WHERE (IFNULL(p_Code, '') = '' OR p.PriceCode = p_Code) AND (IFNULL(p_Kind, 0) = 0 OR p.PriceSort & p_Kind <> 0)
 ORDER BY p.SmallOrder, p.PriceCode, r.RationID
 GO
 CREATE PROCEDURE PR_Report_ProjTable(p_sortid int)

@@ -23,10 +23,17 @@ namespace WaterCost.Tests
         /// <summary>ReportControl.LoadReport's rebuild: the report found in Reports\ by its class, its template opened and filled.</summary>
         static AxCell Generate(PrjModule module, string report)
         {
+            ReportBase r;
+            return Generate(module, report, out r);
+        }
+
+        static AxCell Generate(PrjModule module, string report, out ReportBase r)
+        {
             ReportCollection list = ReportUtility.GetReportList(Application.StartupPath + "\\Reports", module);
             for (int i = 0; i < list.Count; i++)
             {
                 if (list[i].GetType().Name != report) continue;
+                r = list[i];
                 AxCell cell = new AxCell();
                 Assert.True(cell.OpenFile(list[i].TempletFileFullName, "") >= 0);
                 Assert.True(list[i].WriteWorkSheet(cell, 0, cell.GetTotalSheets() - 1));
@@ -188,6 +195,69 @@ namespace WaterCost.Tests
             Assert.Equal("|||1|2", Row(cell, 0, 4));
             Assert.Equal("一|主体建筑工程|1000.00|600.00|400.00", Row(cell, 0, 5));
             Assert.Equal(5 + 1 + 5, cell.GetRows(0));
+        }
+    
+
+        const string Prices = "INSERT INTO ProjPrice (PriceID, PriceCode, Name, Unit, FeeSortID, PriceSort, UserName) VALUES " +
+                "(1, 'JZ001', '一般土方开挖', '100m3', 1, 1, 'admin'), (2, 'AZ001', '水轮机安装', '台', 2, 2, 'admin')",
+            Rations = "INSERT INTO ProjRation (RationID, RationCode, Name, Unit) VALUES (1, '10001', '一般土方开挖', '100m3'), (2, '30001', '水轮机安装', '台')",
+            PriceRations = "INSERT INTO ProjPriceAndRation (PriceID, RationID, Amount) VALUES (1, 1, 1), (2, 2, 1)",
+            Details = "INSERT INTO ProjRationDetail (RationID, GljCode, Unit, Price, NewAmount, GljSort) VALUES " +
+                "(1, 'A0003', '工时', 5.62, 20, 1), (1, 'C00006', 'kg', 6.5, 3, 2), (2, 'A0002', '工时', 6.61, 100, 1), (2, 'C00002', 't', 4500, 0.5, 2)";
+
+        /// <summary>Generates a report while answering the 单价分析表设置 dialog with 确定; tells whether its 取消 was enabled.</summary>
+        static AxCell GenerateWithOptions(PrjModule module, string report, out ReportBase r, out bool? cancelEnabled)
+        {
+            bool? seen = null;
+            Timer timer = new Timer();
+            timer.Interval = 50;
+            timer.Tick += delegate
+            {
+                foreach (Form f in Application.OpenForms)
+                {
+                    if (f.GetType().Name != "frmReportProjPrice" || !f.Visible) continue;
+                    seen = TheProgram.Field<Button>(f, "_btnCancel").Enabled;
+                    TheProgram.Field<Button>(f, "_btnOK").PerformClick();
+                    break;
+                }
+            };
+            timer.Start();
+            try { return Generate(module, report, out r); }
+            finally { timer.Stop(); timer.Dispose(); cancelEnabled = seen; }
+        }
+
+        [Fact]
+        public void InstallationPriceAnalysisAsksItsOptionsOnceAndGivesAPagePerInstallationPrice()
+        {
+            PrjModule m = Project("安装单价分析表", Prices, Rations, PriceRations, Details);
+            ReportBase r;
+            bool? cancel;
+            AxCell cell = GenerateWithOptions(m, "ReportProjPrice_1", out r, out cancel);
+            Assert.False(cancel);
+            Assert.NotNull(r.LoadOption());
+            Assert.Equal("单价编号：AZ001", cell.GetCellString(1, 2, 0));
+            Assert.Equal("定额编号：30001", cell.GetCellString(1, 3, 0));
+            Assert.Equal("人工费||||661.00", Row(cell, 0, 6));
+            Assert.Equal("高级工|工时|100.00|6.61|661.00", Row(cell, 0, 7));
+            Assert.Equal(17 + 1, cell.GetRows(0));
+
+            cell = GenerateWithOptions(m, "ReportProjPrice_1", out r, out cancel);
+            Assert.Null(cancel);
+        }
+
+        [Fact]
+        public void BuildingPriceAnalysisComputesTheFeesOfEachBuildingPrice()
+        {
+            PrjModule m = Project("建筑单价分析表", Prices, Rations, PriceRations, Details);
+            ReportBase r;
+            bool? cancel;
+            AxCell cell = GenerateWithOptions(m, "ReportProjPrice_Fundation_1", out r, out cancel);
+            Assert.Equal("项目名称：一般土方开挖", cell.GetCellString(3, 2, 0));
+            Assert.Equal("定额单位：100m3", cell.GetCellString(3, 3, 0));
+            Assert.Equal("中级工|工时|20.00|5.62|112.40", Row(cell, 0, 7));
+            Assert.Equal("基本直接费||||131.90", Row(cell, 0, 11));
+            Assert.Equal("其他直接费|%|2.50||3.30", Row(cell, 0, 12));
+            Assert.Equal(17 + 1, cell.GetRows(0));
         }
     }
 }
