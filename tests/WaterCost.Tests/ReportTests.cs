@@ -259,5 +259,16 @@ namespace WaterCost.Tests
             Assert.Equal("其他直接费|%|2.50||3.30", Row(cell, 0, 12));
             Assert.Equal(17 + 1, cell.GetRows(0));
         }
+    
+
+        [Fact]
+        public void SandAndGravelProcessAnalysisGivesAPagePerProcessPrice()
+        {
+            PrjModule m = Project("砂石料工序分析表", Prices, Rations, PriceRations, Details, "UPDATE ProjPrice SET PriceSort = 8, PriceCode = 'SSL01' WHERE PriceID = 1");
+            AxCell cell = Generate(m, "ReportProjPrice_SSL_1");
+            Assert.Equal("单价编号：SSL01", cell.GetCellString(1, 2, 0));
+            Assert.Equal("柴油|kg|3.00|6.50|19.50", Row(cell, 0, 9));
+            Assert.Equal(17 + 1, cell.GetRows(0));
+        }
     }
 }
