@@ -129,7 +129,7 @@ BEGIN
     IFNULL(SUM(CASE WHEN GljSort NOT IN (1, 4, 8, 32) THEN Amount * (Price - FeePrice) END), 0)
   INTO p_ManualTotal, p_MaterialTotal, p_MachineTotal, p_OtherTotal, p_NotFeeMaterial, p_DiffPrice
   FROM tmp_PriceDetail;
-  SELECT GljSort, GljCode, Name, Unit, Amount, Price, ROUND(Amount * Price, 4) AS Total FROM tmp_PriceDetail ORDER BY GljSort, GljCode;
+  SELECT GljSort, GljCode, Name, Unit, Amount, Price, ROUND(Amount * Price, 4) AS Total, GljCode AS ID, GljCode AS UserCode, 0 AS Custom FROM tmp_PriceDetail ORDER BY GljSort, GljCode;
   DROP TEMPORARY TABLE tmp_PriceDetail;
 END
 GO

@@ -270,5 +270,44 @@ namespace WaterCost.Tests
             Assert.Equal("柴油|kg|3.00|6.50|19.50", Row(cell, 0, 9));
             Assert.Equal(17 + 1, cell.GetRows(0));
         }
+    
+
+        [Fact]
+        public void ZhejiangInstallationAnalysisPutsTwoPricesSideBySide()
+        {
+            PrjModule m = Project("安装单价分析表浙江", Prices, Rations, PriceRations, Details,
+                "INSERT INTO ProjPrice (PriceID, PriceCode, Name, Unit, FeeSortID, PriceSort, UserName) VALUES (3, 'AZ002', '水轮机安装二', '台', 2, 2, 'admin')",
+                "INSERT INTO ProjPriceAndRation (PriceID, RationID, Amount) VALUES (3, 2, 2)");
+            ReportBase r;
+            bool? cancel;
+            AxCell cell = GenerateWithOptions(m, "ReportProjPrice", out r, out cancel);
+            Assert.False(cancel);
+            Assert.Equal("单价编号||||AZ001||AZ002|", Row(cell, 0, 2));
+            Assert.Equal("A0002|高级工|工时|6.61|100.00|661.00|200.00|1322.00", Row(cell, 0, 7));
+        }
+
+        [Fact]
+        public void ZhejiangBuildingAnalysisListsResourcesThenNumberedFees()
+        {
+            PrjModule m = Project("建筑单价分析表浙江", Prices, Rations, PriceRations, Details);
+            ReportBase r;
+            bool? cancel;
+            AxCell cell = GenerateWithOptions(m, "ReportProjPrice_Fundation", out r, out cancel);
+            Assert.Equal("JZ001", cell.GetCellString(5, 2, 0));
+            Assert.Equal("C00006|柴油|kg|6.50|3.00|19.50||", Row(cell, 0, 8));
+            Assert.Equal("4|基本直接费||||131.90||", Row(cell, 0, 12));
+        }
+
+        [Fact]
+        public void ZhejiangSandAndGravelAnalysisShowsTheProcessPrice()
+        {
+            PrjModule m = Project("砂石料工序分析表浙江", Prices, Rations, PriceRations, Details, "UPDATE ProjPrice SET PriceSort = 8, PriceCode = 'SSL01' WHERE PriceID = 1");
+            ReportBase r;
+            bool? cancel;
+            AxCell cell = GenerateWithOptions(m, "ReportProjPrice_SSL", out r, out cancel);
+            Assert.Equal("01", cell.GetCellString(5, 2, 0));
+            Assert.Equal("一般土方开挖", cell.GetCellString(5, 3, 0));
+            Assert.Equal("A0003|中级工|工时|5.62|20.00|112.40||", Row(cell, 0, 7));
+        }
     }
 }
