@@ -35,8 +35,8 @@ namespace WaterCost.Tests
                 if (list[i].GetType().Name != report) continue;
                 r = list[i];
                 AxCell cell = new AxCell();
-                Assert.True(cell.OpenFile(list[i].TempletFileFullName, "") >= 0);
-                Assert.True(list[i].WriteWorkSheet(cell, 0, cell.GetTotalSheets() - 1));
+                Assert.True(cell.OpenFile(list[i].TempletFileFullName, "") >= 0, "template " + list[i].TempletFileFullName);
+                Assert.True(list[i].WriteWorkSheet(cell, 0, cell.GetTotalSheets() - 1), report + " failed");
                 return cell;
             }
             throw new InvalidOperationException(report + " is not in Reports");
