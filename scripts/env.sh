@@ -7,5 +7,5 @@ if [ -z "$DISPLAY" ]; then
   xvfb_pid=$!
   trap 'kill $xvfb_pid 2>/dev/null' EXIT
   export DISPLAY=:$n
-  for i in 1 2 3 4 5 6 7 8 9 10; do [ -e /tmp/.X11-unix/X$n ] && break; sleep 0.5; done
+  for i in $(seq 1 60); do [ -e /tmp/.X11-unix/X$n ] && break; sleep 0.5; done
 fi

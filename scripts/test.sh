@@ -11,7 +11,8 @@ passed=0; failed=0; status=0
 for t in out/*.Tests.dll; do
   [ -e "$t" ] || continue
   log=$(mktemp)
-  (cd out && mono xunit.console.exe "$(basename "$t")" -noshadow -noappdomain -nocolor) >"$log" 2>&1 || status=1
+  # A hang fails its assembly instead of eating the whole run.
+  (cd out && timeout -k 30 "${WATERCOST_TEST_TIMEOUT:-1800}" mono xunit.console.exe "$(basename "$t")" -noshadow -noappdomain -nocolor) >"$log" 2>&1 || status=1
   cat "$log"
   line=$(grep -E 'Total: [0-9]+' "$log" | tail -1)
   if [ -z "$line" ]; then echo "no result from $t"; status=1; failed=$((failed+1)); fi

@@ -26,15 +26,9 @@ namespace WaterCost.Tests
         /// (ctrl: manualCtrl/materialCtrl/machineCtrl, grid: its property) whose code is in codes, then 确定.</summary>
         static void Pick(string ctrl, string grid, Action action, params string[] codes)
         {
-            Timer timer = new Timer();
-            timer.Interval = 50;
-            timer.Tick += delegate
+            TheProgram.Answer(action, dlg =>
             {
-                Form dlg = null;
-                                foreach (Form f in Application.OpenForms)
-                    if (f is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail && f.Visible) dlg = f;
-                if (dlg == null) return;
-                timer.Stop();
+                if (!(dlg is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)) return false;
                 object page = TheProgram.Field<object>(dlg, ctrl);
                 BaseGrid source = (BaseGrid)page.GetType().GetProperty(grid).GetValue(page, null);
                 foreach (string code in codes)
@@ -43,10 +37,8 @@ namespace WaterCost.Tests
                     source.GetType().GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(source, new object[] { EventArgs.Empty });
                 }
                 dlg.GetType().GetMethod("ButtonOk_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(dlg, new object[] { null, EventArgs.Empty });
-            };
-            timer.Start();
-            try { action(); }
-            finally { timer.Stop(); timer.Dispose(); }
+                return true;
+            }, DialogResult.OK, DialogResult.Cancel, false);
         }
 
         static int FindRow(BaseGrid grid, string text)

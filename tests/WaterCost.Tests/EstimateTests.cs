@@ -220,13 +220,14 @@ namespace WaterCost.Tests
                 Business.Dialog.StepGys.ImportExcelDlg dlg = new Business.Dialog.StepGys.ImportExcelDlg();
                 dlg.ImportFile = xls;
                 dlg.TheStepGys = win.m_PrjModule.m_PrjStepFundation;
-                List<string> texts = TheProgram.Answer(delegate(Form form)
+                List<string> texts = TheProgram.Answer(() => dlg.ShowDialog(), form =>
                 {
                     string next = form is Business.Dialog.StepGys.ImportExcelDlg ? "下一步" : "确定";
                     if (next == "下一步")
                         TheProgram.Find<AxCELL50Lib.AxCell>(form, x => true).SetSelectRange(1, 1, 2, 2);
-                    form.BeginInvoke((MethodInvoker)TheProgram.Find<Button>(form, b => b.Text == next).PerformClick);
-                }, () => dlg.ShowDialog());
+                    TheProgram.Find<Button>(form, b => b.Text == next).PerformClick();
+                    return true;
+                });
                 Assert.Empty(texts);
                 grid.UpdateData(true, null, null);
                 Assert.Equal("基础开挖,基础回填", Scalar(win, "SELECT GROUP_CONCAT(Name ORDER BY TreeCode) FROM ProjTable WHERE SortID = 1 AND TreeCode LIKE '0001____' AND Code IN ('1', '2')"));
@@ -295,17 +296,15 @@ namespace WaterCost.Tests
             {
                 BaseTree grid = Fundation(win);
                 int row = AddLeaf(win, grid, "围堰填筑", "m3", "10");
-                TheProgram.Answer(delegate(Form form)
+                TheProgram.Answer(() => TheProgram.Type(grid, row, grid.ColFixed + PrjStepGysCols.colTypeName, "..."), form =>
                 {
-                    form.BeginInvoke((MethodInvoker)delegate
-                    {
-                        C1.Win.C1FlexGrid.C1FlexGrid types = TheProgram.Find<C1.Win.C1FlexGrid.C1FlexGrid>(form, x => true);
-                        TheProgram.Find<Button>(form, b => b.Text == "新建").PerformClick();
-                        TheProgram.Type(types, types.Rows.Count - 1, 3, "围堰工程");
-                        types.Row = types.Rows.Count - 1;
-                        TheProgram.Find<Button>(form, b => b.Text == "确定").PerformClick();
-                    });
-                }, () => TheProgram.Type(grid, row, grid.ColFixed + PrjStepGysCols.colTypeName, "..."));
+                    C1.Win.C1FlexGrid.C1FlexGrid types = TheProgram.Find<C1.Win.C1FlexGrid.C1FlexGrid>(form, x => true);
+                    TheProgram.Find<Button>(form, b => b.Text == "新建").PerformClick();
+                    TheProgram.Type(types, types.Rows.Count - 1, 3, "围堰工程");
+                    types.Row = types.Rows.Count - 1;
+                    TheProgram.Find<Button>(form, b => b.Text == "确定").PerformClick();
+                    return true;
+                });
                 Assert.Equal(6m, System.Convert.ToDecimal(Scalar(win, "SELECT SmallOrder FROM PriceType WHERE TypeName = '围堰工程'")));
                 Assert.Equal(6, Scalar(win, "SELECT TypeName FROM ProjTable WHERE Name = '围堰填筑'"));
             }

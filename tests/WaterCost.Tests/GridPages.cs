@@ -106,24 +106,7 @@ namespace WaterCost.Tests
         /// <summary>Runs action, answering each message box it shows; returns their texts.</summary>
         public static List<string> Answering(DialogResult answer, Action action)
         {
-            List<string> texts = new List<string>();
-            Timer timer = new Timer();
-            timer.Interval = 50;
-            timer.Tick += delegate
-            {
-                foreach (Form f in Application.OpenForms)
-                {
-                    FieldInfo text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
-                    if (text == null || !f.Visible) continue;
-                    texts.Add((string)text.GetValue(f));
-                    f.DialogResult = answer;
-                    break;
-                }
-            };
-            timer.Start();
-            try { action(); }
-            finally { timer.Stop(); timer.Dispose(); }
-            return texts;
+            return TheProgram.Answer(action, null, answer);
         }
 
         /// <summary>One column of a query's rows, joined by commas.</summary>

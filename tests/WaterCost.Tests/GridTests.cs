@@ -211,21 +211,7 @@ namespace WaterCost.Tests
         /// <summary>Runs action; each dialog it opens is answered by the first answer that takes it, or cancelled.</summary>
         static void Answering(Action action, params Func<Form, bool>[] answers)
         {
-            Timer timer = new Timer();
-            timer.Interval = 50;
-            timer.Tick += delegate
-            {
-                foreach (Form f in new System.Collections.ArrayList(Application.OpenForms))
-                    if (f.Visible && f.Modal)
-                    {
-                        foreach (Func<Form, bool> answer in answers)
-                            if (answer(f)) return;
-                        f.DialogResult = DialogResult.Cancel;
-                    }
-            };
-            timer.Start();
-            try { action(); }
-            finally { timer.Stop(); timer.Dispose(); }
+            TheProgram.Answer(action, f => Array.Exists(answers, answer => answer(f)), DialogResult.Cancel, DialogResult.Cancel, false);
         }
 
         /// <summary>Types a file name into the open or save dialog and presses its button.</summary>

@@ -209,21 +209,18 @@ namespace WaterCost.Tests
         static AxCell GenerateWithOptions(PrjModule module, string report, out ReportBase r, out bool? cancelEnabled)
         {
             bool? seen = null;
-            Timer timer = new Timer();
-            timer.Interval = 50;
-            timer.Tick += delegate
+            ReportBase made = null;
+            AxCell cell = null;
+            TheProgram.Answer(() => cell = Generate(module, report, out made), f =>
             {
-                foreach (Form f in Application.OpenForms)
-                {
-                    if (f.GetType().Name != "frmReportProjPrice" || !f.Visible) continue;
-                    seen = TheProgram.Field<Button>(f, "_btnCancel").Enabled;
-                    TheProgram.Field<Button>(f, "_btnOK").PerformClick();
-                    break;
-                }
-            };
-            timer.Start();
-            try { return Generate(module, report, out r); }
-            finally { timer.Stop(); timer.Dispose(); cancelEnabled = seen; }
+                if (f.GetType().Name != "frmReportProjPrice") return false;
+                seen = TheProgram.Field<Button>(f, "_btnCancel").Enabled;
+                TheProgram.Field<Button>(f, "_btnOK").PerformClick();
+                return true;
+            }, DialogResult.OK, DialogResult.Cancel, false);
+            r = made;
+            cancelEnabled = seen;
+            return cell;
         }
 
         [Fact]

@@ -38,30 +38,7 @@ namespace WaterCost.Tests
         /// while they stay open. Returns the message boxes' texts.</summary>
         static List<string> Run(Action click, Action<Form> fill = null, DialogResult answer = DialogResult.OK)
         {
-            List<string> texts = new List<string>();
-            bool filling = false;
-            Timer timer = new Timer();
-            timer.Interval = 50;
-            timer.Tick += delegate
-            {
-                Form top = null;
-                foreach (Form f in Application.OpenForms) if (f.Modal && f.Visible) top = f;
-                if (top == null) return;
-                FieldInfo text = top.GetType().GetField("msgbox_text", Any);
-                if (text != null) { texts.Add((string)text.GetValue(top)); top.DialogResult = answer; }
-                else if (filling) return;
-                else if (fill == null) top.Close();
-                else
-                {
-                    // Filled after this tick returns, so that ticks go on while the dialog's own messages show.
-                    filling = true;
-                    top.BeginInvoke((MethodInvoker)delegate { try { fill(top); } finally { filling = false; } });
-                }
-            };
-            timer.Start();
-            try { click(); }
-            finally { timer.Dispose(); }
-            return texts;
+            return TheProgram.Answer(click, fill == null ? null : (Func<Form, bool>)(f => { fill(f); return true; }), answer);
         }
 
         static object Scalar(string sql, params object[] args)

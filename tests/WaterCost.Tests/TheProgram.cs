@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
-using WaterCost.Ixtator;
 using Business;
 using VbLibrary;
 using VbLibrary.DataLayer;
@@ -12,8 +11,19 @@ using WaterCost.Ixtator;
 using WaterCost.Ixtator.Dialog;
 using WaterCost.Ixtator.Struct;
 
+[assembly: WaterCost.Tests.EachTest]
+
 namespace WaterCost.Tests
 {
+    /// <summary>Around every test of the assembly: what the test leaves open is closed, and what went wrong
+    /// out of its sight (an exception in an event handler, a window nobody answered) fails it.</summary>
+    [AttributeUsage(AttributeTargets.Assembly)]
+    public sealed class EachTest : Xunit.Sdk.BeforeAfterTestAttribute
+    {
+        public override void Before(MethodInfo test) { TheProgram.Begin(); }
+        public override void After(MethodInfo test) { TheProgram.End(); }
+    }
+
     /// <summary>
     /// Signs in as the program does, against the SQL Server stand-in that scripts/test.sh starts
     /// (WATERCOST_SQL_SERVER names another one), and makes projects as the licence library would.
@@ -23,6 +33,78 @@ namespace WaterCost.Tests
         public static readonly string Server = Environment.GetEnvironmentVariable("WATERCOST_SQL_SERVER") ?? "127.0.0.1";
         public const string SqlUser = "sa", SqlPassword = "watercost";
         static bool signedIn;
+        /// <summary>A modal window left open this long with nobody answering it is closed, and its test fails.</summary>
+        public const int DialogSeconds = 30;
+        static readonly List<string> faults = new List<string>();
+        static System.Threading.Timer watchdog;
+        static Form waiting;
+        static DateTime since;
+
+        internal static void Begin()
+        {
+            if (watchdog == null)
+            {
+                // Mono ends the application on an exception in an event handler; here it fails the test instead.
+                Application.ThreadException += (sender, e) => Fault(e.Exception.ToString());
+                watchdog = new System.Threading.Timer(Watch, null, 1000, 1000);
+            }
+        }
+
+        /// <summary>Closes the windows the test left open (project windows, dialogs, forms), keeping the main
+        /// window, and fails the test with what went wrong out of its sight.</summary>
+        internal static void End()
+        {
+            foreach (Form f in new List<Form>(EachForm()))
+                if (!(f is FormMain) && (f.Visible || f.IsMdiChild) && !f.IsDisposed) f.Close();
+            Application.DoEvents();
+            string[] left;
+            lock (faults) { left = faults.ToArray(); faults.Clear(); }
+            if (FormMain.theMainForm.IsDisposed)
+            {
+                FormMain.theMainForm = (FormMain)Activator.CreateInstance(typeof(FormMain), true);
+                left = new List<string>(left) { "the main window was closed" }.ToArray();
+            }
+            if (left.Length > 0) throw new Xunit.Sdk.XunitException(string.Join(Environment.NewLine, left));
+        }
+
+        static void Fault(string what)
+        {
+            lock (faults) faults.Add(what);
+        }
+
+        static List<Form> EachForm()
+        {
+            List<Form> forms = new List<Form>();
+            for (int i = 0; i < 10; i++)
+                try { forms.Clear(); foreach (Form f in Application.OpenForms) forms.Add(f); break; }
+                catch (InvalidOperationException) { }   // opened or closed meanwhile
+            return forms;
+        }
+
+        /// <summary>The safety net: a modal window that stays open DialogSeconds is reported and closed, from
+        /// the top, so that its test fails instead of hanging.</summary>
+        static void Watch(object state)
+        {
+            Form bottom = null, top = null;
+            foreach (Form f in EachForm())
+                if (f.Modal && f.Visible && !f.IsDisposed) { top = f; if (bottom == null) bottom = f; }
+            lock (faults)
+            {
+                if (bottom != waiting) { waiting = bottom; since = DateTime.Now; return; }
+                if (bottom == null || DateTime.Now - since < TimeSpan.FromSeconds(DialogSeconds)) return;
+                if (faults.Count == 0 || !faults[faults.Count - 1].StartsWith("nobody answered"))
+                    faults.Add("nobody answered " + top.GetType().Name + " \"" + (MessageText(top) ?? top.Text) + "\" in " + DialogSeconds + " s");
+            }
+            try { top.BeginInvoke((MethodInvoker)delegate { top.DialogResult = DialogResult.Cancel; }); }
+            catch (InvalidOperationException) { }   // closed meanwhile
+        }
+
+        /// <summary>The text of a message box; null for other windows.</summary>
+        public static string MessageText(Form form)
+        {
+            FieldInfo text = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
+            return text == null ? null : (string)text.GetValue(form);
+        }
 
         public static LoginConfig Config(string user, string password)
         {
@@ -121,28 +203,38 @@ namespace WaterCost.Tests
         /// <paramref name="answer"/>. Returns the texts of the message boxes.</summary>
         public static List<string> Answer(DialogResult answer, Action click)
         {
-            return Answer(delegate(Form form) { form.DialogResult = answer; }, click);
+            return Answer(click, null, answer, answer);
         }
 
-        /// <summary>Runs what a click runs; each dialog or message box it opens is handed once to
-        /// <paramref name="user"/>, who works it as the user would. Returns the texts of the message boxes.</summary>
-        public static List<string> Answer(Action<Form> user, Action click)
+        /// <summary>Runs what a click runs while a user answers the modal windows it opens: a message box is read
+        /// and answered with <paramref name="messages"/>; another window is handed to <paramref name="user"/>
+        /// after the tick that finds it when <paramref name="later"/> (so that ticks go on, and find what it
+        /// opens, while the user works it), else in that tick; again while it stays open; one the user does
+        /// not take is answered with <paramref name="dialogs"/>. Returns the texts of the message boxes.</summary>
+        public static List<string> Answer(Action click, Func<Form, bool> user, DialogResult messages = DialogResult.OK,
+            DialogResult dialogs = DialogResult.Cancel, bool later = true)
         {
             List<string> texts = new List<string>();
-            List<Form> seen = new List<Form>();
+            List<Form> busy = new List<Form>();
             Timer timer = new Timer();
             timer.Interval = 50;
             timer.Tick += delegate
             {
-                foreach (Form form in Application.OpenForms)
-                    if (form.Modal && form.Visible && !seen.Contains(form))
-                    {
-                        seen.Add(form);
-                        FieldInfo text = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
-                        if (text != null) texts.Add((string)text.GetValue(form));
-                        user(form);
-                        break;
-                    }
+                Form top = null;
+                foreach (Form f in EachForm())
+                    if (f.Modal && f.Visible && !f.IsDisposed && f.DialogResult == DialogResult.None) top = f;
+                if (top == null || busy.Contains(top)) return;
+                string text = MessageText(top);
+                if (text != null) { texts.Add(text); top.DialogResult = messages; return; }
+                if (user == null) { top.DialogResult = dialogs; return; }
+                busy.Add(top);
+                MethodInvoker work = delegate
+                {
+                    try { if (!user(top) && top.Visible && !top.IsDisposed) top.DialogResult = dialogs; }
+                    catch (Exception e) { Fault(e.ToString()); top.DialogResult = DialogResult.Cancel; }
+                    finally { busy.Remove(top); }
+                };
+                if (later) top.BeginInvoke(work); else work();
             };
             timer.Start();
             try { click(); }

@@ -27,11 +27,7 @@ namespace WaterCost.Tests
         /// handler opens is seen too) and closed if the handler does not take it; message boxes are answered Yes.</summary>
         static List<string> Answering(Action action, Func<Form, bool> handler = null)
         {
-            return TheProgram.Answer(delegate(Form f)
-            {
-                if (f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance) != null) f.DialogResult = DialogResult.Yes;
-                else f.BeginInvoke((Action)delegate { if (handler == null || !handler(f)) f.Close(); });
-            }, action);
+            return TheProgram.Answer(action, handler, DialogResult.Yes);
         }
 
         /// <summary>Picks the norm code in 选择组成's 基础定额 tab (chapter, then a double-click on the norm) and presses 确定.</summary>
