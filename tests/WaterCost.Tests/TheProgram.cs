@@ -87,7 +87,7 @@ namespace WaterCost.Tests
         {
             Form bottom = null, top = null;
             foreach (Form f in EachForm())
-                if (f.Modal && f.Visible && !f.IsDisposed) { top = f; if (bottom == null) bottom = f; }
+                if (Waiting(f)) { top = f; if (bottom == null) bottom = f; }
             lock (faults)
             {
                 if (bottom != waiting) { waiting = bottom; since = DateTime.Now; return; }
@@ -97,6 +97,12 @@ namespace WaterCost.Tests
             }
             try { top.BeginInvoke((MethodInvoker)delegate { top.DialogResult = DialogResult.Cancel; }); }
             catch (InvalidOperationException) { }   // closed meanwhile
+        }
+
+        /// <summary>A message box or modal dialog waiting for its answer.</summary>
+        static bool Waiting(Form f)
+        {
+            return f.Visible && !f.IsDisposed && (f.Modal || MessageText(f) != null);
         }
 
         /// <summary>The text of a message box; null for other windows.</summary>
@@ -222,7 +228,7 @@ namespace WaterCost.Tests
             {
                 Form top = null;
                 foreach (Form f in EachForm())
-                    if (f.Modal && f.Visible && !f.IsDisposed && f.DialogResult == DialogResult.None) top = f;
+                    if (Waiting(f) && (f.DialogResult == DialogResult.None || MessageText(f) != null)) top = f;
                 if (top == null || busy.Contains(top)) return;
                 string text = MessageText(top);
                 if (text != null) { texts.Add(text); top.DialogResult = messages; return; }
