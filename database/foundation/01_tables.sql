@@ -41,6 +41,7 @@ CREATE TABLE FoundationRationDetail (
   Unit varchar(20) NULL,
   Amount decimal(18,4) NOT NULL DEFAULT 0,
   GljType int NOT NULL DEFAULT 2,
+  Team varchar(20) NULL,
   PRIMARY KEY (RationSort, RationCode, DetailCode))
 GO
 CREATE TABLE GljManual (

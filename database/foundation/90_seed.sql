@@ -102,3 +102,37 @@ INSERT INTO PriceMaterialDFSparaDetail (FldEle_ID, FldEle_Para, FldEle_Unit, Fld
   (1, '水泵台时总出水量', 'm3', 1000, '', 'CSL', 2), (2, '能量利用系数', '', 0.8, '', 'XS', 2), (3, '供水损耗率', '%', 8, '', 'SHL', 2),
   (1, '空压机台时总供风量', 'm3', 432, '', 'GFL', 3), (2, '能量利用系数', '', 0.75, '', 'XS', 3), (3, '供风损耗率', '%', 10, '', 'SHL', 3)
 GO
+INSERT INTO FoundationRationSort (RationSort, SortIndex, Name, Memo) VALUES (2, 2, '水利建筑工程预算定额', '示例定额库，人工与机械替换为概算定额的')
+GO
+INSERT INTO GljManual (RationSort, GljCode, Name, Spell, Unit, Grade, Price) VALUES (2, 'B0001', '普工', 'PG', '工时', 4, 3.04)
+GO
+INSERT INTO GljMachineSort (TreeID, RationSort, TreeCode, Name) VALUES (5, 2, '0001', '土石方机械')
+GO
+INSERT INTO GljMachine (RationSort, GljCode, TreeID, Name, Spell, Unit, GGName, GGNumeric, OneTotol, ThreeTotol) VALUES
+  (2, 'K1002', 5, '推土机', 'TTJ', '台时', '功率(kW)', 74, 19.0, 0)
+GO
+INSERT INTO FoundationRationChapter (TreeID, RationSort, TreeCode, Name, `Range`, Content) VALUES
+  (6, 2, '0001', '第一章 土方工程', '20001', ''), (7, 2, '00010001', '砂石垫层', '20001', '推土机摊铺砂垫层;')
+GO
+INSERT INTO FoundationRation (RationSort, RationCode, TreeID, Name, Spell, Unit, NumberSort, Number) VALUES (2, '20001', 7, '砂垫层', 'SDC', '100m3', '', 1)
+GO
+INSERT INTO FoundationRationDetail (RationSort, RationCode, DetailCode, Unit, Amount, GljType) VALUES
+  (2, '20001', 'B0001', '工时', 50, 1), (2, '20001', 'C00003', 'm3', 102, 2), (2, '20001', 'K1002', '台时', 2, 4)
+GO
+INSERT INTO GljReplace (OldRationSort, RationSort, GljCode, GljCodeNew, Number) VALUES (2, 1, 'B0001', 'A0004', 1.2)
+GO
+INSERT INTO GljMachine (RationSort, GljCode, TreeID, Name, Spell, Unit, GGName, GGNumeric, OneTotol, ThreeTotol) VALUES
+  (1, 'J3002', 3, '自卸汽车', 'ZXQC', '台时', '载重量(t)', 12, 30.5, 1.2)
+GO
+INSERT INTO GljMachineDetail (RationSort, GljCode, DetailCode, Amount, Type) VALUES (1, 'J3002', 'A0003', 1.3, 2), (1, 'J3002', 'C00006', 14.0, 2)
+GO
+INSERT INTO FoundationRationChapter (TreeID, RationSort, TreeCode, Name, `Range`, Content) VALUES
+  (8, 1, '00010003', '挖掘机挖装土自卸汽车运输', '10003', '挖掘机挖装自卸汽车运输;')
+GO
+INSERT INTO FoundationRation (RationSort, RationCode, TreeID, Name, Spell, Unit, NumberSort, Number) VALUES
+  (1, '10003', 8, '1m3挖掘机挖装土 自卸汽车运输1km', 'WJJWZT', '100m3', '', 1)
+GO
+INSERT INTO FoundationRationDetail (RationSort, RationCode, DetailCode, Unit, Amount, GljType, Team) VALUES
+  (1, '10003', 'A0004', '工时', 7, 1, NULL), (1, '10003', 'J1001', '台时', 1, 4, NULL),
+  (1, '10003', 'J3001', '台时', 9.5, 4, '自卸汽车'), (1, '10003', 'J3002', '台时', 6.5, 4, '自卸汽车')
+GO

@@ -30,10 +30,11 @@ BEGIN
      OR EXISTS (SELECT 1 FROM ProjPrice WHERE PriceID = p_PriceID AND TRIM(UserName) <> '' AND TRIM(UserName) <> IFNULL(p_UserName, '')) THEN
     SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = 'used';
   END IF;
-  DELETE FROM ProjRationDetail WHERE RationID IN (SELECT RationID FROM ProjPriceAndRation WHERE PriceID = p_PriceID)
+  CREATE TEMPORARY TABLE tmp_OwnRation AS SELECT RationID FROM ProjPriceAndRation WHERE PriceID = p_PriceID
     AND RationID NOT IN (SELECT RationID FROM ProjPriceAndRation WHERE PriceID <> p_PriceID);
-  DELETE FROM ProjRation WHERE RationID IN (SELECT RationID FROM ProjPriceAndRation WHERE PriceID = p_PriceID)
-    AND RationID NOT IN (SELECT RationID FROM ProjPriceAndRation WHERE PriceID <> p_PriceID);
+  DELETE FROM ProjRationDetail WHERE RationID IN (SELECT RationID FROM tmp_OwnRation);
+  DELETE FROM ProjRation WHERE RationID IN (SELECT RationID FROM tmp_OwnRation);
+  DROP TEMPORARY TABLE tmp_OwnRation;
   DELETE FROM ProjPriceAndRation WHERE PriceID = p_PriceID;
   DELETE FROM ProjPrice WHERE PriceID = p_PriceID;
 END
@@ -145,8 +146,9 @@ GO
 CREATE PROCEDURE GS_InsertRationDetail_Base(p_RationId int, p_RationSort int, p_RationCode varchar(20))
 BEGIN
   UPDATE ProjRation SET RationSort = p_RationSort, GljType = 128 WHERE RationID = p_RationId;
-  INSERT INTO ProjRationDetail (RationID, SmallOrder, GljCode, Unit, Price, LimitPrice, OldAmount, ChangeFormula, NewAmount, GljSort)
-  SELECT p_RationId, 0, f.DetailCode, IFNULL(g.Unit, f.Unit), IFNULL(g.Price, 0), IFNULL(g.LimitPrice, 0), f.Amount, '*1', f.Amount, IFNULL(g.GljSort, f.GljType)
+  INSERT INTO ProjRationDetail (RationID, SmallOrder, GljCode, Unit, Price, LimitPrice, OldAmount, ChangeFormula, NewAmount, GljSort, Team)
+  SELECT p_RationId, 0, f.DetailCode, IFNULL(g.Unit, f.Unit), IFNULL(g.Price, 0), IFNULL(g.LimitPrice, 0), f.Amount, '*1', IF(IFNULL(f.Team, '') = '', f.Amount, 0),
+    IFNULL(g.GljSort, f.GljType), f.Team
   FROM gsfoundation.FoundationRationDetail f LEFT JOIN GS_Glj g ON g.GljCode = f.DetailCode
   WHERE f.RationSort = p_RationSort AND f.RationCode = p_RationCode
   ORDER BY f.GljType, f.DetailCode;
