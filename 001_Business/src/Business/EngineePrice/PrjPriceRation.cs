@@ -342,6 +342,8 @@ namespace Business.EngineePrice
 				
 				this.InsertAppendRationDetail(this.InsertedAppendRationRows);
 				this.InsertSubPriceDetail(this.InsertedSubpriceRows);
+				this.InsertedAppendRationRows.Clear();
+				this.InsertedSubpriceRows.Clear();
 
 				#region 遍历sql，插入章节名称到施工方案列
 				string sql = "SELECT a.Content FROM {0}..FoundationRationChapter a INNER JOIN {0}..FoundationRation b ON a.TreeID = b.TreeID WHERE (b.RationCode = '{1}')";
