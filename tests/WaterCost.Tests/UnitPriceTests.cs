@@ -30,7 +30,13 @@ namespace WaterCost.Tests
             return TheProgram.Answer(delegate(Form f)
             {
                 if (f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance) != null) f.DialogResult = DialogResult.Yes;
-                else f.BeginInvoke((Action)delegate { if (handler == null || !handler(f)) f.Close(); });
+                else f.BeginInvoke((Action)delegate
+                {
+                    bool taken = false;
+                    try { taken = handler != null && handler(f); }
+                    catch (Exception e) { Console.WriteLine(f.Text + ": " + e); }
+                    if (!taken) f.Close();
+                });
             }, action);
         }
 
@@ -72,6 +78,263 @@ namespace WaterCost.Tests
             Answering(() => Click(win.m_PrjModule.m_prjPriceRationFoundation.TheGrid.UIElement.COMM_ADD),
                 f => PickNorm(f, chapter, code) || (change != null && change(f)));
             return win;
+        }
+
+        /// <summary>Picks the rows showing the codes in 选择组成's page (ctrl: its field, grid: that page's grid) by double-clicks, then 确定.</summary>
+        static bool Choose(Form f, string ctrl, string grid, params string[] codes)
+        {
+            if (!(f is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)) return false;
+            object page = TheProgram.Field<object>(f, ctrl);
+            PropertyInfo property = page.GetType().GetProperty(grid);
+            BaseGrid source = property != null ? (BaseGrid)property.GetValue(page, null) : TheProgram.Field<BaseGrid>(page, grid);
+            foreach (string code in codes)
+            {
+                source.Row = -1;
+                for (int r = source.Rows.Fixed; r < source.Rows.Count && source.Row < 0; r++)
+                    for (int c = 0; c < source.Cols.Count; c++)
+                        if (code == Convert.ToString(source[r, c])) { source.Row = r; break; }
+                if (source.Row < 0) throw new InvalidOperationException(code + " is not offered");
+                source.GetType().GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(source, new object[] { EventArgs.Empty });
+            }
+            ((Button)f.Controls.Find("ButtonOk", true)[0]).PerformClick();
+            return true;
+        }
+
+        /// <summary>The 工程单价 page's tab at index (0 建筑, 1 安装, 2 中间, 3 取费管理, 4 补充定额) shown.</summary>
+        static void ShowTab(FormItem win, int index)
+        {
+            TheProgram.Field<Crownwood.Magic.Controls.TabControl>(win.ctrlPrjEngineerMain, "CrownEngineerMain").SelectedIndex = index;
+            Application.DoEvents();
+        }
+
+        /// <summary>Clicks a grid cell with the mouse pointer over it, as the user's click raises the grid's Click.</summary>
+        static void ClickCell(BaseGrid grid, int row, int col)
+        {
+            grid.Row = row; grid.Col = col;
+            System.Drawing.Rectangle rc = grid.GetCellRect(row, col, true);
+            Cursor.Position = grid.PointToScreen(new System.Drawing.Point(rc.Left + 4, rc.Top + rc.Height / 2));
+            typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { EventArgs.Empty });
+            Application.DoEvents();
+        }
+
+        /// <summary>Clicks the row showing text in the drop-down list that a cell opened.</summary>
+        static void PickFromDropDown(string text)
+        {
+            foreach (Form f in Application.OpenForms)
+                if (f is FlexMultiColumnDropDown.MultiColumnDropDown)
+                {
+                    BaseGrid list = TheProgram.Field<BaseGrid>(f, "_flex");
+                    for (int r = 0; r < list.Rows.Count; r++)
+                        for (int c = 0; c < list.Cols.Count; c++)
+                            if (text == Convert.ToString(list[r, c])) list.Row = r;
+                    typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(list, new object[] { EventArgs.Empty });
+                    Application.DoEvents();
+                    return;
+                }
+            throw new InvalidOperationException("no drop-down list is open");
+        }
+
+        static string Query(FormItem win, string sql)
+        {
+            return Convert.ToString(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, sql));
+        }
+
+        /// <summary>选择定额 on a new unit price with norm 20001 taken from the second norm library; the
+        /// 替换定额 dialog is handed to replace, and the library choice is set back to the first.</summary>
+        static FormItem PriceWithOtherLibraryNorm(string project, Action<Business.Dialog.DlgInsertDetail.DlgRationReplace> replace)
+        {
+            FormItem win = OpenPricePage(project);
+            Click(win.m_PrjModule.m_prjPriceFoundation.TheGrid.UIElement.COMM_ADD);
+            ComboBox books = null;
+            Answering(() => Click(win.m_PrjModule.m_prjPriceRationFoundation.TheGrid.UIElement.COMM_ADD), f =>
+            {
+                var dlg = f as Business.Dialog.DlgInsertDetail.DlgRationReplace;
+                if (dlg != null) { replace(dlg); ((Button)f.Controls.Find("buttonOK", true)[0]).PerformClick(); return true; }
+                if (books != null) return Choose(f, "machineCtrl", "MachineGrid", "J1002");  // the replace dialog's picker
+                books = TheProgram.Field<ComboBox>(typeof(WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)
+                    .GetField("rationSelect", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null), "comboRationSort");
+                books.SelectedIndex = 1;
+                return PickNorm(f, "00010001", "20001");
+            });
+            books.SelectedIndex = 0;
+            return win;
+        }
+
+        static string Details(FormItem win)
+        {
+            return Query(win, "SELECT GROUP_CONCAT(CONCAT(GljCode, '=', NewAmount + 0e0) ORDER BY GljCode) FROM ProjRationDetail");
+        }
+
+        [Fact]
+        public void SupplementaryNormsAreBuiltAndEachBringsItsOwnResourcesIntoAUnitPrice()
+        {
+            FormItem win = OpenPricePage("补充定额");
+            ShowTab(win, 4);
+            var page = TheProgram.Field<WaterCost.Ixtator.PageControls.AppendRation.PappendRationCtrl>(win.ctrlPrjEngineerMain, "PappendRationCtrl");
+            BaseGrid norms = page.m_AppendRationMain, details = page.m_AppendRationDetail;
+            Click(norms.UIElement.COMM_ADD);
+            TheProgram.Type(norms, norms.Rows.Fixed, norms.ColFixed + Business.AppendRation.PrjAppendrationCols.ColName, "人工清理");
+            Answering(() => Click(details.UIElement.COMM_ADD), f => Choose(f, "manualCtrl", "GridManual", "A0003", "A0004"));
+            TheProgram.Type(details, details.Rows.Fixed, details.ColFixed + Business.AppendRation.PrjAppendrationDetailCols.ColAmount, "10");
+            Assert.Throws<InvalidOperationException>(() => TheProgram.Type(details, details.Rows.Fixed, details.ColFixed + Business.AppendRation.PrjAppendrationDetailCols.ColDetailCode, "A0001"));
+            Click(norms.UIElement.COMM_ADD);
+            Answering(() => Click(details.UIElement.COMM_ADD), f => Choose(f, "manualCtrl", "GridManual", "A0001"));
+            Assert.Equal("BC0001 人工清理,BC0002 ", Query(win, "SELECT GROUP_CONCAT(CONCAT(AppendRationCode, ' ', IFNULL(Name, '')) ORDER BY AppendRationCode) FROM AppendRation"));
+            Assert.Equal("BC0001A0003=10,BC0001A0004=1,BC0002A0001=1", Query(win, "SELECT GROUP_CONCAT(CONCAT(AppendRationCode, DetailCode, '=', Amount + 0e0) ORDER BY AppendRationCode, DetailCode) FROM AppendRationDetail"));
+            ShowTab(win, 0);
+            Click(win.m_PrjModule.m_prjPriceFoundation.TheGrid.UIElement.COMM_ADD);
+            Answering(() => Click(win.m_PrjModule.m_prjPriceRationFoundation.TheGrid.UIElement.COMM_ADD), f => Choose(f, "appendCtrl", "m_GridAppend", "BC0001", "BC0002"));
+            Assert.Equal("BC0001A0003=10,BC0001A0004=1,BC0002A0001=1", Query(win, "SELECT GROUP_CONCAT(CONCAT(r.RationCode, d.GljCode, '=', d.NewAmount + 0e0) ORDER BY r.RationCode, d.GljCode) "
+                + "FROM ProjRation r JOIN ProjRationDetail d ON d.RationID = r.RationID"));
+        }
+
+        [Fact]
+        public void ANormFromAnotherLibraryTakesTheStoredAndThePickedReplacements()
+        {
+            List<string> offered = new List<string>();
+            FormItem win = PriceWithOtherLibraryNorm("定额替换", dlg =>
+            {
+                BaseGrid g = dlg.m_GridMain;
+                for (int r = g.Rows.Fixed; r < g.Rows.Count; r++)
+                    offered.Add(Cell(g, r, Business.Dialog.DlgInsertDetail.PrjRationReplaceCols.GljCode) + ">" + Cell(g, r, Business.Dialog.DlgInsertDetail.PrjRationReplaceCols.GljCodeNew));
+                int row = RowOf(g, Business.Dialog.DlgInsertDetail.PrjRationReplaceCols.GljCode, "K1002"), col = g.ColFixed + Business.Dialog.DlgInsertDetail.PrjRationReplaceCols.GljCodeNew;
+                TheProgram.Click((C1.Win.C1FlexGrid.C1FlexGrid)g, row, col, false);
+                TheProgram.Click((C1.Win.C1FlexGrid.C1FlexGrid)g, row, col, true);
+                dlg.checkBoxSave.Checked = true;
+            });
+            try
+            {
+                Assert.Equal(new[] { "B0001>A0004", "K1002>" }, offered);  // the material C00003 is in both libraries
+                Assert.Equal("A0004=60,C00003=102,J1002=2", Details(win));  // 50 h of B0001 at 1.2
+                Assert.Equal("推土机摊铺砂垫层;", Cell(win.m_PrjModule.m_prjPriceFoundation.TheGrid, 1, PrjPriceCols.ConstructPlan));
+                Assert.Equal("J1002*1", Query(win, "SELECT CONCAT(GljCodeNew, '*', Number + 0e0) FROM GsFoundation..GljReplace WHERE OldRationSort = 2 AND RationSort = 1 AND GljCode = 'K1002'"));
+            }
+            finally { win.m_PrjModule.ExecuteNonQuery(System.Data.CommandType.Text, "DELETE FROM GsFoundation..GljReplace WHERE GljCode = 'K1002'"); }
+        }
+
+        [Fact]
+        public void AResourceOfAnotherLibraryLeftWithoutReplacementIsDropped()
+        {
+            FormItem win = PriceWithOtherLibraryNorm("定额替换缺", dlg => { });
+            Assert.Equal("A0004=60,C00003=102", Details(win));
+        }
+
+        [Fact]
+        public void AnIntermediatePriceIsPricedAndUsedInAnInstallationPrice()
+        {
+            FormItem win = OpenPricePage("中间单价");
+            ShowTab(win, 2);
+            BaseGrid semi = win.m_PrjModule.m_prjPriceSemi.TheGrid;
+            Click(semi.UIElement.COMM_ADD);
+            Answering(() => Click(win.m_PrjModule.m_prjPriceRationSemi.TheGrid.UIElement.COMM_ADD), f => PickNorm(f, "00040001", "40001"));
+            Edit(semi, 1, semi.ColFixed + PrjPriceCols.FeeSortID, 1);
+            object code = Cell(semi, 1, PrjPriceCols.PriceCode), price = Cell(semi, 1, PrjPriceCols.Price);
+            Assert.Equal("R0001", code);
+            ShowTab(win, 1);
+            BaseGrid install = win.m_PrjModule.m_prjPriceSetup.TheGrid, details = win.m_PrjModule.m_prjRationDetailSetup.TheGrid;
+            Click(install.UIElement.COMM_ADD);
+            Assert.Equal(1, install.Rows.Count - install.Rows.Fixed);
+            Assert.StartsWith("I", Convert.ToString(Cell(install, 1, PrjPriceCols.PriceCode)));
+            Answering(() => Click(win.m_PrjModule.m_prjPriceRationSetup.TheGrid.UIElement.COMM_ADD), f => PickNorm(f, "00010002", "10002"));
+            Answering(() => Click(details.UIElement.COMM_ADD), f => Choose(f, "semiPriceSelect", "m_GridSemiPrice", (string)code));
+            int row = RowOf(details, PrjRationFetailCols.GljCode, "R0001");
+            Assert.Equal(Math.Round(Convert.ToDouble(price), 4), Convert.ToDouble(Cell(details, row, PrjRationFetailCols.Price)), 4);
+            Assert.Equal(Business.Static.GljType.Semi, Convert.ToInt32(Cell(details, row, PrjRationFetailCols.GljSort)));
+            Assert.Equal("2", Query(win, "SELECT PriceSort FROM ProjPrice p JOIN ProjPriceAndRation r ON r.PriceID = p.PriceID JOIN ProjRationDetail d ON d.RationID = r.RationID WHERE d.GljCode = 'R0001'"));
+        }
+
+        [Fact]
+        public void ASubPriceIsCopiedOrLinkedIntoAnotherPrice()
+        {
+            FormItem win = PriceWithNorm("子单价", "00040001", "40001");
+            BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid, rations = win.m_PrjModule.m_prjPriceRationFoundation.TheGrid;
+            Edit(rations, rations.Rows.Count - 1, rations.ColFixed + PrjPriceRationCols.SubPrice, true);
+            Click(prices.UIElement.COMM_ADD);
+            Answering(() => Click(rations.UIElement.COMM_ADD), f => Choose(f, "subPriceSelect", "m_GridSubprice", "40001"));
+            Click(prices.UIElement.COMM_ADD);
+            Answering(() => Click(rations.UIElement.COMM_ADD), f =>
+            {
+                if (f is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail) TheProgram.Field<WaterCost.Ixtator.Dialog.DlgInsertDetail.SubpriceSelect>(f, "subPriceSelect").CheckBoxLink.Checked = true;
+                return Choose(f, "subPriceSelect", "m_GridSubprice", "40001");
+            });
+            // price 2 has a copy of the norm with its 8 resources; price 3 shares price 1's norm
+            Assert.Equal("1:1:8,2:2:8,3:1:8", Query(win, "SELECT GROUP_CONCAT(CONCAT(pr.PriceID, ':', pr.RationID, ':', (SELECT COUNT(*) FROM ProjRationDetail d WHERE d.RationID = pr.RationID)) "
+                + "ORDER BY pr.PriceID) FROM ProjPriceAndRation pr"));
+        }
+
+        [Fact]
+        public void AReplacedResourceKeepsItsAmountAndTakesTheNewPrice()
+        {
+            FormItem win = PriceWithNorm("替换人材机", "00010001", "10001");
+            BaseGrid details = win.m_PrjModule.m_prjRationDetailFoundation.TheGrid;
+            details.Row = RowOf(details, PrjRationFetailCols.GljCode, "A0004");
+            Answering(() => Click(details.UIElement.COMM_REPLACE), f => Choose(f, "manualCtrl", "GridManual", "A0003"));
+            int row = RowOf(details, PrjRationFetailCols.GljCode, "A0003");
+            Assert.Equal(78.2m, Convert.ToDecimal(Cell(details, row, PrjRationFetailCols.NewAmount)));
+            Assert.Equal(5.62m, Convert.ToDecimal(Cell(details, row, PrjRationFetailCols.Price)));
+            Assert.Equal("A0001=1.6,A0003=78.2", Details(win));
+        }
+
+        [Fact]
+        public void FactorsScaleOnlyTheTickedKindsOfResources()
+        {
+            FormItem win = PriceWithNorm("系数", "00010002", "10002");
+            var bar = TheProgram.Find<C1.Win.C1Command.C1ToolBar>(TheProgram.Field<Control>(TheProgram.Field<Control>(win.ctrlPrjEngineerMain, "PEngineePrice"), "pnlRationDetail"), b => true);
+            Answering(() => TheProgram.Press(bar, "系数"), f =>
+            {
+                var dlg = (Business.Dialog.EngineePrice.RationXsSetup)f;
+                dlg.checkManual.Checked = true;
+                TheProgram.Field<TextBox>(dlg, "textManual").Text = "1.1";
+                TheProgram.Field<TextBox>(dlg, "textMachine").Text = "2";
+                ((Button)f.Controls.Find("buttonOK", true)[0]).PerformClick();
+                return true;
+            });
+            Assert.Equal("A0001=0.22,A0004=5.94,J1001=1.05,J1002=0.53", Details(win));
+            Assert.Equal("*1.1", Query(win, "SELECT ChangeFormula FROM ProjRationDetail WHERE GljCode = 'A0004'"));
+        }
+
+        [Fact]
+        public void ATeamCountsOnlyTheMemberPickedFromItsList()
+        {
+            FormItem win = PriceWithNorm("班组", "00010003", "10003");
+            BaseGrid details = win.m_PrjModule.m_prjRationDetailFoundation.TheGrid;
+            Assert.Equal("A0004=7,J1001=1,J3001=0,J3002=0", Details(win));
+            ClickCell(details, RowOf(details, PrjRationFetailCols.GljCode, "J3001"), details.ColFixed + PrjRationFetailCols.Name);
+            PickFromDropDown("J3002");
+            Assert.Equal("A0004=7,J1001=1,J3001=0,J3002=6.5", Details(win));
+            Assert.True((bool)Cell(details, RowOf(details, PrjRationFetailCols.GljCode, "J3002"), PrjRationFetailCols.CalState));
+        }
+
+        [Fact]
+        public void FeeFormulasAreWrittenInTheFormulaEditorWhichRefusesUnknownNames()
+        {
+            FormItem win = OpenPricePage("取费公式");
+            ShowTab(win, 3);
+            object ctrl = TheProgram.Field<object>(win.ctrlPrjEngineerMain, "FetchFeeCtrl");
+            BaseGrid tree = TheProgram.Field<BaseGrid>(ctrl, "m_FetchFeeTree");
+            int row = RowOf(tree, Business.FetchFee.PrjFetchFeedetailCols.ColName, "利润"), col = tree.ColFixed + Business.FetchFee.PrjFetchFeedetailCols.ColCalBase;
+            bool refused = false;
+            TheProgram.Click((C1.Win.C1FlexGrid.C1FlexGrid)tree, row, col, false);
+            List<string> said = Answering(() => TheProgram.Click((C1.Win.C1FlexGrid.C1FlexGrid)tree, row, col, true), f =>
+            {
+                TheProgram.Field<TextBox>(f, "txtFormula").Text = "直接费+管理费";
+                TheProgram.Field<Button>(f, "btnok").PerformClick();
+                refused = f.Visible;
+                TheProgram.Field<TextBox>(f, "txtFormula").Text = "直接费";
+                TheProgram.Field<Button>(f, "btnok").PerformClick();
+                return true;
+            });
+            Assert.True(refused);
+            Assert.Equal(new[] { "公式不正确，请检查！" }, said);
+            Assert.Equal("直接费", Query(win, "SELECT CalBase FROM ItemFetchFee WHERE FeeSortID = 1 AND Name = '利润'"));
+            Answering(() => TheProgram.Field<Button>(ctrl, "btnSetFormula").PerformClick(), f =>
+            {
+                TheProgram.Field<TextBox>(f, "txtFormula").Text = "直接费+利润+税金";
+                TheProgram.Field<Button>(f, "btnok").PerformClick();
+                return true;
+            });
+            Assert.Equal("直接费+利润+税金", Query(win, "SELECT CalFormula FROM ItemFetchFeeSort WHERE FeeSortID = 1"));
+            Assert.Equal("直接费+利润+税金", TheProgram.Field<TextBox>(ctrl, "txtFormual").Text);
         }
 
         [Fact]
