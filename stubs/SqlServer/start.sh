@@ -9,7 +9,7 @@ export WATERCOST_DATA="${WATERCOST_DATA:-$root/.data}"
 export WATERCOST_MARIADB_PORT="${WATERCOST_MARIADB_PORT:-3307}"
 export WATERCOST_SQL_PORT="${WATERCOST_SQL_PORT:-1433}"
 pw="${WATERCOST_SA_PASSWORD:-watercost}"
-D="$WATERCOST_DATA"; mkdir -p "$D/files"
+D="$WATERCOST_DATA"; mkdir -p "$D/files" "$D/tmp"
 export WATERCOST_MARIADB_SOCKET="$D/mariadb.sock"
 alive() { [ -f "$1" ] && kill -0 "$(cat "$1")" 2>/dev/null; }
 userarg=(); [ "$(id -u)" = 0 ] && userarg=(--user=root)
@@ -21,7 +21,7 @@ if ! alive "$D/mariadb.pid"; then
       --auth-root-authentication-method=socket >"$D/install.log" 2>&1
   fi
   mariadbd --no-defaults "${userarg[@]}" --datadir="$D/mariadb" --socket="$WATERCOST_MARIADB_SOCKET" \
-    --pid-file="$D/mariadb.pid" --log-error="$D/mariadb.err" --port="$WATERCOST_MARIADB_PORT" \
+    --pid-file="$D/mariadb.pid" --tmpdir="$D/tmp" --log-error="$D/mariadb.err" --port="$WATERCOST_MARIADB_PORT" \
     --skip-networking=0 --bind-address=127.0.0.1 --lower_case_table_names=1 --sql_mode=MSSQL \
     --character-set-server=utf8mb4 --collation-server=utf8mb4_general_ci \
     --log-bin-trust-function-creators=1 --max-allowed-packet=256M >/dev/null 2>&1 &

@@ -34,9 +34,9 @@ namespace WaterCost.Tests
             Pick(grid, grid.Rows.Fixed);
             Assert.Empty(TheProgram.Answer(DialogResult.OK, () => TheProgram.Press((ToolStrip)grid.UserData4, "下级插入")));
             int row = grid.Row;
-            TheProgram.Type(grid, row, c + PrjStepGysCols.colName, name);
-            TheProgram.Type(grid, row, c + PrjStepGysCols.colUnit, unit);
-            TheProgram.Type(grid, row, c + PrjStepGysCols.colCalBase, quantity);
+            TheProgram.Edit(grid, row, c + PrjStepGysCols.colName, name);
+            TheProgram.Edit(grid, row, c + PrjStepGysCols.colUnit, unit);
+            TheProgram.Edit(grid, row, c + PrjStepGysCols.colCalBase, quantity);
             Pick(grid, row);
             return row;
         }
@@ -77,9 +77,9 @@ namespace WaterCost.Tests
                 Pick(grid, grid.Rows.Fixed);
                 Assert.Empty(TheProgram.Answer(DialogResult.OK, () => TheProgram.Press((ToolStrip)grid.UserData4, "下级插入")));
                 int row = grid.Row;
-                TheProgram.Type(grid, row, c + PrjStepGysCols.colName, "土方开挖");
-                TheProgram.Type(grid, row, c + PrjStepGysCols.colUnit, "m3");
-                TheProgram.Type(grid, row, c + PrjStepGysCols.colCalBase, "120");
+                TheProgram.Edit(grid, row, c + PrjStepGysCols.colName, "土方开挖");
+                TheProgram.Edit(grid, row, c + PrjStepGysCols.colUnit, "m3");
+                TheProgram.Edit(grid, row, c + PrjStepGysCols.colCalBase, "120");
                 Assert.Equal("00010001", grid[row, c + PrjStepGysCols.colTreeCode]);
                 Assert.Equal(120m, Scalar(win, "SELECT Amount FROM ProjTable WHERE Name = '土方开挖' AND SortID = 1 AND TreeCode = '00010001'"));
             }
@@ -249,7 +249,7 @@ namespace WaterCost.Tests
                 ToolStrip bar = (ToolStrip)grid.UserData4;
                 win.ctrlStepGYS.checkBoxRealTime.Checked = true;   // 实时计算
                 int row = AddLeaf(win, grid, "水轮机", "台", "2");
-                TheProgram.Type(grid, row, grid.ColFixed + PrjStepGysCols.colFixturePrice, "1000");
+                TheProgram.Edit(grid, row, grid.ColFixed + PrjStepGysCols.colFixturePrice, "1000");
                 TheProgram.Press(bar, "同级插入");
                 ToolStripDropDownItem fees = null;
                 foreach (ToolStripItem item in bar.Items)
@@ -301,11 +301,11 @@ namespace WaterCost.Tests
                     {
                         C1.Win.C1FlexGrid.C1FlexGrid types = TheProgram.Find<C1.Win.C1FlexGrid.C1FlexGrid>(form, x => true);
                         TheProgram.Find<Button>(form, b => b.Text == "新建").PerformClick();
-                        TheProgram.Type(types, types.Rows.Count - 1, 3, "围堰工程");
+                        TheProgram.Edit(types, types.Rows.Count - 1, 3, "围堰工程");
                         types.Row = types.Rows.Count - 1;
                         TheProgram.Find<Button>(form, b => b.Text == "确定").PerformClick();
                     });
-                }, () => TheProgram.Type(grid, row, grid.ColFixed + PrjStepGysCols.colTypeName, "..."));
+                }, () => TheProgram.Edit(grid, row, grid.ColFixed + PrjStepGysCols.colTypeName, "..."));
                 Assert.Equal(6m, System.Convert.ToDecimal(Scalar(win, "SELECT SmallOrder FROM PriceType WHERE TypeName = '围堰工程'")));
                 Assert.Equal(6, Scalar(win, "SELECT TypeName FROM ProjTable WHERE Name = '围堰填筑'"));
             }

@@ -113,9 +113,9 @@ namespace WaterCost.Tests
                 Application.RaiseIdle(EventArgs.Empty);
                 TheProgram.Answer(DialogResult.OK, () => TheProgram.Press(grid.UIElement.COMM_TREETOOLBAR, "下级插入"));
                 int row = grid.Row;
-                TheProgram.Type(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colname, "房屋补偿");
-                TheProgram.Type(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colamount, "3");
-                TheProgram.Type(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colprice, "12.5");
+                TheProgram.Edit(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colname, "房屋补偿");
+                TheProgram.Edit(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colamount, "3");
+                TheProgram.Edit(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colprice, "12.5");
                 Assert.Equal(37.5m, Scalar(win, "SELECT Totol FROM ProjMoneyPeopleMove WHERE Name = '房屋补偿'"));
                 Assert.Equal(37.5m, Scalar(win, "SELECT Totol FROM ProjMoneyPeopleMove WHERE TreeCode = '0001'"));
             }
@@ -168,7 +168,7 @@ namespace WaterCost.Tests
             {
                 ((CheckBox)((Control[])win.m_PrjModule.m_prjMoneyFinal.TheGrid.UserData4)[0]).Checked = true;
                 BaseGrid grid = win.m_PrjModule.m_prjMoneyFinal.TheGrid;
-                TheProgram.Type(grid, grid.Rows.Fixed + 4, grid.ColFixed + PrjMoneyFinalCol.colYP1, "50");
+                TheProgram.Edit(grid, grid.Rows.Fixed + 4, grid.ColFixed + PrjMoneyFinalCol.colYP1, "50");
                 Press("计算当前(&C)");
                 Assert.Equal(50m, Total(grid, 4));
                 Assert.Equal(1205m, Total(grid, 5));

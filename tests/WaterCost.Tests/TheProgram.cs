@@ -12,6 +12,9 @@ using WaterCost.Ixtator;
 using WaterCost.Ixtator.Dialog;
 using WaterCost.Ixtator.Struct;
 
+// The tests drive one program's windows on one UI thread: test classes must not run in parallel.
+[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
+
 namespace WaterCost.Tests
 {
     /// <summary>
@@ -169,18 +172,6 @@ namespace WaterCost.Tests
             foreach (ToolStripItem item in bar.Items)
                 if (item.Text == text) { item.PerformClick(); Application.DoEvents(); return; }
             throw new ArgumentException("no button " + text);
-        }
-
-        /// <summary>Types <paramref name="text"/> into a grid cell and presses Enter, as the user edits.</summary>
-        public static void Type(C1.Win.C1FlexGrid.C1FlexGrid grid, int row, int col, string text)
-        {
-            grid.Row = row; grid.Col = col;
-            MethodInfo start = typeof(C1.Win.C1FlexGrid.C1FlexGridBase).GetMethod("StartEditing", BindingFlags.NonPublic | BindingFlags.Instance);
-            if (!(bool)start.Invoke(grid, new object[] { row, col, null, false })) throw new InvalidOperationException("cell " + row + "," + col + " is not editable");
-            foreach (Control c in grid.Controls)
-                if (c.Visible && (c is TextBox || c is ComboBox)) c.Text = text;
-            grid.FinishEditing();
-            Application.DoEvents();
         }
 
         /// <summary>Clicks a grid cell with the mouse; <paramref name="button"/> clicks its cell button at the right edge.</summary>

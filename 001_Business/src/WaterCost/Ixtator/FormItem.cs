@@ -86,6 +86,8 @@ namespace WaterCost.Ixtator
 
 		protected override void Dispose( bool disposing )
 		{
+			// Mono disposes a closed MDI child twice; the second call has nothing left to release.
+			if (IsDisposed) return;
 			if (disposing)
 			{
 				if (components != null)
