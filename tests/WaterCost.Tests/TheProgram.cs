@@ -12,9 +12,6 @@ using WaterCost.Ixtator;
 using WaterCost.Ixtator.Dialog;
 using WaterCost.Ixtator.Struct;
 
-// The tests drive one program's windows on one UI thread: test classes must not run in parallel.
-[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
-
 namespace WaterCost.Tests
 {
     /// <summary>
