@@ -113,7 +113,6 @@ Public Class ReportProjTableMMFixture
                             End If
 
                             SortId = JRow("Sortid")
-                            CurRepeatIndex = CurRepeatIndex + 1
                             '插入标题
                             ReportCommon.InsertCopy(Cell, CurSheet, CurRepeatIndex, -1, hd, Hn, RowCount, ColCount, True)
 

@@ -208,7 +208,9 @@ CREATE TABLE PriceMaterial (
   Price decimal(18,4) NOT NULL DEFAULT 0, LimitPrice decimal(18,4) NOT NULL DEFAULT 0,
   driveSortID int NOT NULL DEFAULT -1, driveSortFee decimal(18,4) NOT NULL DEFAULT 0, driveSortFeename varchar(100) NULL,
   IsMainMaterial bit NOT NULL DEFAULT 0, MasterGive bit NOT NULL DEFAULT 0, NotAdjust bit NOT NULL DEFAULT 0,
-  Memo varchar(200) NULL, OrderPrice decimal(18,4) NOT NULL DEFAULT 0, AllowDelete bit NOT NULL DEFAULT 0, Used bit NOT NULL DEFAULT 0)
+  Memo varchar(200) NULL, OrderPrice decimal(18,4) NOT NULL DEFAULT 0,
+  -- Kept out of SELECT *: the material price reports take every column after the 15th for a price formula item.
+  AllowDelete bit NOT NULL DEFAULT 0 INVISIBLE, Used bit NOT NULL DEFAULT 0 INVISIBLE)
 GO
 CREATE TABLE PriceMaterialCalFormula (
   ItemID int NOT NULL AUTO_INCREMENT PRIMARY KEY,

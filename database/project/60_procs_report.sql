@@ -58,17 +58,19 @@ CREATE PROCEDURE PR_Report_TableSumGLj(p_TreeID int)
 CALL GS_Report_GljAmount(p_TreeID)
 GO
 CREATE PROCEDURE PR_Report_SumProjPriceOnePrice(p_PriceID int)
-SELECT d.GljCode AS gljcode, MAX(g.Name) AS name, MAX(d.Unit) AS unit, MAX(d.Price) AS price, MAX(d.GljSort) AS GljSort, SUM(pr.Amount * d.NewAmount) AS amount,
-  ROUND(SUM(pr.Amount * d.NewAmount * d.Price), 4) AS total
-FROM ProjPriceAndRation pr JOIN ProjRationDetail d ON d.RationID = pr.RationID LEFT JOIN GS_Glj g ON g.GljCode = d.GljCode
-WHERE pr.PriceID = p_PriceID GROUP BY d.GljCode ORDER BY MAX(d.GljSort), d.GljCode
+SELECT ROUND(IFNULL(SUM(pr.Amount * d.NewAmount * m.OneTotol), 0), 4) AS total, '机械使用费' AS name
+FROM ProjPriceAndRation pr JOIN ProjRationDetail d ON d.RationID = pr.RationID JOIN PriceMachine m ON m.GljCode = d.GljCode
+WHERE pr.PriceID = p_PriceID
 GO
 CREATE PROCEDURE PR_Report_totalGys()
-SELECT SortID, SortCode, SortName, SortTotal, SortFixtureTotal, SortTotal + SortFixtureTotal AS Total,
+SELECT SortID, SortCode, SortName, SortName AS name, CASE WHEN SortID < 5 THEN SortTotal ELSE 0 END AS JaTotal, SortFixtureTotal AS SbTotal,
+  CASE WHEN SortID = 5 THEN SortTotal ELSE 0 END AS DlTotal, SortTotal, SortFixtureTotal, SortTotal + SortFixtureTotal AS Total,
   CASE WHEN (SELECT SUM(SortTotal + SortFixtureTotal) FROM ProjTableSort) > 0
     THEN ROUND((SortTotal + SortFixtureTotal) * 100 / (SELECT SUM(SortTotal + SortFixtureTotal) FROM ProjTableSort), 2) ELSE 0 END AS Percent
 FROM ProjTableSort ORDER BY SortID
 GO
 CREATE PROCEDURE PR_Report_FinalAll()
-SELECT TreeID, Code, Name, Total, Memo FROM PrjMoneyFinal ORDER BY TreeID
+SELECT f.TreeID, f.Code, f.Name, IF(f.TreeID = 1, s.Ja, 0) AS JaTotal, IF(f.TreeID = 1, s.Sb, 0) AS SbTotal, IF(f.TreeID = 1, s.Dl, 0) AS DlTotal, f.Total, f.Memo
+FROM PrjMoneyFinal f CROSS JOIN (SELECT SUM(IF(SortID < 5, SortTotal, 0)) AS Ja, SUM(SortFixtureTotal) AS Sb, SUM(IF(SortID = 5, SortTotal, 0)) AS Dl FROM ProjTableSort) s
+ORDER BY f.TreeID
 GO

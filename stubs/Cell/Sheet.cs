@@ -158,8 +158,8 @@ namespace AxCELL50Lib
 
 		public Area Clip(Area a)
 		{
-			Area b = new Area(Math.Max(1, a.C1), Math.Max(1, a.R1), Math.Min(Cols.Count - 1, a.C2), Math.Min(Rows.Count - 1, a.R2));
-			return (b.C1 > b.C2 || b.R1 > b.R2 || a.C2 < 1 || a.R2 < 1) ? null : b;
+			int c1 = Math.Max(1, a.C1), r1 = Math.Max(1, a.R1), c2 = Math.Min(Cols.Count - 1, a.C2), r2 = Math.Min(Rows.Count - 1, a.R2);
+			return (c1 > c2 || r1 > r2) ? null : new Area(c1, r1, c2, r2);
 		}
 
 		/// <summary>Inserts n rows before row at (at = RowCount appends); new rows take the format and height of the row above.</summary>
