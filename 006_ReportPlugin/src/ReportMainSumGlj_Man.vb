@@ -126,8 +126,8 @@ Public Class ReportMainSumGlj_Man
                 CurRow = RecCount
                 For Each projectRow As DataRow In DtProject.Rows ' 取得各行
 
-                    ' A False from PBAdd leaves the function at once with its default value False.
-                    If Not pb.PBAdd(1) Then Exit Function
+                    ' A True from PBAdd (the user stopped) leaves the function at once with its default value False.
+                    If pb.PBAdd(1) Then Exit Function
                     priceID = Val(projectRow("PriceId") & "")
                     ' The treeId column, not sortid, is what the summing procedure receives.
                     SortID = Val(projectRow("treeId") & "")

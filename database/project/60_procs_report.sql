@@ -38,7 +38,7 @@ SELECT TreeID, SortID, TreeCode, Code, Name, GGxh, Unit, Amount, FixturePrice, P
 FROM ProjTable WHERE SortID = p_sortid ORDER BY TreeCode
 GO
 CREATE PROCEDURE PR_Report_SelGLj(p_Key varchar(50), p_Flag int, p_Lx int)
-SELECT GljCode AS gljcode, Name AS name, Unit AS unit, Price AS price, GljSort FROM GS_Glj
+SELECT GljSort, GljCode AS gljcode, Name AS name, Unit AS unit, Price AS price FROM GS_Glj
 WHERE (IFNULL(p_Key, '') = '' OR GljCode LIKE CONCAT('%', p_Key, '%') OR Name LIKE CONCAT('%', p_Key, '%'))
   AND (IFNULL(p_Lx, 0) = 0 OR GljSort & p_Lx <> 0)
 ORDER BY GljSort, GljCode

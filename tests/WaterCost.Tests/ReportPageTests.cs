@@ -1,0 +1,478 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.IO;
+using System.Reflection;
+using System.Text;
+using System.Windows.Forms;
+using AxCELL50Lib;
+using Business;
+using Business.DataAccess.PrjReport.ReportClass;
+using Business.PageControls.Report;
+using C1.Win.C1Command;
+using WaterCost.Ixtator;
+using Xunit;
+
+namespace WaterCost.Tests
+{
+    /// <summary>
+    /// The 报表输出 page (jobs 84–92) and reports 1.1–2.8 (jobs 93–109), on a project holding one
+    /// unit price of each kind, used in the estimate lists, the annual investment and the money flow.
+    /// </summary>
+    public class ReportPageTests
+    {
+        const string Seed = @"INSERT INTO ProjRation (RationID, RationCode, Name, Unit) VALUES (1, '10001', '人工挖土方', '100m3');
+INSERT INTO ProjRationDetail (RationID, GljCode, Unit, Price, NewAmount, GljSort) VALUES (1, 'A0003', '工时', 5.62, 200, 1), (1, 'C00001', 't', 300, 2, 2), (1, 'J1001', '台时', 117.824, 3, 4);
+INSERT INTO ProjPrice (PriceID, PriceCode, Name, Unit, Price, FeeSortID, PriceSort) VALUES (1, 'J001', '土方开挖', '100m3', 2582.8, 1, 1), (2, 'I001', '水轮机安装', '台', 2582.8, 2, 2);
+INSERT INTO ProjPriceAndRation (PriceID, RationID, Amount) VALUES (1, 1, 1), (2, 1, 1);
+INSERT INTO ProjTable (SortID, TreeCode, Code, Name, Unit, Amount, PriceID, PriceCode, Price, Total, TypeName, FixturePrice, FixtureTotal) VALUES
+  (1, '00010001', '1', '坝基开挖', 'm3', 1000, 1, 'J001', 25.83, 25830, 1, 0, 0), (2, '00010001', '1', '水轮机', '台', 2, 2, 'I001', 2582.8, 5165.6, 0, 80000, 160000),
+  (3, '00010001', '1', '弧形闸门', 't', 50, 2, 'I001', 2582.8, 129140, 0, 12000, 600000), (4, '00010001', '1', '导流洞', 'm', 300, 1, 'J001', 25.83, 7749, 1, 0, 0),
+  (5, '00010001', '1', '工程建设监理费', '元', 1, -1, NULL, 0, 88000, 0, 0, 0);
+UPDATE ProjTableSort SET SortTotal = CASE SortID WHEN 1 THEN 25830 WHEN 2 THEN 5165.6 WHEN 3 THEN 129140 WHEN 4 THEN 7749 ELSE 88000 END,
+  SortFixtureTotal = CASE SortID WHEN 2 THEN 160000 WHEN 3 THEN 600000 ELSE 0 END;
+INSERT INTO ProjTableYear (SortID, TreeID, TreeCode, Code, Name, TotalMoney, YP1) VALUES (1, 1, '0001', '一', '主体建筑工程', 25830, 25830);
+UPDATE PrjMoneyFinal SET Total = 1015884.6, YP1 = 1015884.6 WHERE TreeID = 1;
+INSERT INTO ProjMoneyFlowdetail (SortID, TreeID, TreeCode, MoneySort, Code, Name, TotalMoney, YP1) VALUES (1, 1, '0001', 1, '一', '建筑工程', 25830, 25830);
+UPDATE PriceMaterial SET OrderPrice = 280, driveSortFee = 20 WHERE GljCode = 'C00001';
+UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
+
+        static PrjModule project;
+
+        static PrjModule Project
+        {
+            get
+            {
+                if (project == null) { project = GridPages.Open("报表工程"); Fill(project); }
+                return project;
+            }
+        }
+
+        static void Fill(PrjModule module)
+        {
+            foreach (string sql in Seed.Split(';')) module.ExecuteNonQuery(CommandType.Text, sql);
+        }
+
+        /// <summary>Runs action; each modal window it opens is given to answer (message boxes are answered OK). Returns their texts.</summary>
+        public static List<string> Answering(Action<Form> answer, Action action)
+        {
+            List<string> seen = new List<string>();
+            List<Form> done = new List<Form>();
+            Timer timer = new Timer();
+            timer.Interval = 50;
+            timer.Tick += delegate
+            {
+                foreach (Form f in Application.OpenForms)
+                {
+                    if (!f.Visible || !f.Modal || done.Contains(f)) continue;
+                    done.Add(f);
+                    FieldInfo text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
+                    seen.Add(text != null ? (string)text.GetValue(f) : f.Text);
+                    if (text != null) f.DialogResult = DialogResult.OK; else answer(f);
+                    break;
+                }
+            };
+            timer.Start();
+            try { action(); }
+            finally { timer.Stop(); timer.Dispose(); }
+            return seen;
+        }
+
+        static T Find<T>(Control c, string name) where T : Control
+        {
+            foreach (Control k in c.Controls)
+            {
+                if (k is T && (k.Name == name || k.Text.StartsWith(name))) return (T)k;
+                T found = Find<T>(k, name);
+                if (found != null) return found;
+            }
+            return null;
+        }
+
+        internal static Action<Form> Press(string button)
+        {
+            return f => Find<Button>(f, button).PerformClick();
+        }
+
+        /// <summary>The sheet's rows as "a|b|c" lines, empty rows left out.</summary>
+        static string Text(AxCell cell)
+        {
+            StringBuilder sb = new StringBuilder();
+            for (int r = 1; r < cell.GetRows(0); r++)
+            {
+                string line = "";
+                for (int c = 1; c < cell.GetCols(0); c++) line += (c > 1 ? "|" : "") + cell.GetCellString(c, r, 0);
+                if (line.Trim('|').Length > 0) sb.Append(line).Append('\n');
+            }
+            return sb.ToString();
+        }
+
+        static ReportBase Report(PrjModule module, string name)
+        {
+            foreach (ReportBase r in ReportUtility.GetReportList(Application.StartupPath + @"\Reports", module))
+                if (r.ToString() == name) return r;
+            throw new InvalidOperationException(name + " is not in the list");
+        }
+
+        /// <summary>The report generated as ReportControl.LoadReport does: template opened, WriteWorkSheet over all its sheets.</summary>
+        static string Generate(string name, Action<Form> answer = null)
+        {
+            ReportBase r = Report(Project, name);
+            Form host = new Form();
+            AxCell cell = new AxCell { Dock = DockStyle.Fill };
+            host.Controls.Add(cell);
+            host.Show();
+            Assert.True(cell.OpenFile(r.TempletFileFullName, "") >= 0);
+            bool ok = false;
+            Answering(answer ?? (f => f.Close()), () => ok = r.WriteWorkSheet(cell, 0, cell.GetTotalSheets() - 1));
+            Assert.True(ok);
+            string text = Text(cell);
+            host.Close();
+            return text;
+        }
+
+        #region the page
+        static FormItem window;
+        static ReportControl page;
+
+        /// <summary>The project window of a filled project, on its 报表输出 page.</summary>
+        static ReportControl Page()
+        {
+            if (page == null)
+            {
+                window = TheProgram.OpenWindow("报表页面");
+                Fill(window.m_PrjModule);
+                window.tabControl.SelectedIndex = 5;
+                page = window.ctrlReport;
+            }
+            return page;
+        }
+
+        static AxCell Cell { get { return TheProgram.Field<AxCell>(Page(), "cell_Report"); } }
+
+        static BaseTree Tree { get { return TheProgram.Field<BaseTree>(Page(), "m_ReportSort"); } }
+
+        /// <summary>Clicks a report in the 报表类型 tree; a double click regenerates it.</summary>
+        static List<string> Choose(string report, bool twice = false, Action<Form> answer = null)
+        {
+            BaseTree tree = Tree;
+            int row = GridPages.RowOf(tree, 0, report);
+            Assert.True(row > 0, report + " is not in the tree");
+            return Answering(answer ?? (f => f.Close()), () =>
+            {
+                tree.Row = tree.Rows.Fixed;
+                tree.Row = row;
+                if (twice) typeof(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(tree, new object[] { EventArgs.Empty });
+            });
+        }
+
+        /// <summary>A button of the page's 报表 tool bar.</summary>
+        static C1Command Command(string text)
+        {
+            foreach (Control c in TheProgram.Field<Panel>(Page(), "pnlReportdetail").Controls)
+                if (c is C1ToolBar)
+                    foreach (C1CommandLink link in ((C1ToolBar)c).CommandLinks)
+                        if (link.Command.Text == text) return link.Command;
+            throw new InvalidOperationException(text + " is not on the tool bar");
+        }
+
+        static List<string> Click(string command, Action<Form> answer = null)
+        {
+            return Answering(answer ?? (f => f.Close()), () => TheProgram.Click(Command(command)));
+        }
+
+        [Fact]
+        public void TheTreeListsTheReportsByCategoryAndAClickShowsOne()
+        {
+            BaseTree tree = Tree;
+            Assert.Equal("1、概算表", tree[tree.Rows.Fixed, 1]);
+            Assert.Equal("1.1、工程概算总表", tree[tree.Rows.Fixed + 1, 1]);
+            Assert.True(GridPages.RowOf(tree, 0, "2、概算附表") > GridPages.RowOf(tree, 0, "1.9、资金流量表"));
+            Choose("1.3、建筑工程概算表");
+            Assert.Contains("坝基开挖|m3|1000.00|25.83|25830.00", Text(Cell));
+            // A category row leaves the shown report as it is.
+            Choose("2、概算附表");
+            Assert.Contains("坝基开挖", Text(Cell));
+        }
+
+        [Fact]
+        public void ASavedReportIsShownAgainUntilItIsRegenerated()
+        {
+            Choose("1.6、施工临时工程概算表");
+            Cell.SetCellString(2, 2, 0, "改过的表头");
+            Click("保存");
+            Choose("1.7、独立费用概算表");
+            Choose("1.6、施工临时工程概算表");
+            Assert.Contains("改过的表头", Text(Cell));
+            Assert.NotNull(window.m_PrjModule.ExecuteScalar(CommandType.Text, "SELECT ReportFile FROM ItemReports WHERE Name = '1.6、施工临时工程概算表'"));
+            Click("重新生成");
+            Assert.DoesNotContain("改过的表头", Text(Cell));
+            Assert.Contains("导流洞", Text(Cell));
+            // A double click regenerates too, passing over the saved copy.
+            Cell.SetCellString(2, 2, 0, "又改过");
+            Click("保存");
+            Choose("1.6、施工临时工程概算表", true);
+            Assert.DoesNotContain("又改过", Text(Cell));
+        }
+
+        [Fact]
+        public void TheShownReportIsExportedToAnExcelFile()
+        {
+            Choose("1.4、机电设备及安装工程概算表");
+            string file = Path.Combine(Path.GetTempPath(), "报表" + Guid.NewGuid().ToString("N") + ".xls");
+            Click("导出", f =>
+            {
+                foreach (Control c in f.Controls)
+                    if (c.GetType() == typeof(ComboBox) && c.Text == "") c.Text = file;
+                Press("Save")(f);
+            });
+            using (FileStream s = File.OpenRead(file))
+            {
+                NPOI.SS.UserModel.ISheet sheet = new NPOI.HSSF.UserModel.HSSFWorkbook(s).GetSheetAt(0);
+                Assert.Equal("水轮机", sheet.GetRow(4).GetCell(1).StringCellValue);
+                Assert.Equal(160000, sheet.GetRow(4).GetCell(7).NumericCellValue);
+            }
+            File.Delete(file);
+        }
+
+        [Fact]
+        public void PageSetupTurnsTheSheetAndThePreviewShowsIt()
+        {
+            Choose("1.2、总概算表");
+            Click("页面设置", f => { Find<TextBox>(f, "").Text = "1 40 40 40 40"; Press("确定")(f); });
+            object buffer = null;
+            Cell.SaveToBuffer(ref buffer);
+            Assert.Contains("page\t1\t40\t40\t40\t40", Encoding.UTF8.GetString((byte[])buffer));
+            List<string> shown = Click("预览");
+            Assert.Equal(new[] { "打印预览 - 总概算表" }, shown);
+            Assert.True(Page().Enabled);
+        }
+
+        [Fact]
+        public void ReportOptionsAreAskedForSavedAndTheReportRebuiltWithThem()
+        {
+            // 2.1 has no options yet: 费用设置 opens before it is generated, and saves its defaults.
+            List<string> asked = Choose("2.1、建筑工程单价汇总表", false, Press("保存"));
+            Assert.Equal(new[] { "费用设置" }, asked);
+            Assert.Contains("|税金", Text(Cell));
+            // 报表选项: 税金 unchecked and saved, the rebuild is confirmed.
+            asked = Click("报表选项", f =>
+            {
+                if (f.Text != "费用设置") { f.Close(); return; }
+                CheckedListBox list = Find<CheckedListBox>(f, "chkLst");
+                list.SetItemChecked(list.Items.IndexOf("税金"), false);
+                Press("保存")(f);
+            });
+            Assert.Equal(new[] { "费用设置", "是否重新设置报表选项？" }, asked);
+            Assert.DoesNotContain("税金", Text(Cell));
+            Assert.Contains("J001|土方开挖|100m3", Text(Cell));
+            // The option lives in the project, serialized: a new list of the reports reads it back.
+            string option = (string)Report(window.m_PrjModule, "2.1、建筑工程单价汇总表").LoadOption();
+            Assert.DoesNotContain("税金", option);
+            Assert.EndsWith(",_False", option);
+            // A report without options (1.1) asks nothing.
+            Choose("1.1、工程概算总表");
+            Assert.Empty(Click("报表选项"));
+        }
+
+        [Fact]
+        public void TemplatesAreEditedSavedAndRestoredFromTheirBackups()
+        {
+            ReportBase report = Report(Page().ItemForm.m_PrjModule, "2.4、次要材料预算价格汇总表");
+            List<string> asked = Click("模板管理", f =>
+            {
+                BaseGrid tree = Find<BaseGrid>(f, "m_Flex1");
+                AxCell cell = Find<AxCell>(f, "m_Cell");
+                tree.Row = GridPages.RowOf(tree, 0, "2.4、次要材料预算价格汇总表");
+                cell.SetCellString(1, 1, 0, "次要材料价格表");
+                TheProgram.Click(Command(f, "保存"));
+                Assert.Contains("次要材料价格表", File.ReadAllText(report.TempletFileFullName));
+                Answering(g => g.Close(), () => TheProgram.Click(Command(f, "全部恢复")));
+                TheProgram.Click(Command(f, "退出"));
+            });
+            Assert.Equal("模板管理", asked[0]);
+            string restored = File.ReadAllText(report.TempletFileFullName);
+            Assert.DoesNotContain("次要材料价格表", restored);
+            Assert.Contains("t=次要材料预算价格汇总表", restored);
+        }
+
+        static C1Command Command(Form f, string text)
+        {
+            foreach (Control c in Find<Panel>(f, "pnlcell").Controls)
+                if (c is C1ToolBar)
+                    foreach (C1CommandLink link in ((C1ToolBar)c).CommandLinks)
+                        if (link.Command.Text == text) return link.Command;
+            throw new InvalidOperationException(text);
+        }
+
+        /// <summary>A right-click menu item of the shown report, as the cell control raises it.</summary>
+        static void Menu(int id, int col1, int row1, int col2, int row2)
+        {
+            AxCell cell = Cell;
+            typeof(AxCell).GetMethod("SetSelectRange", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(cell, new object[] { col1, row1, col2, row2 });
+            typeof(AxCell).GetMethod("DoMenuCommand", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(cell, new object[] { id, 1, col1, row1 });
+        }
+
+        [Fact]
+        public void TheShownReportIsEditedInPlaceFromItsMenu()
+        {
+            Choose("1.3、建筑工程概算表", true);
+            AxCell cell = Cell;
+            int rows = cell.GetRows(0);
+            Menu(1019, 1, 5, 6, 6);                 // 插入表行: two rows above 坝基开挖
+            Assert.Equal(rows + 2, cell.GetRows(0));
+            Assert.Equal("坝基开挖", cell.GetCellString(2, 7, 0));
+            Menu(10162, 1, 5, 1, 5);                // 撤消
+            Assert.Equal(rows, cell.GetRows(0));
+            Menu(1001, 1, 5, 6, 5);                 // 复制 the row of 坝基开挖, 粘贴 two rows down
+            Menu(1002, 1, 7, 1, 7);
+            Assert.Equal("坝基开挖", cell.GetCellString(2, 7, 0));
+            Menu(5001, 1, 7, 2, 7);                 // 合并, then 清除内容
+            Menu(1008, 1, 7, 2, 7);
+            Assert.Equal("", cell.GetCellString(2, 7, 0));
+            Menu(1020, 1, 7, 1, 7);                 // 删除表行
+            Assert.Equal(rows - 1, cell.GetRows(0));
+            Menu(1042, 1, 1, 1, 1);                 // 追加表页
+            Assert.Equal(2, cell.GetTotalSheets());
+        }
+        #endregion
+
+        #region reports 1.1–2.8
+        [Fact]
+        public void EstimateSummary11()
+        {
+            Assert.Contains("一|工程部分投资|167884.60|760000.00|88000.00|1015884.60", Generate("1.1、工程概算总表"));
+        }
+
+        [Fact]
+        public void TotalEstimate12()
+        {
+            string text = Generate("1.2、总概算表");
+            Assert.Contains("3|金属结构设备及安装工程|129140.00|600000.00||729140.00", text);
+            Assert.Contains("5|独立费用|||88000.00|88000.00", text);
+        }
+
+        [Fact]
+        public void BuildingWorks13()
+        {
+            Assert.Contains("一|主体建筑工程||||\n1|坝基开挖|m3|1000.00|25.83|25830.00", Generate("1.3、建筑工程概算表"));
+        }
+
+        [Fact]
+        public void MechanicalAndElectrical14()
+        {
+            Assert.Contains("1|水轮机|台|2.00|2582.80|80000.00|5165.60|160000.00", Generate("1.4、机电设备及安装工程概算表"));
+        }
+
+        [Fact]
+        public void MetalStructures15()
+        {
+            string text = Generate("1.5、金属结构设备及装工程概算表");
+            Assert.StartsWith("金属结构设备及安装工程概算表", text);
+            Assert.Contains("一|闸门设备及安装工程||||||\n1|弧形闸门|t|50.00|2582.80|12000.00|129140.00|600000.00", text);
+        }
+
+        [Fact]
+        public void TemporaryWorks16()
+        {
+            Assert.Contains("1|导流洞|m|300.00|25.83|7749.00", Generate("1.6、施工临时工程概算表"));
+        }
+
+        [Fact]
+        public void IndependentCosts17()
+        {
+            Assert.Contains("1|工程建设监理费|元|1.00||88000.00", Generate("1.7、独立费用概算表"));
+        }
+
+        [Fact]
+        public void AnnualInvestment18()
+        {
+            Assert.Contains("1|主体建筑工程|25830.00|25830.00", Generate("1.8、分年度投资表"));
+        }
+
+        [Fact]
+        public void MoneyFlow19()
+        {
+            string text = Generate("1.9、资金流量表");
+            Assert.Contains("|建筑工程|25830.00|25830.00", text);
+            Assert.Contains("|工程部分投资|1015884.60|1015884.60", text);
+        }
+
+        [Fact]
+        public void BuildingUnitPrices21()
+        {
+            // 费用设置 opens first; its defaults put 一类费 and 二类费 under 机械使用费.
+            string text = Generate("2.1、建筑工程单价汇总表", Press("保存"));
+            Assert.Contains("单价编号|名称|单位|人工费|材料费|机械使用费|一类费|二类费", text);
+            Assert.Contains("J001|土方开挖|100m3|11.24|6.00|3.53|1.07|2.47", text);
+        }
+
+        [Fact]
+        public void InstallationUnitPrices22()
+        {
+            Assert.Contains("I001|水轮机安装|台|1124.00|600.00|353.47|106.80|246.67", Generate("2.2、安装工程单价汇总表", Press("保存")));
+        }
+
+        [Fact]
+        public void MainMaterialPrices23()
+        {
+            string text = Generate("2.3、主要材料预算价格汇总表");
+            Assert.Contains("1|水泥|t|300.00|280.00|20.00", text);
+            Assert.DoesNotContain("块石", text);
+        }
+
+        [Fact]
+        public void OtherMaterialPrices24()
+        {
+            string text = Generate("2.4、次要材料预算价格汇总表");
+            Assert.Contains("1|块石|m3|50.00||当地采购", text);
+            Assert.DoesNotContain("水泥", text);
+        }
+
+        [Fact]
+        public void MachineHourCosts25()
+        {
+            Assert.Contains("1|单斗挖掘机|台时|117.82|2.70", Generate("2.5、施工机械台(组)班(时)费计算表"));
+        }
+
+        [Fact]
+        public void MainQuantities26()
+        {
+            string text = Generate("2.6、主要工程量汇总表", Press("确定"));
+            Assert.Contains("序号|项目|土方工程|石方工程", text);
+            Assert.Contains("|主体建筑工程|1000.00|", text);
+            Assert.Contains("|导流工程|300.00|", text);
+        }
+
+        [Fact]
+        public void MainMaterialQuantities27()
+        {
+            // 选择材料: a new category 水泥 holding C00001, then 确定.
+            string text = Generate("2.7、主要材料量汇总表", f =>
+            {
+                Find<Button>(f, "新建").PerformClick();
+                C1.Win.C1FlexGrid.C1FlexGrid sort = Find<C1.Win.C1FlexGrid.C1FlexGrid>(f, "c1Sort");
+                sort.Row = sort.Rows.Count - 1;
+                sort[sort.Row, 0] = "水泥";
+                C1.Win.C1FlexGrid.C1FlexGrid all = Find<C1.Win.C1FlexGrid.C1FlexGrid>(f, "c1Detail");
+                all.Row = all.FindRow("C00001", 0, 1, false);
+                Find<Button>(f, "↑").PerformClick();
+                Find<Button>(f, "确定").PerformClick();
+            });
+            Assert.Contains("|水泥", text);
+            Assert.Contains("1|坝基开挖|20.00", text);
+        }
+
+        [Fact]
+        public void LabourHours28()
+        {
+            ReportBase r = Report(Project, "2.8、工时数量汇总表");
+            r.SaveOption("中级工|工时|A0003");
+            string text = Generate("2.8、工时数量汇总表");
+            Assert.Contains("编号|项目|中级工", text);
+            Assert.Contains("1|坝基开挖|2000.00", text);
+            Assert.Contains("1|水轮机|400.00", text);
+        }
+        #endregion
+    }
+}
