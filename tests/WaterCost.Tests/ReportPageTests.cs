@@ -53,19 +53,20 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
             foreach (string sql in Seed.Split(';')) module.ExecuteNonQuery(CommandType.Text, sql);
         }
 
+        static readonly List<Form> answered = new List<Form>();
+
         /// <summary>Runs action; each modal window it opens is given to answer (message boxes are answered OK). Returns their texts.</summary>
         public static List<string> Answering(Action<Form> answer, Action action)
         {
             List<string> seen = new List<string>();
-            List<Form> done = new List<Form>();
             Timer timer = new Timer();
             timer.Interval = 50;
             timer.Tick += delegate
             {
                 foreach (Form f in Application.OpenForms)
                 {
-                    if (!f.Visible || !f.Modal || done.Contains(f)) continue;
-                    done.Add(f);
+                    if (!f.Visible || !f.Modal || answered.Contains(f)) continue;
+                    answered.Add(f);
                     FieldInfo text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
                     seen.Add(text != null ? (string)text.GetValue(f) : f.Text);
                     if (text != null) f.DialogResult = DialogResult.OK; else answer(f);
@@ -166,19 +167,23 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
             });
         }
 
-        /// <summary>A button of the page's 报表 tool bar.</summary>
-        static C1Command Command(string text)
+        /// <summary>A button of the tool bar in window (the page's 报表 bar, or a dialog's).</summary>
+        static C1Command Command(Control window, string text)
         {
-            foreach (Control c in TheProgram.Field<Panel>(Page(), "pnlReportdetail").Controls)
+            foreach (Control c in window.Controls)
+            {
                 if (c is C1ToolBar)
                     foreach (C1CommandLink link in ((C1ToolBar)c).CommandLinks)
                         if (link.Command.Text == text) return link.Command;
-            throw new InvalidOperationException(text + " is not on the tool bar");
+                C1Command found = c is C1ToolBar ? null : Command(c, text);
+                if (found != null) return found;
+            }
+            return null;
         }
 
         static List<string> Click(string command, Action<Form> answer = null)
         {
-            return Answering(answer ?? (f => f.Close()), () => TheProgram.Click(Command(command)));
+            return Answering(answer ?? (f => f.Close()), () => TheProgram.Click(Command(Page(), command)));
         }
 
         [Fact]
@@ -196,23 +201,39 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
         }
 
         [Fact]
-        public void ASavedReportIsShownAgainUntilItIsRegenerated()
+        public void ASavedReportIsShownAgainInsteadOfANewOne()
         {
             Choose("1.6、施工临时工程概算表");
             Cell.SetCellString(2, 2, 0, "改过的表头");
             Click("保存");
+            Assert.NotNull(window.m_PrjModule.ExecuteScalar(CommandType.Text, "SELECT ReportFile FROM ItemReports WHERE Name = '1.6、施工临时工程概算表'"));
             Choose("1.7、独立费用概算表");
+            Assert.DoesNotContain("改过的表头", Text(Cell));
             Choose("1.6、施工临时工程概算表");
             Assert.Contains("改过的表头", Text(Cell));
-            Assert.NotNull(window.m_PrjModule.ExecuteScalar(CommandType.Text, "SELECT ReportFile FROM ItemReports WHERE Name = '1.6、施工临时工程概算表'"));
+        }
+
+        [Fact]
+        public void RegeneratingPassesOverTheSavedCopy()
+        {
+            Choose("1.7、独立费用概算表");
+            Cell.SetCellString(2, 2, 0, "改过");
+            Click("保存");
             Click("重新生成");
-            Assert.DoesNotContain("改过的表头", Text(Cell));
-            Assert.Contains("导流洞", Text(Cell));
-            // A double click regenerates too, passing over the saved copy.
+            Assert.DoesNotContain("改过", Text(Cell));
+            Assert.Contains("工程建设监理费", Text(Cell));
+            // A double click in the tree regenerates too.
             Cell.SetCellString(2, 2, 0, "又改过");
             Click("保存");
-            Choose("1.6、施工临时工程概算表", true);
+            Choose("1.7、独立费用概算表", true);
             Assert.DoesNotContain("又改过", Text(Cell));
+        }
+
+        [Fact]
+        public void AReportThatCannotBeMadeIsReported()
+        {
+            // 选择材料 cancelled: 2.7 has no materials to sum, so nothing is made.
+            Assert.Equal(new[] { "选择材料", "生成报表失败！" }, Choose("2.7、主要材料量汇总表", false, Press("取消")));
         }
 
         [Fact]
@@ -236,15 +257,23 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
         }
 
         [Fact]
-        public void PageSetupTurnsTheSheetAndThePreviewShowsIt()
+        public void PageSetupTurnsTheSheet()
         {
             Choose("1.2、总概算表");
             Click("页面设置", f => { Find<TextBox>(f, "").Text = "1 40 40 40 40"; Press("确定")(f); });
             object buffer = null;
             Cell.SaveToBuffer(ref buffer);
             Assert.Contains("page\t1\t40\t40\t40\t40", Encoding.UTF8.GetString((byte[])buffer));
-            List<string> shown = Click("预览");
+        }
+
+        [Fact]
+        public void ThePreviewShowsTheSheetWhileThePageWaits()
+        {
+            Choose("1.2、总概算表");
+            bool waiting = true;
+            List<string> shown = Click("预览", f => { waiting = !Page().Enabled; f.Close(); });
             Assert.Equal(new[] { "打印预览 - 总概算表" }, shown);
+            Assert.True(waiting);
             Assert.True(Page().Enabled);
         }
 
@@ -279,30 +308,24 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
         public void TemplatesAreEditedSavedAndRestoredFromTheirBackups()
         {
             ReportBase report = Report(Page().ItemForm.m_PrjModule, "2.4、次要材料预算价格汇总表");
+            string saved = null;
+            List<string> restoring = null;
             List<string> asked = Click("模板管理", f =>
             {
                 BaseGrid tree = Find<BaseGrid>(f, "m_Flex1");
-                AxCell cell = Find<AxCell>(f, "m_Cell");
                 tree.Row = GridPages.RowOf(tree, 0, "2.4、次要材料预算价格汇总表");
-                cell.SetCellString(1, 1, 0, "次要材料价格表");
+                Find<AxCell>(f, "m_Cell").SetCellString(1, 1, 0, "次要材料价格表");
                 TheProgram.Click(Command(f, "保存"));
-                Assert.Contains("次要材料价格表", File.ReadAllText(report.TempletFileFullName));
-                Answering(g => g.Close(), () => TheProgram.Click(Command(f, "全部恢复")));
+                saved = File.ReadAllText(report.TempletFileFullName);
+                restoring = Answering(g => g.Close(), () => TheProgram.Click(Command(f, "全部恢复")));
                 TheProgram.Click(Command(f, "退出"));
             });
-            Assert.Equal("模板管理", asked[0]);
+            Assert.Equal(new[] { "模板管理" }, asked);
+            Assert.Contains("t=次要材料价格表", saved);
+            Assert.Equal(new[] { "是否恢复原始报表模板？" }, restoring);
             string restored = File.ReadAllText(report.TempletFileFullName);
             Assert.DoesNotContain("次要材料价格表", restored);
             Assert.Contains("t=次要材料预算价格汇总表", restored);
-        }
-
-        static C1Command Command(Form f, string text)
-        {
-            foreach (Control c in Find<Panel>(f, "pnlcell").Controls)
-                if (c is C1ToolBar)
-                    foreach (C1CommandLink link in ((C1ToolBar)c).CommandLinks)
-                        if (link.Command.Text == text) return link.Command;
-            throw new InvalidOperationException(text);
         }
 
         /// <summary>A right-click menu item of the shown report, as the cell control raises it.</summary>
