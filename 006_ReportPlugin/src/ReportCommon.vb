@@ -64,7 +64,7 @@ Public Class ReportCommon
         Next
         '清除数据
         If Clear Then
-          .ClearArea(1, RowBegin, ColCount - 1, RowBegin + RowTextCount - 1, curSheet, 1)
+          .ClearArea(1, RowBegin, ColCount, RowBegin + RowTextCount - 1, curSheet, 1)
         End If
       End With
     Catch ex As Exception

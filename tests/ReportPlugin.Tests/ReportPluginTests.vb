@@ -67,6 +67,7 @@ Public Class ReportPluginTests
         Assert.Equal(2, digits(4))     ' a number with two digits
         ' The body (field row and numbered rows) is cleared for the data, the footer is kept.
         Assert.Equal("", cell.GetCellString(1, 4, 0))
+        Assert.Equal("", cell.GetCellString(6, 4, 0))
         Assert.Equal("", cell.GetCellString(1, 23, 0))
         Assert.StartsWith("编制", cell.GetCellString(1, 24, 0))
 
