@@ -55,39 +55,24 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
 
         static readonly List<Form> answered = new List<Form>();
 
-        /// <summary>Runs action; each modal window it opens is given to answer (message boxes are answered OK). Returns their texts.</summary>
+        /// <summary>Runs action; each window it opens is given once to answer, message boxes are answered OK. Returns their titles and texts.</summary>
         public static List<string> Answering(Action<Form> answer, Action action)
         {
             List<string> seen = new List<string>();
-            Timer timer = new Timer();
-            timer.Interval = 50;
-            timer.Tick += delegate
+            TheProgram.Answer(f =>
             {
-                foreach (Form f in Application.OpenForms)
-                {
-                    if (!f.Visible || !f.Modal || answered.Contains(f)) continue;
-                    answered.Add(f);
-                    FieldInfo text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
-                    seen.Add(text != null ? (string)text.GetValue(f) : f.Text);
-                    if (text != null) f.DialogResult = DialogResult.OK; else answer(f);
-                    break;
-                }
-            };
-            timer.Start();
-            try { action(); }
-            finally { timer.Stop(); timer.Dispose(); }
+                if (answered.Contains(f)) return;
+                answered.Add(f);
+                FieldInfo text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
+                seen.Add(text != null ? (string)text.GetValue(f) : f.Text);
+                if (text != null) f.DialogResult = DialogResult.OK; else answer(f);
+            }, action);
             return seen;
         }
 
         static T Find<T>(Control c, string name) where T : Control
         {
-            foreach (Control k in c.Controls)
-            {
-                if (k is T && (k.Name == name || k.Text.StartsWith(name))) return (T)k;
-                T found = Find<T>(k, name);
-                if (found != null) return found;
-            }
-            return null;
+            return TheProgram.Find<T>(c, k => k.Name == name || k.Text.StartsWith(name));
         }
 
         internal static Action<Form> Press(string button)
@@ -332,7 +317,7 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
         static void Menu(int id, int col1, int row1, int col2, int row2)
         {
             AxCell cell = Cell;
-            typeof(AxCell).GetMethod("SetSelectRange", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(cell, new object[] { col1, row1, col2, row2 });
+            cell.SetSelectRange(col1, row1, col2, row2);
             typeof(AxCell).GetMethod("DoMenuCommand", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(cell, new object[] { id, 1, col1, row1 });
         }
 
