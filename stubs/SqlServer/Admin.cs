@@ -164,7 +164,9 @@ sealed partial class Session
         {
             string n = "`" + tb[0] + "`";
             Add(Q2("SHOW CREATE TABLE " + n)[0][1].ToString());
-            using var cmd = new MySqlCommand("SELECT * FROM " + n, c);
+            // Named from information_schema so that invisible columns are kept too.
+            var names = Q2($"SELECT COLUMN_NAME FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = {Lit(db)} AND TABLE_NAME = {Lit(tb[0].ToString())} ORDER BY ORDINAL_POSITION");
+            using var cmd = new MySqlCommand("SELECT " + string.Join(", ", names.Select(x => "`" + x[0] + "`")) + " FROM " + n, c);
             using var rd = cmd.ExecuteReader();
             var cols = string.Join(", ", Enumerable.Range(0, rd.FieldCount).Select(i => "`" + rd.GetName(i) + "`"));
             var vals = new List<string>();
