@@ -416,6 +416,22 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
         }
 
         [Fact]
+        public void BuildingUnitPricesRepeatedPerItem21()
+        {
+            // 重复打印 (_True): one row per estimate item using a price, rather than one per price.
+            ReportBase r = Report(Project, "2.1、建筑工程单价汇总表");
+            r.SaveOption(",人工费,材料费,_True");
+            try
+            {
+                string text = Generate("2.1、建筑工程单价汇总表");
+                Assert.Contains("1|坝基开挖|m3|11.24|6.00", text);
+                Assert.Contains("1|导流洞|m|11.24|6.00", text);
+                Assert.DoesNotContain("J001", text);
+            }
+            finally { Project.ExecuteNonQuery(CommandType.Text, "DELETE FROM ItemReports WHERE Name = '2.1、建筑工程单价汇总表'"); }
+        }
+
+        [Fact]
         public void InstallationUnitPrices22()
         {
             Assert.Contains("I001|水轮机安装|台|1124.00|600.00|353.47|106.80|246.67", Generate("2.2、安装工程单价汇总表", Press("保存")));
