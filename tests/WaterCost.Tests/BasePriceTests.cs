@@ -193,5 +193,51 @@ namespace WaterCost.Tests
             Assert.Equal(135.424m, Convert.ToDecimal(grid[grid.Rows.Fixed, grid.Cols.Fixed + Business.PrjMachine.PrjMachineMainCols.ColPrice]));
             item.Close();
         }
+
+        /// <summary>Gives the first labour row a breakdown line priced by formula.</summary>
+        static void Breakdown(FormItem item, string formula)
+        {
+            BaseTree tree = TheProgram.Field<BaseTree>(item.ctrlBasePrice.PrjManCtl, "m_Tree");
+            GridPages.Click(tree, tree.UIElement.COMM_ADD, tree.Rows.Fixed);
+            int row = tree.Rows.Count - 1;
+            tree[row, tree.ColFixed + PrjManualCalCols.ColIsPrice] = true;
+            GridPages.Edit(tree, row, tree.ColFixed + PrjManualCalCols.ColFormula, formula);
+        }
+
+        [Fact]
+        public void AWageCoefficientSetInTheDialogRepricesTheLabourRows()
+        {
+            FormItem item = Open("设置人工系数", 0);
+            Breakdown(item, "基本工资/100");
+            Assert.Equal("5.5000", Query(item, "SELECT Price FROM PriceManual WHERE GljCode = 'A0001'"));
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                BaseGrid grid = TheProgram.Field<Business.Dialog.ManualConst.ManualBase>(dlg, "pageBase").m_GridItems;
+                TheProgram.Edit(grid, grid.Rows.Fixed, grid.ColFixed + Business.Dialog.ManualConst.PrjManualBaseCols.Hinge, "600");
+                TheProgram.Field<Button>(dlg, "btnClose").PerformClick();
+            }, () => TheProgram.Press(item.ctrlBasePrice.PrjManCtl.m_PrjUIElement.COMM_GRIDTOOLBAR, "设置人工系数"));
+            Assert.Equal("600.0000", Query(item, "SELECT Hinge FROM PriceManualBase WHERE ID = 1"));
+            Assert.Equal("6.0000", Query(item, "SELECT Price FROM PriceManual WHERE GljCode = 'A0001'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void OneAreaAndTypeChosenForAllLabourRowsSparesMoneyUnitsAndReprices()
+        {
+            FormItem item = Open("统一选择系数", 0);
+            Breakdown(item, "基本工资*(1+地区系数/100)/100");
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PrjManCtl, "m_GridManual");
+            TheProgram.Edit(grid, grid.Rows.Fixed + 3, grid.ColFixed + PrjManualCols.Unit, "元");
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                TheProgram.Field<ComboBox>(dlg, "comboArea").SelectedItem = "二类区";
+                TheProgram.Field<ComboBox>(dlg, "comboEType").SelectedItem = "引水工程及河道工程";
+                TheProgram.Field<Button>(dlg, "btnOK").PerformClick();
+            }, () => TheProgram.Press(item.ctrlBasePrice.PrjManCtl.m_PrjUIElement.COMM_GRIDTOOLBAR, "统一选择系数"));
+            Assert.Equal("3-2,3-2,3-2,1-1", Query(item, "SELECT CONCAT(AreaKind, '-', EngineeType) FROM PriceManual ORDER BY GljCode"));
+            // 385 × 1.15 / 100
+            Assert.Equal("4.4300", Query(item, "SELECT Price FROM PriceManual WHERE GljCode = 'A0001'"));
+            item.Close();
+        }
     }
 }
