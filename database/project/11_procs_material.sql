@@ -21,7 +21,7 @@ BEGIN
   DECLARE v_cols varchar(4000);
   SELECT GROUP_CONCAT(CONCAT('m.`', REPLACE(ItemName, '`', ''), '`') ORDER BY SmallOrder, ItemID SEPARATOR ', ') INTO v_cols FROM PriceMaterialCalFormula;
   SET @mat_sql = CONCAT('SELECT m.AllowDelete, m.TreeID, m.GljCode, m.Name, m.Spell, m.Unit, ', IF(v_cols IS NULL, '', CONCAT(v_cols, ', ')),
-    'm.driveSortID, m.driveSortFee, m.driveSortFeename, m.Price, m.LimitPrice, m.IsMainMaterial, m.MasterGive, m.NotAdjust, m.Memo, m.OrderPrice, m.Used ',
+    'm.driveSortID, m.driveSortFee, m.driveSortFeename, m.Price, m.LimitPrice, m.IsMainMaterial, m.MasterGive, m.NotAdjust, m.Memo, m.OrderPrice, m.Used AS isused ',
     'FROM PriceMaterial m WHERE ', QUOTE(IFNULL(p_TreeCode, '')), ' = '''' OR m.TreeID IN (SELECT TreeID FROM gsfoundation.GljMaterialSort WHERE LEFT(TreeCode, ',
     CHAR_LENGTH(IFNULL(p_TreeCode, '')), ') = ', QUOTE(IFNULL(p_TreeCode, '')), ') ORDER BY m.GljCode');
   PREPARE mat_stmt FROM @mat_sql;

@@ -4,7 +4,7 @@ FROM PriceMachineSort s ORDER BY s.TreeCode
 GO
 CREATE PROCEDURE GS_Machine_Select(p_TreeCode varchar(100))
 SELECT m.TreeID, m.AllowDelete, m.GljCode, m.Name, m.Spell, m.Unit, m.GGName, m.GGNumeric, m.OneTotol, m.OneNum, m.OneTotolLimit, m.TwoTotol, m.TwoNum, m.TwoTotolLimit,
-  m.ThreeTotol, m.ThreeNum, m.ThreeTotolLimit, m.Price, m.PriceLimit, m.Memo, m.ToPrinter, m.Used
+  m.ThreeTotol, m.ThreeNum, m.ThreeTotolLimit, m.Price, m.PriceLimit, m.Memo, m.ToPrinter, m.Used AS isused
 FROM PriceMachine m
 WHERE IFNULL(p_TreeCode, '') = '' OR m.TreeID IN (SELECT TreeID FROM PriceMachineSort WHERE LEFT(TreeCode, CHAR_LENGTH(p_TreeCode)) = p_TreeCode)
 ORDER BY m.GljCode

@@ -239,5 +239,40 @@ namespace WaterCost.Tests
             Assert.Equal("4.4300", Query(item, "SELECT Price FROM PriceManual WHERE GljCode = 'A0001'"));
             item.Close();
         }
+
+        /// <summary>The codes a grid shows, joined by commas.</summary>
+        static string Shown(BaseGrid grid, int col)
+        {
+            System.Collections.Generic.List<string> codes = new System.Collections.Generic.List<string>();
+            for (int r = grid.Rows.Fixed; r < grid.Rows.Count; r++) codes.Add(Convert.ToString(grid[r, grid.ColFixed + col]));
+            return string.Join(",", codes.ToArray());
+        }
+
+        [Fact]
+        public void MaterialFiltersShowACategoryWithItsSubcategoriesByTextAndUse()
+        {
+            FormItem item = Open("查询", 2);
+            var page = item.ctrlBasePrice.PMaterialCalControl;
+            BaseGrid tree = TheProgram.Field<BaseGrid>(page, "m_Grid_Tree");
+            BaseGrid grid = TheProgram.Field<BaseGrid>(page, "m_Grid_Material");
+            int code = Business.PrjMaterialCal.PrjMaterialDetailCols.ColGLjCode;
+            tree.Row = tree.Rows.Fixed + 1;
+            Assert.Equal("C00005,C00006,C00007", Shown(grid, code));
+            TheProgram.Field<TextBox>(page, "txtResult").Text = "油";
+            Assert.Equal("C00006,C00007", Shown(grid, code));
+            TheProgram.Field<CheckBox>(page, "CheckBoxSoSo").Checked = false;
+            Assert.Equal("", Shown(grid, code));
+            TheProgram.Field<TextBox>(page, "txtResult").Text = "QY";
+            Assert.Equal("C00007", Shown(grid, code));
+            TheProgram.Field<TextBox>(page, "txtResult").Text = "";
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE PriceMaterial SET Used = 1 WHERE GljCode = 'C00007'");
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 0;
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 2;
+            TheProgram.Field<CheckBox>(page, "CheckBoxOnlyUsed").Checked = true;
+            Assert.Equal("C00007", Shown(grid, code));
+            TheProgram.Field<CheckBox>(page, "CheckBoxBig0").Checked = true;
+            Assert.Equal("C00007", Shown(grid, code));
+            item.Close();
+        }
     }
 }

@@ -468,7 +468,7 @@ namespace Business.PrjMachine
                 m_Filter.Append("TreeId in ('" + grid.ParentGrid[grid.ParentGrid.Row, grid.ParentGrid.Cols.Fixed + PrjMachineMainCols.ColTreeID] + "'");
                 // The selected row's id is already in the list, so repeating it at i equal to the
                 // selected row only adds a duplicate to the IN list.
-                for (int i = grid.ParentGrid.Row; i < node.Row.Index; i++)
+                for (int i = grid.ParentGrid.Row; i <= node.Row.Index; i++)
                 {
                     m_Filter.Append(", '" + grid.ParentGrid[i, grid.ParentGrid.Cols.Fixed + PrjMachineMainCols.ColTreeID] + "'");
                 }

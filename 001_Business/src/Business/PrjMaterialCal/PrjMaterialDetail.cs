@@ -526,7 +526,7 @@ namespace Business.PrjMaterialCal
 
                 m_Filter.Append(" TreeId in ('" + grid.ParentGrid[grid.ParentGrid.Row,
                     grid.ParentGrid.Cols.Fixed + PrjMaterialSortCols.ColTreeID].ToString() + "'");
-                for (int i = grid.ParentGrid.Row; i < pNode.Row.Index; i++)
+                for (int i = grid.ParentGrid.Row; i <= pNode.Row.Index; i++)
                     m_Filter.Append(", '" + grid.ParentGrid[i,
                         grid.ParentGrid.Cols.Fixed + PrjMaterialSortCols.ColTreeID].ToString() + "'");
                 m_Filter.Append(") ");
