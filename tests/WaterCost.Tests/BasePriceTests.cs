@@ -274,5 +274,47 @@ namespace WaterCost.Tests
             Assert.Equal("C00007", Shown(grid, code));
             item.Close();
         }
+
+        [Fact]
+        public void ACoefficientSetOnAMaterialColumnRepricesItsRows()
+        {
+            FormItem item = Open("设置系数", 0);
+            foreach (string name in new[] { "原价", "系数" })
+                item.m_PrjModule.ExecuteNonQuery("GS_PriceMaterialCalFormula_Insert", 0, name, "");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE PriceMaterial SET 原价 = Price, 系数 = 1");
+            item.m_PrjModule.m_PrjProperty.MaterialCalFormula = "原价*系数+运杂费";
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 2;
+            var page = item.ctrlBasePrice.PMaterialCalControl;
+            BaseGrid grid = TheProgram.Field<BaseGrid>(page, "m_Grid_Material");
+            Button setup = TheProgram.Field<Button>(page, "btnSetupXs");
+            int col = grid.Cols["系数"].Index;
+            Action<string, bool> set = delegate(string value, bool all)
+            {
+                // The first click on a coefficient column turns on column selection, the next selects the column.
+                for (int n = 0; n < 2; n++)
+                {
+                    System.Drawing.Rectangle rc = grid.GetCellRect(grid.Rows.Fixed, col, true);
+                    Cursor.Position = grid.PointToScreen(new System.Drawing.Point(rc.Left + 4, rc.Top + 4));
+                    TheProgram.Click(grid, grid.Rows.Fixed, col, false);
+                    typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { EventArgs.Empty });
+                }
+                TheProgram.Answer(delegate(Form dlg)
+                {
+                    var input = (Business.Dialog.Common.ImputValue)dlg;
+                    input.textBoxValue.Text = value;
+                    input.checkBoxOption.Checked = all;
+                    TheProgram.Field<Button>(dlg, "btnOk").PerformClick();
+                }, setup.PerformClick);
+            };
+            // The column is selected whole: the shown category's materials; 所有材料 goes through the tree's first row.
+            set("2", false);
+            Assert.Equal("600.0000,120.0000,4.5000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode IN ('C00001', 'C00003', 'C00006') ORDER BY GljCode"));
+            BaseGrid tree = TheProgram.Field<BaseGrid>(page, "m_Grid_Tree");
+            tree.Row = tree.Rows.Fixed + 1;
+            set("1.5", true);
+            Assert.Equal("450.0000,90.0000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode IN ('C00001', 'C00003') ORDER BY GljCode"));
+            Assert.Equal(tree.Rows.Fixed + 1, tree.Row);
+            item.Close();
+        }
     }
 }
