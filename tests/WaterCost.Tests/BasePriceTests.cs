@@ -316,5 +316,31 @@ namespace WaterCost.Tests
             Assert.Equal(tree.Rows.Fixed + 1, tree.Row);
             item.Close();
         }
+
+        /// <summary>Runs action once the dialog has idled (its buttons are enabled on Application.Idle).</summary>
+        static void Later(Action action)
+        {
+            Timer timer = new Timer();
+            timer.Interval = 100;
+            timer.Tick += delegate { timer.Stop(); timer.Dispose(); action(); };
+            timer.Start();
+        }
+
+        [Fact]
+        public void ImportedShiftCoefficientsRepriceTheMachinesTheyName()
+        {
+            FormItem item = Open("导入机械系数", 4);
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                TheProgram.Field<ListBox>(dlg, "listMachineOneNumSort").SelectedIndex = 0;
+                Later(TheProgram.Field<Button>(dlg, "ButtonImport").PerformClick);
+            }, () => TheProgram.Press(TheProgram.Find<C1ToolBar>(item.ctrlBasePrice.PMachineControl, b => b.Parent == TheProgram.Field<Control>(item.ctrlBasePrice.PMachineControl, "PnlMachineMain")), "导入系数"));
+            // J1001: 35.6 × 1.1 + 82.224; J2001 is not in the table.
+            Assert.Equal("1.1000,121.3840,1.0000", Query(item, "SELECT CONCAT_WS(',', (SELECT OneNum FROM PriceMachine WHERE GljCode = 'J1001'), "
+                + "(SELECT Price FROM PriceMachine WHERE GljCode = 'J1001'), (SELECT OneNum FROM PriceMachine WHERE GljCode = 'J2001'))"));
+            Assert.Equal(121.384m, Convert.ToDecimal(grid[grid.Rows.Fixed, grid.Cols.Fixed + Business.PrjMachine.PrjMachineMainCols.ColPrice]));
+            item.Close();
+        }
     }
 }
