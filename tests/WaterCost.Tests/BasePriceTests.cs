@@ -335,11 +335,39 @@ namespace WaterCost.Tests
             {
                 TheProgram.Field<ListBox>(dlg, "listMachineOneNumSort").SelectedIndex = 0;
                 Later(TheProgram.Field<Button>(dlg, "ButtonImport").PerformClick);
-            }, () => TheProgram.Press(TheProgram.Find<C1ToolBar>(item.ctrlBasePrice.PMachineControl, b => b.Parent == TheProgram.Field<Control>(item.ctrlBasePrice.PMachineControl, "PnlMachineMain")), "导入系数"));
+            }, () => TheProgram.Press(MachineBar(item), "导入系数"));
             // J1001: 35.6 × 1.1 + 82.224; J2001 is not in the table.
             Assert.Equal("1.1000,121.3840,1.0000", Query(item, "SELECT CONCAT_WS(',', (SELECT OneNum FROM PriceMachine WHERE GljCode = 'J1001'), "
                 + "(SELECT Price FROM PriceMachine WHERE GljCode = 'J1001'), (SELECT OneNum FROM PriceMachine WHERE GljCode = 'J2001'))"));
             Assert.Equal(121.384m, Convert.ToDecimal(grid[grid.Rows.Fixed, grid.Cols.Fixed + Business.PrjMachine.PrjMachineMainCols.ColPrice]));
+            item.Close();
+        }
+
+        /// <summary>The machine list's tool bar.</summary>
+        static ToolStrip MachineBar(FormItem item)
+        {
+            Control panel = TheProgram.Field<Control>(item.ctrlBasePrice.PMachineControl, "PnlMachineMain");
+            return TheProgram.Find<C1ToolBar>(panel, b => true);
+        }
+
+        [Fact]
+        public void AMachineSizeBetweenTwoNeighboursGetsInterpolatedComposition()
+        {
+            FormItem item = Open("补充机械台时费", 0);
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE PriceMachine SET GGName = '液压 斗容(m3)', GGNumeric = 2 WHERE GljCode = 'J1002'");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "INSERT INTO PriceMachineDetail (GljCode, DetailCode, Unit, Price, LimitPrice, OldAmount, NewAmount, Type) VALUES ('J1002', 'C00007', 'kg', 5, 5, 1, 1, 2)");
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 4;
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+            grid.Select(grid.GetCellRange(grid.Rows.Fixed, grid.Cols.Fixed + 2, grid.Rows.Fixed + 1, grid.Cols.Fixed + 2));
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                TheProgram.Field<TextBox>(dlg, "txtModel").Text = "1.5";
+                TheProgram.Field<Button>(dlg, "btnOK").PerformClick();
+            }, () => TheProgram.Press(MachineBar(item), "补充机械台时费"));
+            Assert.Equal("单斗挖掘机_1.5,台时,1.5000", Query(item, "SELECT CONCAT_WS(',', Name, Unit, GGNumeric) FROM PriceMachine WHERE GljCode = 'J1002_0'"));
+            // Amounts on the line through (1, 2.7 | 14.9) and (2, 2.4 | 10.6); C00007, only in J1002, is copied.
+            Assert.Equal("A0003 2.5500,C00006 12.7500,C00007 1.0000", Query(item, "SELECT CONCAT(DetailCode, ' ', OldAmount) FROM PriceMachineDetail WHERE GljCode = 'J1002_0' ORDER BY DetailCode"));
+            Assert.Equal("J1002_0", grid[grid.Row, grid.Cols.Fixed + Business.PrjMachine.PrjMachineMainCols.ColGLjCode]);
             item.Close();
         }
     }
