@@ -370,5 +370,22 @@ namespace WaterCost.Tests
             Assert.Equal("J1002_0", grid[grid.Row, grid.Cols.Fixed + Business.PrjMachine.PrjMachineMainCols.ColGLjCode]);
             item.Close();
         }
+
+        [Fact]
+        public void APartAddedToAMachineAndGivenAnAmountRepricesIt()
+        {
+            FormItem item = Open("机械组成", 4);
+            BaseGrid machines = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+            BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
+            machines.Row = machines.Rows.Fixed + 1;
+            Assert.Equal("A0003,C00006", Shown(parts, Business.PrjMachine.PrjMachineDetailCols.ColDetailCode));
+            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), "C00003");
+            int row = GridPages.RowOf(parts, Business.PrjMachine.PrjMachineDetailCols.ColDetailCode, "C00003");
+            TheProgram.Edit(parts, row, parts.ColFixed + Business.PrjMachine.PrjMachineDetailCols.ColNewAmount, "2");
+            // Each fee class is summed from the parts: J1002 has no first-class part, second class 61.188 + 2 × 60.
+            Assert.Equal("2.0000,181.1880", Query(item, "SELECT CONCAT_WS(',', (SELECT NewAmount FROM PriceMachineDetail WHERE GljCode = 'J1002' AND DetailCode = 'C00003'), "
+                + "(SELECT Price FROM PriceMachine WHERE GljCode = 'J1002'))"));
+            item.Close();
+        }
     }
 }
