@@ -173,10 +173,10 @@ namespace WaterCost.Tests
             var page = TheProgram.Field<WaterCost.Ixtator.PageControls.AppendRation.PappendRationCtrl>(win.ctrlPrjEngineerMain, "PappendRationCtrl");
             BaseGrid norms = page.m_AppendRationMain, details = page.m_AppendRationDetail;
             Click(norms.UIElement.COMM_ADD);
-            TheProgram.Type(norms, norms.Rows.Fixed, norms.ColFixed + Business.AppendRation.PrjAppendrationCols.ColName, "人工清理");
+            TheProgram.Edit(norms, norms.Rows.Fixed, norms.ColFixed + Business.AppendRation.PrjAppendrationCols.ColName, "人工清理");
             Answering(() => Click(details.UIElement.COMM_ADD), f => Choose(f, "manualCtrl", "GridManual", "A0003", "A0004"));
-            TheProgram.Type(details, details.Rows.Fixed, details.ColFixed + Business.AppendRation.PrjAppendrationDetailCols.ColAmount, "10");
-            Assert.Throws<InvalidOperationException>(() => TheProgram.Type(details, details.Rows.Fixed, details.ColFixed + Business.AppendRation.PrjAppendrationDetailCols.ColDetailCode, "A0001"));
+            TheProgram.Edit(details, details.Rows.Fixed, details.ColFixed + Business.AppendRation.PrjAppendrationDetailCols.ColAmount, "10");
+            Assert.Throws<InvalidOperationException>(() => TheProgram.Edit(details, details.Rows.Fixed, details.ColFixed + Business.AppendRation.PrjAppendrationDetailCols.ColDetailCode, "A0001"));
             Click(norms.UIElement.COMM_ADD);
             Answering(() => Click(details.UIElement.COMM_ADD), f => Choose(f, "manualCtrl", "GridManual", "A0001"));
             Assert.Equal("BC0001 人工清理,BC0002 ", Query(win, "SELECT GROUP_CONCAT(CONCAT(AppendRationCode, ' ', IFNULL(Name, '')) ORDER BY AppendRationCode) FROM AppendRation"));
