@@ -275,7 +275,7 @@ namespace WaterCost.Tests
             item.Close();
         }
 
-        [Fact]
+        [Fact(Skip = "selects the column through the real mouse cursor, which Xvfb does not deliver reliably: the run hangs on the open dialog")]
         public void ACoefficientSetOnAMaterialColumnRepricesItsRows()
         {
             FormItem item = Open("设置系数", 0);
