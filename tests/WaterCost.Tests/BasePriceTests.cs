@@ -185,5 +185,199 @@ namespace WaterCost.Tests
             Assert.Equal(135.424m, Convert.ToDecimal(grid[grid.Rows.Fixed, grid.Cols.Fixed + Business.PrjMachine.PrjMachineMainCols.ColPrice]));
             item.Close();
         }
+
+        /// <summary>Gives the first labour row a breakdown line priced by formula.</summary>
+        static void Breakdown(FormItem item, string formula)
+        {
+            BaseTree tree = TheProgram.Field<BaseTree>(item.ctrlBasePrice.PrjManCtl, "m_Tree");
+            GridPages.Click(tree, tree.UIElement.COMM_ADD, tree.Rows.Fixed);
+            int row = tree.Rows.Count - 1;
+            tree[row, tree.ColFixed + PrjManualCalCols.ColIsPrice] = true;
+            GridPages.Edit(tree, row, tree.ColFixed + PrjManualCalCols.ColFormula, formula);
+        }
+
+        [Fact]
+        public void AWageCoefficientSetInTheDialogRepricesTheLabourRows()
+        {
+            FormItem item = Open("设置人工系数", 0);
+            Breakdown(item, "基本工资/100");
+            Assert.Equal("5.5000", Query(item, "SELECT Price FROM PriceManual WHERE GljCode = 'A0001'"));
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                BaseGrid grid = TheProgram.Field<Business.Dialog.ManualConst.ManualBase>(dlg, "pageBase").m_GridItems;
+                TheProgram.Edit(grid, grid.Rows.Fixed, grid.ColFixed + Business.Dialog.ManualConst.PrjManualBaseCols.Hinge, "600");
+                TheProgram.Field<Button>(dlg, "btnClose").PerformClick();
+            }, () => TheProgram.Press(item.ctrlBasePrice.PrjManCtl.m_PrjUIElement.COMM_GRIDTOOLBAR, "设置人工系数"));
+            Assert.Equal("600.0000", Query(item, "SELECT Hinge FROM PriceManualBase WHERE ID = 1"));
+            Assert.Equal("6.0000", Query(item, "SELECT Price FROM PriceManual WHERE GljCode = 'A0001'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void OneAreaAndTypeChosenForAllLabourRowsSparesMoneyUnitsAndReprices()
+        {
+            FormItem item = Open("统一选择系数", 0);
+            Breakdown(item, "基本工资*(1+地区系数/100)/100");
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PrjManCtl, "m_GridManual");
+            TheProgram.Edit(grid, grid.Rows.Fixed + 3, grid.ColFixed + PrjManualCols.Unit, "元");
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                TheProgram.Field<ComboBox>(dlg, "comboArea").SelectedItem = "二类区";
+                TheProgram.Field<ComboBox>(dlg, "comboEType").SelectedItem = "引水工程及河道工程";
+                TheProgram.Field<Button>(dlg, "btnOK").PerformClick();
+            }, () => TheProgram.Press(item.ctrlBasePrice.PrjManCtl.m_PrjUIElement.COMM_GRIDTOOLBAR, "统一选择系数"));
+            Assert.Equal("3-2,3-2,3-2,1-1", Query(item, "SELECT CONCAT(AreaKind, '-', EngineeType) FROM PriceManual ORDER BY GljCode"));
+            // 385 × 1.15 / 100
+            Assert.Equal("4.4300", Query(item, "SELECT Price FROM PriceManual WHERE GljCode = 'A0001'"));
+            item.Close();
+        }
+
+        /// <summary>The codes a grid shows, joined by commas.</summary>
+        static string Shown(BaseGrid grid, int col)
+        {
+            System.Collections.Generic.List<string> codes = new System.Collections.Generic.List<string>();
+            for (int r = grid.Rows.Fixed; r < grid.Rows.Count; r++) codes.Add(Convert.ToString(grid[r, grid.ColFixed + col]));
+            return string.Join(",", codes.ToArray());
+        }
+
+        [Fact]
+        public void MaterialFiltersShowACategoryWithItsSubcategoriesByTextAndUse()
+        {
+            FormItem item = Open("查询", 2);
+            var page = item.ctrlBasePrice.PMaterialCalControl;
+            BaseGrid tree = TheProgram.Field<BaseGrid>(page, "m_Grid_Tree");
+            BaseGrid grid = TheProgram.Field<BaseGrid>(page, "m_Grid_Material");
+            int code = Business.PrjMaterialCal.PrjMaterialDetailCols.ColGLjCode;
+            tree.Row = tree.Rows.Fixed + 1;
+            Assert.Equal("C00005,C00006,C00007", Shown(grid, code));
+            TheProgram.Field<TextBox>(page, "txtResult").Text = "油";
+            Assert.Equal("C00006,C00007", Shown(grid, code));
+            TheProgram.Field<CheckBox>(page, "CheckBoxSoSo").Checked = false;
+            Assert.Equal("", Shown(grid, code));
+            TheProgram.Field<TextBox>(page, "txtResult").Text = "QY";
+            Assert.Equal("C00007", Shown(grid, code));
+            TheProgram.Field<TextBox>(page, "txtResult").Text = "";
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE PriceMaterial SET Used = 1 WHERE GljCode = 'C00007'");
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 0;
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 2;
+            TheProgram.Field<CheckBox>(page, "CheckBoxOnlyUsed").Checked = true;
+            Assert.Equal("C00007", Shown(grid, code));
+            TheProgram.Field<CheckBox>(page, "CheckBoxBig0").Checked = true;
+            Assert.Equal("C00007", Shown(grid, code));
+            item.Close();
+        }
+
+        [Fact(Skip = "selects the column through the real mouse cursor, which Xvfb does not deliver reliably: the run hangs on the open dialog")]
+        public void ACoefficientSetOnAMaterialColumnRepricesItsRows()
+        {
+            FormItem item = Open("设置系数", 0);
+            foreach (string name in new[] { "原价", "系数" })
+                item.m_PrjModule.ExecuteNonQuery("GS_PriceMaterialCalFormula_Insert", 0, name, "");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE PriceMaterial SET 原价 = Price, 系数 = 1");
+            item.m_PrjModule.m_PrjProperty.MaterialCalFormula = "原价*系数+运杂费";
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 2;
+            var page = item.ctrlBasePrice.PMaterialCalControl;
+            BaseGrid grid = TheProgram.Field<BaseGrid>(page, "m_Grid_Material");
+            Button setup = TheProgram.Field<Button>(page, "btnSetupXs");
+            int col = grid.Cols["系数"].Index;
+            Action<string, bool> set = delegate(string value, bool all)
+            {
+                // The first click on a coefficient column turns on column selection, the next selects the column.
+                for (int n = 0; n < 2; n++)
+                {
+                    System.Drawing.Rectangle rc = grid.GetCellRect(grid.Rows.Fixed, col, true);
+                    Cursor.Position = grid.PointToScreen(new System.Drawing.Point(rc.Left + 4, rc.Top + 4));
+                    TheProgram.Click(grid, grid.Rows.Fixed, col, false);
+                    typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { EventArgs.Empty });
+                }
+                TheProgram.Answer(delegate(Form dlg)
+                {
+                    var input = (Business.Dialog.Common.ImputValue)dlg;
+                    input.textBoxValue.Text = value;
+                    input.checkBoxOption.Checked = all;
+                    TheProgram.Field<Button>(dlg, "btnOk").PerformClick();
+                }, setup.PerformClick);
+            };
+            // The column is selected whole: the shown category's materials; 所有材料 goes through the tree's first row.
+            set("2", false);
+            Assert.Equal("600.0000,120.0000,4.5000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode IN ('C00001', 'C00003', 'C00006') ORDER BY GljCode"));
+            BaseGrid tree = TheProgram.Field<BaseGrid>(page, "m_Grid_Tree");
+            tree.Row = tree.Rows.Fixed + 1;
+            set("1.5", true);
+            Assert.Equal("450.0000,90.0000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode IN ('C00001', 'C00003') ORDER BY GljCode"));
+            Assert.Equal(tree.Rows.Fixed + 1, tree.Row);
+            item.Close();
+        }
+
+        /// <summary>Runs action once the dialog has idled (its buttons are enabled on Application.Idle).</summary>
+        static void Later(Action action)
+        {
+            Timer timer = new Timer();
+            timer.Interval = 100;
+            timer.Tick += delegate { timer.Stop(); timer.Dispose(); action(); };
+            timer.Start();
+        }
+
+        [Fact]
+        public void ImportedShiftCoefficientsRepriceTheMachinesTheyName()
+        {
+            FormItem item = Open("导入机械系数", 4);
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                TheProgram.Field<ListBox>(dlg, "listMachineOneNumSort").SelectedIndex = 0;
+                Later(TheProgram.Field<Button>(dlg, "ButtonImport").PerformClick);
+            }, () => TheProgram.Press(MachineBar(item), "导入系数"));
+            // J1001: 35.6 × 1.1 + 82.224; J2001 is not in the table.
+            Assert.Equal("1.1000,121.3840,1.0000", Query(item, "SELECT CONCAT_WS(',', (SELECT OneNum FROM PriceMachine WHERE GljCode = 'J1001'), "
+                + "(SELECT Price FROM PriceMachine WHERE GljCode = 'J1001'), (SELECT OneNum FROM PriceMachine WHERE GljCode = 'J2001'))"));
+            Assert.Equal(121.384m, Convert.ToDecimal(grid[grid.Rows.Fixed, grid.Cols.Fixed + Business.PrjMachine.PrjMachineMainCols.ColPrice]));
+            item.Close();
+        }
+
+        /// <summary>The machine list's tool bar.</summary>
+        static ToolStrip MachineBar(FormItem item)
+        {
+            Control panel = TheProgram.Field<Control>(item.ctrlBasePrice.PMachineControl, "PnlMachineMain");
+            return TheProgram.Find<C1ToolBar>(panel, b => true);
+        }
+
+        [Fact]
+        public void AMachineSizeBetweenTwoNeighboursGetsInterpolatedComposition()
+        {
+            FormItem item = Open("补充机械台时费", 0);
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE PriceMachine SET GGName = '液压 斗容(m3)', GGNumeric = 2 WHERE GljCode = 'J1002'");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "INSERT INTO PriceMachineDetail (GljCode, DetailCode, Unit, Price, LimitPrice, OldAmount, NewAmount, Type) VALUES ('J1002', 'C00007', 'kg', 5, 5, 1, 1, 2)");
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 4;
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+            grid.Select(grid.GetCellRange(grid.Rows.Fixed, grid.Cols.Fixed + 2, grid.Rows.Fixed + 1, grid.Cols.Fixed + 2));
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                TheProgram.Field<TextBox>(dlg, "txtModel").Text = "1.5";
+                TheProgram.Field<Button>(dlg, "btnOK").PerformClick();
+            }, () => TheProgram.Press(MachineBar(item), "补充机械台时费"));
+            Assert.Equal("单斗挖掘机_1.5,台时,1.5000", Query(item, "SELECT CONCAT_WS(',', Name, Unit, GGNumeric) FROM PriceMachine WHERE GljCode = 'J1002_0'"));
+            // Amounts on the line through (1, 2.7 | 14.9) and (2, 2.4 | 10.6); C00007, only in J1002, is copied.
+            Assert.Equal("A0003 2.5500,C00006 12.7500,C00007 1.0000", Query(item, "SELECT CONCAT(DetailCode, ' ', OldAmount) FROM PriceMachineDetail WHERE GljCode = 'J1002_0' ORDER BY DetailCode"));
+            Assert.Equal("J1002_0", grid[grid.Row, grid.Cols.Fixed + Business.PrjMachine.PrjMachineMainCols.ColGLjCode]);
+            item.Close();
+        }
+
+        [Fact]
+        public void APartAddedToAMachineAndGivenAnAmountRepricesIt()
+        {
+            FormItem item = Open("机械组成", 4);
+            BaseGrid machines = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+            BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
+            machines.Row = machines.Rows.Fixed + 1;
+            Assert.Equal("A0003,C00006", Shown(parts, Business.PrjMachine.PrjMachineDetailCols.ColDetailCode));
+            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), "C00003");
+            int row = GridPages.RowOf(parts, Business.PrjMachine.PrjMachineDetailCols.ColDetailCode, "C00003");
+            TheProgram.Edit(parts, row, parts.ColFixed + Business.PrjMachine.PrjMachineDetailCols.ColNewAmount, "2");
+            // Each fee class is summed from the parts: J1002 has no first-class part, second class 61.188 + 2 × 60.
+            Assert.Equal("2.0000,181.1880", Query(item, "SELECT CONCAT_WS(',', (SELECT NewAmount FROM PriceMachineDetail WHERE GljCode = 'J1002' AND DetailCode = 'C00003'), "
+                + "(SELECT Price FROM PriceMachine WHERE GljCode = 'J1002'))"));
+            item.Close();
+        }
     }
 }

@@ -212,13 +212,31 @@ namespace WaterCost.Tests
             return Answer(click, null, answer, answer);
         }
 
+        /// <summary>Runs what a click runs; each window or message box it opens is handed once, in the tick that
+        /// finds it, to <paramref name="user"/>, who works it as the user would. Returns the texts of the message boxes.</summary>
+        public static List<string> Answer(Action<Form> user, Action click)
+        {
+            List<string> texts = new List<string>();
+            List<Form> seen = new List<Form>();
+            Answer(click, f =>
+            {
+                if (seen.Contains(f)) return true;
+                seen.Add(f);
+                if (MessageText(f) != null) texts.Add(MessageText(f));
+                user(f);
+                return true;
+            }, DialogResult.OK, DialogResult.Cancel, false, true);
+            return texts;
+        }
+
         /// <summary>Runs what a click runs while a user answers the modal windows it opens: a message box is read
         /// and answered with <paramref name="messages"/>; another window is handed to <paramref name="user"/>
         /// after the tick that finds it when <paramref name="later"/> (so that ticks go on, and find what it
         /// opens, while the user works it), else in that tick; again while it stays open; one the user does
-        /// not take is answered with <paramref name="dialogs"/>. Returns the texts of the message boxes.</summary>
+        /// not take is answered with <paramref name="dialogs"/>; <paramref name="boxes"/> hands the message boxes to the
+        /// user too. Returns the texts of the message boxes.</summary>
         public static List<string> Answer(Action click, Func<Form, bool> user, DialogResult messages = DialogResult.OK,
-            DialogResult dialogs = DialogResult.Cancel, bool later = true)
+            DialogResult dialogs = DialogResult.Cancel, bool later = true, bool boxes = false)
         {
             List<string> texts = new List<string>();
             List<Form> busy = new List<Form>();
@@ -231,7 +249,7 @@ namespace WaterCost.Tests
                     if (Waiting(f) && (f.DialogResult == DialogResult.None || MessageText(f) != null)) top = f;
                 if (top == null || busy.Contains(top)) return;
                 string text = MessageText(top);
-                if (text != null) { texts.Add(text); top.DialogResult = messages; return; }
+                if (text != null && !boxes) { texts.Add(text); top.DialogResult = messages; return; }
                 if (user == null) { top.DialogResult = dialogs; return; }
                 busy.Add(top);
                 MethodInvoker work = delegate
@@ -267,18 +285,6 @@ namespace WaterCost.Tests
             foreach (ToolStripItem item in bar.Items)
                 if (item.Text == text) { item.PerformClick(); Application.DoEvents(); return; }
             throw new ArgumentException("no button " + text);
-        }
-
-        /// <summary>Types <paramref name="text"/> into a grid cell and presses Enter, as the user edits.</summary>
-        public static void Type(C1.Win.C1FlexGrid.C1FlexGrid grid, int row, int col, string text)
-        {
-            grid.Row = row; grid.Col = col;
-            MethodInfo start = typeof(C1.Win.C1FlexGrid.C1FlexGridBase).GetMethod("StartEditing", BindingFlags.NonPublic | BindingFlags.Instance);
-            if (!(bool)start.Invoke(grid, new object[] { row, col, null, false })) throw new InvalidOperationException("cell " + row + "," + col + " is not editable");
-            foreach (Control c in grid.Controls)
-                if (c.Visible && (c is TextBox || c is ComboBox)) c.Text = text;
-            grid.FinishEditing();
-            Application.DoEvents();
         }
 
         /// <summary>Clicks a grid cell with the mouse; <paramref name="button"/> clicks its cell button at the right edge.</summary>
