@@ -124,7 +124,7 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
         /// <summary>The project window of a filled project, on its 报表输出 page.</summary>
         static ReportControl Page()
         {
-            if (page == null)
+            if (page == null || window.IsDisposed)
             {
                 window = TheProgram.OpenWindow("报表页面");
                 Fill(window.m_PrjModule);
