@@ -62,7 +62,7 @@ INSERT INTO GljAssortDetail (RationSort, AssortCode, DetailCode, Amount) VALUES
 GO
 INSERT INTO GljAssortChange (ChangeWayID, RationSort, WayName, isSelect) VALUES (1, 1, '二级配改三级配', 0)
 GO
-INSERT INTO GljAssortChangeDetail (ChangeWayID, GljCode, ChangeCode, Number) VALUES (1, 'C00001', '*0.9', 0.9)
+INSERT INTO GljAssortChangeDetail (ChangeWayID, GljCode, ChangeCode, Number) VALUES (1, 'C00001', '*', 0.9)
 GO
 INSERT INTO GljFetchFeeSort (RationSort, FeeSortID, FeeSort, CalFormula) VALUES
   (1, 1, '建筑工程', '直接费+间接费+利润+材料补差+税金'), (1, 2, '安装工程', '直接费+间接费+利润+材料补差+税金')
@@ -125,6 +125,15 @@ INSERT INTO GljMachine (RationSort, GljCode, TreeID, Name, Spell, Unit, GGName, 
   (1, 'J3002', 3, '自卸汽车', 'ZXQC', '台时', '载重量(t)', 12, 30.5, 1.2)
 GO
 INSERT INTO GljMachineDetail (RationSort, GljCode, DetailCode, Amount, Type) VALUES (1, 'J3002', 'A0003', 1.3, 2), (1, 'J3002', 'C00006', 14.0, 2)
+GO
+INSERT INTO GljMachineSort (TreeID, RationSort, TreeCode, Name) VALUES (6, 1, '0005', '台时费用')
+GO
+INSERT INTO GljMachine (RationSort, GljCode, TreeID, Name, Spell, Unit, GGName, GGNumeric, OneTotol, ThreeTotol) VALUES
+  (1, 'J9001', 6, '一类费用', 'YLFY', '元', '', 0, 1, 0), (1, 'J9003', 6, '三类费用', 'SLFY', '元', '', 0, 0, 1)
+GO
+INSERT INTO GljMachineDetail (RationSort, GljCode, DetailCode, Amount, Type) VALUES
+  (1, 'J1001', 'J9001', 35.6, 1), (1, 'J1002', 'J9001', 19.0, 1), (1, 'J2001', 'J9001', 3.29, 1), (1, 'J3001', 'J9001', 22.59, 1), (1, 'J3001', 'J9003', 1.2, 3),
+  (1, 'J3002', 'J9001', 30.5, 1), (1, 'J3002', 'J9003', 1.2, 3), (1, 'J4001', 'J9001', 9.32, 1), (1, 'J4002', 'J9001', 1.35, 1), (1, 'J4003', 'J9001', 40.1, 1)
 GO
 INSERT INTO FoundationRationChapter (TreeID, RationSort, TreeCode, Name, `Range`, Content) VALUES
   (8, 1, '00010003', '挖掘机挖装土自卸汽车运输', '10003', '挖掘机挖装自卸汽车运输;')

@@ -6,11 +6,11 @@ BEGIN
   SET d.Price = p.Price, d.LimitPrice = p.LimitPrice;
   UPDATE ProjRationDetail d JOIN ProjPrice p ON p.PriceCode = d.GljCode SET d.Price = p.Price, d.LimitPrice = p.Price WHERE d.GljSort = 16;
   UPDATE PriceMachineDetail d JOIN (
-    SELECT GljCode, Price, LimitPrice FROM PriceManual UNION ALL SELECT GljCode, Price, LimitPrice FROM PriceMaterial) p ON p.GljCode = d.DetailCode
-  SET d.Price = p.Price, d.LimitPrice = p.LimitPrice;
+    SELECT GljCode, Unit, Price, LimitPrice FROM PriceManual UNION ALL SELECT GljCode, Unit, Price, LimitPrice FROM PriceMaterial) p ON p.GljCode = d.DetailCode
+  SET d.Price = p.Price / IF(p.Unit = 't' AND d.Unit = 'kg', 1000, 1), d.LimitPrice = p.LimitPrice / IF(p.Unit = 't' AND d.Unit = 'kg', 1000, 1);
   UPDATE PriceAssortDetail d JOIN (
-    SELECT GljCode, Price, LimitPrice FROM PriceManual UNION ALL SELECT GljCode, Price, LimitPrice FROM PriceMaterial) p ON p.GljCode = d.DetailCode
-  SET d.Price = p.Price, d.LimitPrice = p.LimitPrice;
+    SELECT GljCode, Unit, Price, LimitPrice FROM PriceManual UNION ALL SELECT GljCode, Unit, Price, LimitPrice FROM PriceMaterial) p ON p.GljCode = d.DetailCode
+  SET d.Price = p.Price / IF(p.Unit = 't' AND d.Unit = 'kg', 1000, 1), d.LimitPrice = p.LimitPrice / IF(p.Unit = 't' AND d.Unit = 'kg', 1000, 1);
 END
 GO
 CREATE PROCEDURE GS_Material_SelectSort()

@@ -17,8 +17,7 @@ INSERT INTO PriceMachine (TreeID, GljCode, Name, Spell, Unit, GGName, GGNumeric,
 VALUES (IFNULL(p_TreeID, 0), p_GLJCode, p_Name, FUN_GETSPELL(p_Name), p_Unit, p_GGName, IFNULL(p_GGNumeric, 0), IFNULL(p_OneTotol, 0), IFNULL(p_OneTotolLimit, 0),
   IFNULL(p_OneNum, 1), IFNULL(p_TwoTotol, 0), IFNULL(p_TwoTotolLimit, 0), IFNULL(p_TwoNum, 1), IFNULL(p_ThreeTotol, 0), IFNULL(p_ThreeTotolLimit, 0), IFNULL(p_ThreeNum, 1),
   p_Memo, IFNULL(p_ToPrinter, 0), 1,
-  IFNULL(p_OneTotol, 0) * IFNULL(p_OneNum, 1) + IFNULL(p_TwoTotol, 0) * IFNULL(p_TwoNum, 1) + IFNULL(p_ThreeTotol, 0) * IFNULL(p_ThreeNum, 1),
-  IFNULL(p_OneTotolLimit, 0) * IFNULL(p_OneNum, 1) + IFNULL(p_TwoTotolLimit, 0) * IFNULL(p_TwoNum, 1) + IFNULL(p_ThreeTotolLimit, 0) * IFNULL(p_ThreeNum, 1))
+  IFNULL(p_OneTotol, 0) + IFNULL(p_TwoTotol, 0) + IFNULL(p_ThreeTotol, 0), IFNULL(p_OneTotolLimit, 0) + IFNULL(p_TwoTotolLimit, 0) + IFNULL(p_ThreeTotolLimit, 0))
 GO
 CREATE PROCEDURE GS_Machine_Update(p_GLJCode varchar(20), p_Name varchar(100), p_Unit varchar(20), p_GGName varchar(50), p_GGNumeric decimal(18,4),
   p_OneTotol decimal(18,4), p_OneTotolLimit decimal(18,4), p_OneNum decimal(18,4), p_TwoTotol decimal(18,4), p_TwoTotolLimit decimal(18,4), p_TwoNum decimal(18,4),
@@ -32,8 +31,8 @@ BEGIN
     OneTotol = IFNULL(p_OneTotol, 0), OneTotolLimit = IFNULL(p_OneTotolLimit, 0), OneNum = IFNULL(p_OneNum, 1), TwoTotol = IFNULL(p_TwoTotol, 0),
     TwoTotolLimit = IFNULL(p_TwoTotolLimit, 0), TwoNum = IFNULL(p_TwoNum, 1), ThreeTotol = IFNULL(p_ThreeTotol, 0), ThreeTotolLimit = IFNULL(p_ThreeTotolLimit, 0),
     ThreeNum = IFNULL(p_ThreeNum, 1), Memo = p_Memo, ToPrinter = IFNULL(p_ToPrinter, 0),
-    Price = IFNULL(p_OneTotol, 0) * IFNULL(p_OneNum, 1) + IFNULL(p_TwoTotol, 0) * IFNULL(p_TwoNum, 1) + IFNULL(p_ThreeTotol, 0) * IFNULL(p_ThreeNum, 1),
-    PriceLimit = IFNULL(p_OneTotolLimit, 0) * IFNULL(p_OneNum, 1) + IFNULL(p_TwoTotolLimit, 0) * IFNULL(p_TwoNum, 1) + IFNULL(p_ThreeTotolLimit, 0) * IFNULL(p_ThreeNum, 1)
+    Price = IFNULL(p_OneTotol, 0) + IFNULL(p_TwoTotol, 0) + IFNULL(p_ThreeTotol, 0),
+    PriceLimit = IFNULL(p_OneTotolLimit, 0) + IFNULL(p_TwoTotolLimit, 0) + IFNULL(p_ThreeTotolLimit, 0)
   WHERE GljCode = p_GLJCodeOld;
 END
 GO
@@ -49,11 +48,17 @@ END
 GO
 CREATE PROCEDURE GS_Machine_ComputeAllPrice()
 BEGIN
-  UPDATE PriceMachine m LEFT JOIN (SELECT GljCode, SUM(NewAmount * Price) AS T, SUM(NewAmount * LimitPrice) AS L FROM PriceMachineDetail GROUP BY GljCode) d
-    ON d.GljCode = m.GljCode
-  SET m.TwoTotol = IFNULL(d.T, 0), m.TwoTotolLimit = IFNULL(d.L, 0);
-  UPDATE PriceMachine SET Price = OneTotol * OneNum + TwoTotol * TwoNum + ThreeTotol * ThreeNum,
-    PriceLimit = OneTotolLimit * OneNum + TwoTotolLimit * TwoNum + ThreeTotolLimit * ThreeNum;
+  UPDATE PriceMachine m JOIN (SELECT d.GljCode,
+      SUM(IF(d.Type = 1, d.NewAmount * d.Price, 0) + IF(d.Type = 0, d.NewAmount * IFNULL(s.OneTotol, 0), 0)) AS O,
+      SUM(IF(d.Type = 2, d.NewAmount * d.Price, 0) + IF(d.Type = 0, d.NewAmount * IFNULL(s.TwoTotol, 0), 0)) AS T,
+      SUM(IF(d.Type = 3, d.NewAmount * d.Price, 0) + IF(d.Type = 0, d.NewAmount * IFNULL(s.ThreeTotol, 0), 0)) AS H,
+      SUM(IF(d.Type = 1, d.NewAmount * d.LimitPrice, 0) + IF(d.Type = 0, d.NewAmount * IFNULL(s.OneTotolLimit, 0), 0)) AS OL,
+      SUM(IF(d.Type = 2, d.NewAmount * d.LimitPrice, 0) + IF(d.Type = 0, d.NewAmount * IFNULL(s.TwoTotolLimit, 0), 0)) AS TL,
+      SUM(IF(d.Type = 3, d.NewAmount * d.LimitPrice, 0) + IF(d.Type = 0, d.NewAmount * IFNULL(s.ThreeTotolLimit, 0), 0)) AS HL
+    FROM PriceMachineDetail d LEFT JOIN PriceMachine s ON s.GljCode = d.DetailCode GROUP BY d.GljCode) d ON d.GljCode = m.GljCode
+  SET m.OneTotol = d.O * m.OneNum, m.TwoTotol = d.T * m.TwoNum, m.ThreeTotol = d.H * m.ThreeNum,
+    m.OneTotolLimit = d.OL * m.OneNum, m.TwoTotolLimit = d.TL * m.TwoNum, m.ThreeTotolLimit = d.HL * m.ThreeNum;
+  UPDATE PriceMachine SET Price = OneTotol + TwoTotol + ThreeTotol, PriceLimit = OneTotolLimit + TwoTotolLimit + ThreeTotolLimit;
   UPDATE PriceMachine m SET m.Used = EXISTS (SELECT 1 FROM ProjRationDetail d WHERE d.GljCode = m.GljCode);
   CALL GS_Detail_RefreshPrice();
 END
@@ -76,7 +81,8 @@ END
 GO
 CREATE PROCEDURE GS_MachineDetail_SelectAllWMachineCodeLogic(p_GljCode varchar(20))
 SELECT d.GljCode, d.DetailCode, g.Name, d.Unit, d.Price, d.LimitPrice, d.OldAmount, d.ChangeFormula, d.NewAmount, d.Type
-FROM PriceMachineDetail d LEFT JOIN (SELECT GljCode, Name FROM PriceManual UNION ALL SELECT GljCode, Name FROM PriceMaterial) g ON g.GljCode = d.DetailCode
+FROM PriceMachineDetail d LEFT JOIN (SELECT GljCode, Name FROM PriceManual UNION ALL SELECT GljCode, Name FROM PriceMaterial UNION ALL SELECT GljCode, Name FROM PriceMachine) g
+  ON g.GljCode = d.DetailCode
 WHERE d.GljCode = p_GljCode ORDER BY d.DetailCode
 GO
 CREATE PROCEDURE GS_MachineDetail_Insert(p_GljCode varchar(20), p_DetailCode varchar(20), p_Unit varchar(20), p_Price decimal(18,4), p_LimitPrice decimal(18,4),
@@ -92,17 +98,22 @@ CREATE PROCEDURE GS_MachineDetail_Delete(p_GljCode varchar(20), p_DetailCode var
 DELETE FROM PriceMachineDetail WHERE GljCode = p_GljCode AND DetailCode = p_DetailCode
 GO
 CREATE PROCEDURE Gs_MachineDetail_Machine2Detail(p_GljCode varchar(20), p_DetailCode varchar(20))
-INSERT INTO PriceMachineDetail (GljCode, DetailCode, Unit, Price, LimitPrice, OldAmount, NewAmount, Type)
-SELECT p_GljCode, d.DetailCode, g.Unit, IFNULL(g.Price, 0), IFNULL(g.LimitPrice, 0), d.Amount, d.Amount, d.Type
-FROM gsfoundation.GljMachineDetail d JOIN ItemSetup i ON i.RationSort = d.RationSort
-LEFT JOIN (SELECT GljCode, Unit, Price, LimitPrice FROM PriceManual UNION ALL SELECT GljCode, Unit, Price, LimitPrice FROM PriceMaterial) g ON g.GljCode = d.DetailCode
-WHERE d.GljCode = p_DetailCode AND NOT EXISTS (SELECT 1 FROM PriceMachineDetail x WHERE x.GljCode = p_GljCode AND x.DetailCode = d.DetailCode)
+BEGIN
+  DECLARE v_amount decimal(18,4);
+  SELECT NewAmount INTO v_amount FROM PriceMachineDetail WHERE GljCode = p_GljCode AND DetailCode = p_DetailCode;
+  UPDATE PriceMachineDetail x JOIN (SELECT DetailCode, NewAmount FROM PriceMachineDetail WHERE GljCode = p_DetailCode) d ON d.DetailCode = x.DetailCode
+  SET x.OldAmount = x.OldAmount + d.NewAmount * v_amount, x.NewAmount = x.NewAmount + d.NewAmount * v_amount WHERE x.GljCode = p_GljCode;
+  INSERT INTO PriceMachineDetail (GljCode, DetailCode, Unit, Price, LimitPrice, OldAmount, NewAmount, Type)
+  SELECT p_GljCode, d.DetailCode, d.Unit, d.Price, d.LimitPrice, d.NewAmount * v_amount, d.NewAmount * v_amount, d.Type
+  FROM PriceMachineDetail d WHERE d.GljCode = p_DetailCode AND NOT EXISTS (SELECT 1 FROM PriceMachineDetail x WHERE x.GljCode = p_GljCode AND x.DetailCode = d.DetailCode);
+  DELETE FROM PriceMachineDetail WHERE GljCode = p_GljCode AND DetailCode = p_DetailCode AND EXISTS (SELECT 1 FROM (SELECT GljCode FROM PriceMachineDetail) y WHERE y.GljCode = p_DetailCode);
+END
 GO
 CREATE PROCEDURE GS_PriceMachine_ImportNum(p_NumSortID int)
 BEGIN
-  UPDATE PriceMachine m JOIN gsfoundation.GljMachineOneNum n ON n.GljCode = m.GljCode AND n.NumSortID = p_NumSortID SET m.OneNum = n.OneNum;
-  UPDATE PriceMachine SET Price = OneTotol * OneNum + TwoTotol * TwoNum + ThreeTotol * ThreeNum,
-    PriceLimit = OneTotolLimit * OneNum + TwoTotolLimit * TwoNum + ThreeTotolLimit * ThreeNum;
+  UPDATE PriceMachine m JOIN gsfoundation.GljMachineOneNum n ON n.GljCode = m.GljCode AND n.NumSortID = p_NumSortID
+  SET m.OneTotol = m.OneTotol / m.OneNum * n.OneNum, m.OneTotolLimit = m.OneTotolLimit / m.OneNum * n.OneNum, m.OneNum = n.OneNum;
+  UPDATE PriceMachine SET Price = OneTotol + TwoTotol + ThreeTotol, PriceLimit = OneTotolLimit + TwoTotolLimit + ThreeTotolLimit;
 END
 GO
 CREATE PROCEDURE GS_DFS_selectMachine(p_MaterialCode varchar(20), p_Sort int)

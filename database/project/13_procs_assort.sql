@@ -129,10 +129,19 @@ SELECT PriceID, PriceCode, Name, Unit, Price FROM ProjPrice WHERE PriceSort & 8 
 GO
 CREATE PROCEDURE GS_SSL_Compute()
 BEGIN
+  DECLARE v_len int;
   UPDATE PriceSslTable s JOIN ProjPrice p ON p.PriceID = s.PriceID SET s.Price = p.Price / FUN_GetUnitPreNum(p.Unit);
   UPDATE PriceSslTable s JOIN ProjPrice p ON p.PriceID = s.PriceQlID SET s.PriceQl = p.Price / FUN_GetUnitPreNum(p.Unit);
-  UPDATE PriceSslTable SET Total = (Price * IF(pricenum = 0, 1, pricenum) + PriceQl * priceQLNum) * IF(QcNum = 0, 1, QcNum) * IF(totalpercent = 0, 100, totalpercent) / 100;
-  UPDATE PriceMaterial m SET m.Price = (SELECT IFNULL(SUM(s.Total), 0) FROM PriceSslTable s WHERE s.GljCode = m.GljCode AND CHAR_LENGTH(s.TreeCode) = 4)
+  UPDATE PriceSslTable s SET s.Total = (s.Price * s.pricenum * (s.QcNum + s.priceQLNum) / 100 + s.PriceQl * s.priceQLNum / 100) * s.PriceZSNum
+  WHERE NOT EXISTS (SELECT 1 FROM (SELECT GljCode, TreeCode FROM PriceSslTable) c WHERE c.GljCode = s.GljCode AND CHAR_LENGTH(c.TreeCode) > CHAR_LENGTH(s.TreeCode)
+    AND LEFT(c.TreeCode, CHAR_LENGTH(s.TreeCode)) = s.TreeCode);
+  SELECT IFNULL(MAX(CHAR_LENGTH(TreeCode)), 0) INTO v_len FROM PriceSslTable;
+  WHILE v_len > 4 DO
+    SET v_len = v_len - 4;
+    UPDATE PriceSslTable s JOIN (SELECT GljCode, LEFT(TreeCode, v_len) AS Parent, SUM(Total * totalpercent / 100) AS T FROM PriceSslTable
+      WHERE CHAR_LENGTH(TreeCode) = v_len + 4 GROUP BY GljCode, LEFT(TreeCode, v_len)) c ON c.GljCode = s.GljCode AND c.Parent = s.TreeCode SET s.Total = c.T;
+  END WHILE;
+  UPDATE PriceMaterial m SET m.Price = (SELECT IFNULL(SUM(s.Total * s.totalpercent / 100), 0) FROM PriceSslTable s WHERE s.GljCode = m.GljCode AND CHAR_LENGTH(s.TreeCode) = 4)
   WHERE LEFT(m.GljCode, 6) = 'C06SSL' AND EXISTS (SELECT 1 FROM PriceSslTable s WHERE s.GljCode = m.GljCode);
   CALL GS_Detail_RefreshPrice();
 END

@@ -8,8 +8,9 @@ BEGIN
     CASE GljCode WHEN 'C110010' THEN '电' WHEN 'C110020' THEN '风' WHEN 'C110030' THEN '水' END
   FROM gsfoundation.GljMaterial WHERE RationSort = p_RationSort;
   INSERT IGNORE INTO PriceMachineSort (TreeID, TreeCode, Name) SELECT TreeID, TreeCode, Name FROM gsfoundation.GljMachineSort WHERE RationSort = p_RationSort;
-  INSERT IGNORE INTO PriceMachine (TreeID, GljCode, Name, Spell, Unit, GGName, GGNumeric, OneTotol, OneTotolLimit, ThreeTotol, ThreeTotolLimit)
-  SELECT TreeID, GljCode, Name, Spell, Unit, GGName, GGNumeric, OneTotol, OneTotol, ThreeTotol, ThreeTotol FROM gsfoundation.GljMachine WHERE RationSort = p_RationSort;
+  INSERT IGNORE INTO PriceMachine (TreeID, GljCode, Name, Spell, Unit, GGName, GGNumeric, OneTotol, OneTotolLimit, ThreeTotol, ThreeTotolLimit, Price, PriceLimit)
+  SELECT TreeID, GljCode, Name, Spell, Unit, GGName, GGNumeric, OneTotol, OneTotol, ThreeTotol, ThreeTotol, OneTotol + ThreeTotol, OneTotol + ThreeTotol
+  FROM gsfoundation.GljMachine WHERE RationSort = p_RationSort;
   INSERT IGNORE INTO PriceMachineDetail (GljCode, DetailCode, Unit, Price, LimitPrice, OldAmount, NewAmount, Type)
   SELECT d.GljCode, d.DetailCode, g.Unit, IFNULL(g.Price, 0), IFNULL(g.LimitPrice, 0), d.Amount, d.Amount, d.Type
   FROM gsfoundation.GljMachineDetail d LEFT JOIN GS_Glj g ON g.GljCode = d.DetailCode WHERE d.RationSort = p_RationSort;
