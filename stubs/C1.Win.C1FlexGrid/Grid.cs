@@ -294,12 +294,16 @@ namespace C1.Win.C1FlexGrid
         {
             pendingRebuild = false;
             int keep = row, keepSel = rowSel;
+            bool wasEmpty = true;
+            for (int r = rows.Fixed; r < rows.Count; r++) if (rows[r].view != null) wasEmpty = false;
             if (rows.Count > rows.Fixed) rows.RemoveRange(rows.Fixed, rows.Count - rows.Fixed);
             if (view == null) return;
             var list = new List<RowCol>(view.Count);
             foreach (DataRowView drv in view) list.Add(new Row { view = drv });
             rows.InsertItems(rows.Fixed, list);
             bool any = rows.Count > rows.Fixed;
+            // The cursor follows the binding's position, which moves to the first item when an empty list gets one.
+            if (keep < 0 && wasEmpty && any) keep = keepSel = rows.Fixed;
             row = keep < 0 ? keep : !any ? -1 : Math.Max(rows.Fixed, Math.Min(keep, rows.Count - 1));
             rowSel = row < 0 ? row : Math.Max(rows.Fixed, Math.Min(keepSel, rows.Count - 1));
         }

@@ -1,0 +1,159 @@
+using System;
+using System.Data;
+using System.Reflection;
+using System.Windows.Forms;
+using Business.PrjMachine;
+using C1.Win.C1Command;
+using WaterCost.Ixtator;
+using Xunit;
+
+namespace WaterCost.Tests
+{
+    /// <summary>基础价格's machines, sand and gravel and mixes: what the pages compute and what 计算当前 computes agree.</summary>
+    public class BasePriceRuleTests
+    {
+        /// <summary>A new project's window on 基础价格 with the sub-tab at index shown.</summary>
+        static FormItem Open(string name, int index)
+        {
+            FormItem item = TheProgram.OpenWindow(name);
+            item.tabControl.SelectedIndex = 1;
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = index;
+            return item;
+        }
+
+        static string Query(FormItem item, string sql)
+        {
+            return GridPages.Column(item.m_PrjModule, sql);
+        }
+
+        static void CalculateCurrent(FormItem item)
+        {
+            TheProgram.Click(TheProgram.Field<C1Command>(item, "ITEM_Func_Current"));
+        }
+
+        /// <summary>Runs action; when it opens DlgInsertDetail, double-clicks the rows of the page's grid
+        /// (ctrl: manualCtrl/materialCtrl/machineCtrl, grid: its property) whose code is in codes, then 确定;
+        /// message boxes are answered with answer.</summary>
+        static void Pick(string ctrl, string grid, Action action, DialogResult answer, params string[] codes)
+        {
+            TheProgram.Answer(action, dlg =>
+            {
+                if (!(dlg is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)) return false;
+                object page = TheProgram.Field<object>(dlg, ctrl);
+                BaseGrid source = (BaseGrid)page.GetType().GetProperty(grid).GetValue(page, null);
+                foreach (string code in codes)
+                {
+                    source.Row = Row(source, -1, code);
+                    source.GetType().GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(source, new object[] { EventArgs.Empty });
+                }
+                dlg.GetType().GetMethod("ButtonOk_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(dlg, new object[] { null, EventArgs.Empty });
+                return true;
+            }, answer, DialogResult.Cancel, false);
+        }
+
+        /// <summary>The row whose column col (after the fixed columns; -1: any column) shows text.</summary>
+        static int Row(BaseGrid grid, int col, string text)
+        {
+            for (int r = grid.Rows.Fixed; r < grid.Rows.Count; r++)
+                for (int c = 0; c < grid.Cols.Count; c++)
+                    if ((col < 0 || c == grid.ColFixed + col) && text.Equals(Convert.ToString(grid[r, c]))) return r;
+            throw new InvalidOperationException(text + " is not shown");
+        }
+
+        /// <summary>The tool bar of the panel that holds the grid.</summary>
+        static ToolStrip Bar(BaseGrid grid)
+        {
+            return TheProgram.Find<C1ToolBar>(grid.Parent, b => true);
+        }
+
+        /// <summary>The machine list with the machines of the named tree node shown.</summary>
+        static BaseGrid Machines(FormItem item, string node)
+        {
+            BaseGrid tree = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Tree");
+            tree.Row = Row(tree, -1, node);
+            return TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+        }
+
+        [Fact]
+        public void MachineClassesAreScaledOnceAndSummedByTheirParts()
+        {
+            FormItem item = Open("机械系数", 4);
+            BaseGrid machines = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+            machines.Row = Row(machines, PrjMachineMainCols.ColGLjCode, "J1001");
+            TheProgram.Edit(machines, machines.Row, machines.ColFixed + PrjMachineMainCols.ColOneNum, "1.1");
+            // J1001: first class 35.6 × 1.1, second class 2.7 × 5.62 + 14.9 × 4.5.
+            Assert.Equal("39.1600,82.2240,121.3840", Query(item, "SELECT CONCAT_WS(',', OneTotol, TwoTotol, Price) FROM PriceMachine WHERE GljCode = 'J1001'"));
+            CalculateCurrent(item);
+            Assert.Equal("39.1600,82.2240,121.3840", Query(item, "SELECT CONCAT_WS(',', OneTotol, TwoTotol, Price) FROM PriceMachine WHERE GljCode = 'J1001'"));
+            machines.Row = Row(machines, PrjMachineMainCols.ColGLjCode, "J1001");
+            Assert.Equal(121.384m, Convert.ToDecimal(machines[machines.Row, machines.ColFixed + PrjMachineMainCols.ColPrice]));
+            item.Close();
+        }
+        [Fact]
+        public void PartsAddedToANewMachinePriceItInTheirClass()
+        {
+            FormItem item = Open("机械组成类别", 4);
+            BaseGrid machines = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+            BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
+            GridPages.Click(machines, machines.UIElement.COMM_ADD, machines.Rows.Count - 1);
+            string code = Convert.ToString(machines[machines.Row, machines.ColFixed + PrjMachineMainCols.ColGLjCode]);
+            // Parts picked from the dialog come one each, in the first class.
+            Pick("manualCtrl", "GridManual", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "A0002");
+            Assert.Equal("6.6100,6.6100", Query(item, "SELECT CONCAT_WS(',', OneTotol, Price) FROM PriceMachine WHERE GljCode = '" + code + "'"));
+            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "C00006");
+            Assert.Equal("11.1100,11.1100", Query(item, "SELECT CONCAT_WS(',', OneTotol, Price) FROM PriceMachine WHERE GljCode = '" + code + "'"));
+            CalculateCurrent(item);
+            Assert.Equal("11.1100,0.0000,11.1100", Query(item, "SELECT CONCAT_WS(',', OneTotol, TwoTotol, Price) FROM PriceMachine WHERE GljCode = '" + code + "'"));
+            item.Close();
+        }
+        [Fact]
+        public void AnInterpolatedMachineSizeIsPricedByCalculateCurrent()
+        {
+            FormItem item = Open("补充台时费单价", 4);
+            BaseGrid machines = Machines(item, "运输机械");
+            int row = Row(machines, PrjMachineMainCols.ColGLjCode, "J3001");
+            machines.Select(machines.GetCellRange(row, machines.Cols.Fixed + 2, row + 1, machines.Cols.Fixed + 2));
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                TheProgram.Field<TextBox>(dlg, "txtModel").Text = "10";
+                TheProgram.Field<Button>(dlg, "btnOK").PerformClick();
+            }, () => TheProgram.Press(Bar(machines), "补充机械台时费"));
+            CalculateCurrent(item);
+            // Halfway between 8 t and 12 t: first class 26.545, second 1.3 × 5.62 + 12.4 × 4.5, third 1.2.
+            Assert.Equal("26.5450,63.1060,1.2000,90.8510", Query(item, "SELECT CONCAT_WS(',', OneTotol, TwoTotol, ThreeTotol, Price) FROM PriceMachine WHERE GljCode = 'J3002_0'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void AMachinePartExpandsIntoItsPartsTimesItsAmountAndMergesThem()
+        {
+            FormItem item = Open("替换机械明细", 4);
+            BaseGrid machines = Machines(item, "动力机械");
+            BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
+            machines.Row = Row(machines, PrjMachineMainCols.ColGLjCode, "J4001");
+            Pick("machineCtrl", "MachineGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "J4002");
+            int row = Row(parts, PrjMachineDetailCols.ColDetailCode, "J4002");
+            TheProgram.Edit(parts, row, parts.ColFixed + PrjMachineDetailCols.ColNewAmount, "2");
+            parts.Row = Row(parts, PrjMachineDetailCols.ColDetailCode, "J4002");
+            TheProgram.Answer(DialogResult.Yes, () => TheProgram.Press(Bar(parts), "替换机械明细"));
+            // J4001 takes 1.3 h, 46.8 kW·h and 9.32 first class; J4002, twice, 1.3 h, 16.8 kW·h and 1.35.
+            Assert.Equal("A0003 3.9000,C110010 80.4000,J9001 12.0200", Query(item, "SELECT CONCAT(DetailCode, ' ', NewAmount) FROM PriceMachineDetail WHERE GljCode = 'J4001' ORDER BY DetailCode"));
+            item.Close();
+        }
+        [Fact]
+        public void AReplacedMachinePartIsPricedByCalculateCurrent()
+        {
+            FormItem item = Open("替换机械组成", 4);
+            BaseGrid machines = Machines(item, "土石方机械");
+            BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
+            machines.Row = Row(machines, PrjMachineMainCols.ColGLjCode, "J1001");
+            parts.Row = Row(parts, PrjMachineDetailCols.ColDetailCode, "A0003");
+            Pick("manualCtrl", "GridManual", () => TheProgram.Press(Bar(parts), "替换"), DialogResult.No, "A0001");
+            Assert.Equal("A0001,C00006,J9001", Query(item, "SELECT DetailCode FROM PriceMachineDetail WHERE GljCode = 'J1001' ORDER BY DetailCode"));
+            CalculateCurrent(item);
+            // The replacement comes in the first class: 35.6 + 2.7 × 7.11, second class 14.9 × 4.5.
+            Assert.Equal("54.7970,67.0500,121.8470", Query(item, "SELECT CONCAT_WS(',', OneTotol, TwoTotol, Price) FROM PriceMachine WHERE GljCode = 'J1001'"));
+            item.Close();
+        }
+    }
+}
