@@ -155,5 +155,82 @@ namespace WaterCost.Tests
             Assert.Equal("54.7970,67.0500,121.8470", Query(item, "SELECT CONCAT_WS(',', OneTotol, TwoTotol, Price) FROM PriceMachine WHERE GljCode = 'J1001'"));
             item.Close();
         }
+        [Fact]
+        public void AMixOfKilogramsAndCubicMetresIsPricedPerKilogramAndAReplacementByCalculateCurrent()
+        {
+            FormItem item = Open("配合比公斤", 7);
+            BaseGrid mixes = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PAssortCtrl, "m_GridMain");
+            BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PAssortCtrl, "m_GridDetail");
+            parts.Row = Row(parts, Business.PrjAssort.PrjAssortDetailCols.DetailCode, "C00003");
+            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_REPLACE), DialogResult.No, "C00005");
+            CalculateCurrent(item);
+            // CHNT0001: 0.5 m3 of 砂 at 60 becomes 块石 at 50.
+            Assert.Equal("147.9550", Query(item, "SELECT Price FROM PriceAssort WHERE AssortCode = 'CHNT0001'"));
+            GridPages.Click(mixes, mixes.UIElement.COMM_ADD, mixes.Rows.Count - 1);
+            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "C00001", "C00004");
+            TheProgram.Edit(parts, Row(parts, Business.PrjAssort.PrjAssortDetailCols.DetailCode, "C00001"), parts.ColFixed + Business.PrjAssort.PrjAssortDetailCols.NewAmount, "350");
+            TheProgram.Edit(parts, Row(parts, Business.PrjAssort.PrjAssortDetailCols.DetailCode, "C00004"), parts.ColFixed + Business.PrjAssort.PrjAssortDetailCols.NewAmount, "0.9");
+            // 350 kg of 水泥 at 300 per t, 0.9 m3 of 碎石 at 55.
+            Assert.Equal("kg 0.3000,154.5000", Query(item, "SELECT CONCAT(d.Unit, ' ', d.Price) FROM PriceAssortDetail d WHERE d.AssortCode = 'CHNT0003' AND d.DetailCode = 'C00001' "
+                + "UNION ALL SELECT Price FROM PriceAssort WHERE AssortCode = 'CHNT0003'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void AMixSchemeScalesItsMaterialAndSwapsCodesInEveryMix()
+        {
+            FormItem item = Open("配合比调整", 7);
+            BaseGrid mixes = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PAssortCtrl, "m_GridMain");
+            ToolStrip bar = Bar(mixes);
+            Action<int, bool> adjust = (way, all) => TheProgram.Answer(delegate(Form dlg)
+            {
+                BaseGrid ways = ((Business.Dialog.DlgInsertDetail.AssortChange.AssortChange)dlg).m_Grid_ChangeMain;
+                ways[Row(ways, WaterCost.Ixtator.Dialog.PrjAssortChangeCol.CalID, way.ToString()), ways.ColFixed + WaterCost.Ixtator.Dialog.PrjAssortChangeCol.CalisSelect] = true;
+                TheProgram.Field<CheckBox>(dlg, "ckbChangeAll").Checked = all;
+                TheProgram.Field<Button>(dlg, "btnOK").PerformClick();
+            }, () => TheProgram.Press(bar, "配合比调整"));
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "INSERT INTO gsfoundation.GljAssortChange (ChangeWayID, RationSort, WayName, isSelect) VALUES (2, 1, '砂换块石', 0)");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "INSERT INTO gsfoundation.GljAssortChangeDetail (ChangeWayID, GljCode, ChangeCode, Number) VALUES (2, 'C00003#C00005', '#', 0)");
+            try
+            {
+                // 二级配改三级配 takes 0.9 of the 水泥 of the mix shown.
+                adjust(1, false);
+                Assert.Equal("*0.9000 0.2349,NULL 0.3060", Query(item, "SELECT CONCAT(IFNULL(ChangeFormula, 'NULL'), ' ', NewAmount) FROM PriceAssortDetail WHERE DetailCode = 'C00001' ORDER BY AssortCode"));
+                // The code swap reaches a mix that has 砂 while the mix shown has none.
+                item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "DELETE FROM PriceAssortDetail WHERE AssortCode = 'CHNT0002' AND DetailCode = 'C00003'");
+                mixes.Row = Row(mixes, Business.PrjAssort.PrjAssortMainCols.GljCode, "CHNT0002");
+                adjust(2, true);
+                Assert.Equal("C00005", Query(item, "SELECT GROUP_CONCAT(DetailCode) FROM PriceAssortDetail WHERE AssortCode = 'CHNT0001' AND DetailCode IN ('C00003', 'C00005')"));
+            }
+            finally
+            {
+                item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "DELETE FROM gsfoundation.GljAssortChangeDetail WHERE ChangeWayID = 2");
+                item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "DELETE FROM gsfoundation.GljAssortChange WHERE ChangeWayID = 2");
+                item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE gsfoundation.GljAssortChange SET isSelect = 0");
+            }
+            item.Close();
+        }
+        [Fact]
+        public void CalculateCurrentKeepsTheSandAndGravelPriceItsTreeGives()
+        {
+            FormItem item = Open("砂石料单价", 6);
+            BaseGrid stones = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.StoneCalControl, "m_Stone_maingrid");
+            BaseGrid tree = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.StoneCalControl, "m_Stone_tree");
+            GridPages.Click(stones, stones.UIElement.COMM_ADD, Math.Max(stones.Rows.Fixed, stones.Rows.Count - 1));
+            string code = Convert.ToString(stones[stones.Row, stones.ColFixed + Business.PrjStone.PrjStoneMainCols.ColGljCode]);
+            foreach (string[] step in new[] { new[] { "Crush", "42", "60" }, new[] { "Wash", "50", "40" } })
+            {
+                GridPages.Click(tree, tree.UIElement.COMM_ADD, Math.Max(tree.Rows.Fixed, tree.Rows.Count - 1));
+                int row = tree.Rows.Count - 1;
+                TheProgram.Edit(tree, row, tree.ColFixed + Business.PrjStone.PrjStoneTreeCols.ColName, step[0]);
+                TheProgram.Edit(tree, row, tree.ColFixed + Business.PrjStone.PrjStoneTreeCols.ColPrice, step[1]);
+                TheProgram.Edit(tree, row, tree.ColFixed + Business.PrjStone.PrjStoneTreeCols.Coltotalpercent, step[2]);
+            }
+            // 42 × 60 % + 50 × 40 %
+            Assert.Equal("45.2000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode = '" + code + "'"));
+            CalculateCurrent(item);
+            Assert.Equal("45.2000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode = '" + code + "'"));
+            item.Close();
+        }
     }
 }

@@ -544,12 +544,9 @@ namespace Business.PrjAssort
                             // "A#B#C#D" maps A to B and C to D, and an unpaired trailing code is
                             // ignored by the length/2 loop.
                             string[] str1 = ChangeCodedt.Rows[m]["gljcode"].ToString().Split('#');
-                            // Candidate detail codes come from the rows currently shown in the
-                            // grid, not from detailcodedt, so for "apply to all" only codes
-                            // present in the selected mix are swapped in each mix.
-                            for (int t = TheGrid.Rows.Fixed; t < TheGrid.Rows.Count; t++)
+                            for (int t = 0; t < detailcodedt.Rows.Count; t++)
                             {
-                                string detailcode = TheGrid[t, TheGrid.ColFixed + PrjAssortDetailCols.DetailCode].ToString().Trim();
+                                string detailcode = detailcodedt.Rows[t]["detailcode"].ToString().Trim();
                                 for (int tt = 0; tt < str1.Length / 2; tt++)
                                 {
                                     if (detailcode.Equals(str1[tt * 2]))
