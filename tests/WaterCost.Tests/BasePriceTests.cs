@@ -357,8 +357,8 @@ namespace WaterCost.Tests
                 TheProgram.Field<Button>(dlg, "btnOK").PerformClick();
             }, () => TheProgram.Press(MachineBar(item), "补充机械台时费"));
             Assert.Equal("单斗挖掘机_1.5,台时,1.5000", Query(item, "SELECT CONCAT_WS(',', Name, Unit, GGNumeric) FROM PriceMachine WHERE GljCode = 'J1002_0'"));
-            // Amounts on the line through (1, 2.7 | 14.9) and (2, 2.4 | 10.6); C00007, only in J1002, is copied.
-            Assert.Equal("A0003 2.5500,C00006 12.7500,C00007 1.0000", Query(item, "SELECT CONCAT(DetailCode, ' ', OldAmount) FROM PriceMachineDetail WHERE GljCode = 'J1002_0' ORDER BY DetailCode"));
+            // Amounts on the line through (1, 2.7 | 14.9 | 35.6) and (2, 2.4 | 10.6 | 19); C00007, only in J1002, is copied.
+            Assert.Equal("A0003 2.5500,C00006 12.7500,C00007 1.0000,J9001 27.3000", Query(item, "SELECT CONCAT(DetailCode, ' ', OldAmount) FROM PriceMachineDetail WHERE GljCode = 'J1002_0' ORDER BY DetailCode"));
             Assert.Equal("J1002_0", grid[grid.Row, grid.Cols.Fixed + Business.PrjMachine.PrjMachineMainCols.ColGLjCode]);
             item.Close();
         }
@@ -370,12 +370,12 @@ namespace WaterCost.Tests
             BaseGrid machines = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
             BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
             machines.Row = machines.Rows.Fixed + 1;
-            Assert.Equal("A0003,C00006", Shown(parts, Business.PrjMachine.PrjMachineDetailCols.ColDetailCode));
+            Assert.Equal("A0003,C00006,J9001", Shown(parts, Business.PrjMachine.PrjMachineDetailCols.ColDetailCode));
             Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), "C00003");
             int row = GridPages.RowOf(parts, Business.PrjMachine.PrjMachineDetailCols.ColDetailCode, "C00003");
             TheProgram.Edit(parts, row, parts.ColFixed + Business.PrjMachine.PrjMachineDetailCols.ColNewAmount, "2");
-            // Each fee class is summed from the parts: J1002 has no first-class part, second class 61.188 + 2 × 60.
-            Assert.Equal("2.0000,181.1880", Query(item, "SELECT CONCAT_WS(',', (SELECT NewAmount FROM PriceMachineDetail WHERE GljCode = 'J1002' AND DetailCode = 'C00003'), "
+            // Each fee class is summed from the parts: first class 19 + 2 × 60 (a picked part comes in the first), second class 61.188.
+            Assert.Equal("2.0000,200.1880", Query(item, "SELECT CONCAT_WS(',', (SELECT NewAmount FROM PriceMachineDetail WHERE GljCode = 'J1002' AND DetailCode = 'C00003'), "
                 + "(SELECT Price FROM PriceMachine WHERE GljCode = 'J1002'))"));
             item.Close();
         }
