@@ -50,11 +50,16 @@ CREATE PROCEDURE GS_ProjRation_Insert(p_PriceID int, p_UserName varchar(50), p_C
   p_Name varchar(200), p_Unit varchar(50), p_ManualNum decimal(18,4), p_MaterialNum decimal(18,4), p_MachineNum decimal(18,4), p_Memo varchar(100), p_SubPrice bit,
   INOUT p_RationID int)
 BEGIN
+  DECLARE v_from int DEFAULT p_RationID;
   INSERT INTO ProjRation (RationCode, Name, Spell, Unit, ManualNum, MaterialNum, MachineNum, Memo, SubPrice, RationSort)
   SELECT p_RationCode, p_Name, FUN_GETSPELL(p_Name), p_Unit, IFNULL(p_ManualNum, 1), IFNULL(p_MaterialNum, 1), IFNULL(p_MachineNum, 1), p_Memo, IFNULL(p_SubPrice, 0), RationSort
   FROM ItemSetup LIMIT 1;
   SET p_RationID = LAST_INSERT_ID();
   INSERT INTO ProjPriceAndRation (PriceID, RationID, ChangeFormula, Amount) VALUES (p_PriceID, p_RationID, IFNULL(p_ChangeFormula, '1'), IFNULL(p_Amount, 1));
+  UPDATE ProjRation r JOIN ProjRation f ON f.RationID = v_from SET r.RationSort = f.RationSort, r.GljType = f.GljType WHERE r.RationID = p_RationID;
+  INSERT INTO ProjRationDetail (RationID, SmallOrder, GljCode, Unit, Price, LimitPrice, OldAmount, ChangeFormula, NewAmount, FeeRate, Memo, GljSort, Team, CalState)
+  SELECT p_RationID, SmallOrder, GljCode, Unit, Price, LimitPrice, OldAmount, ChangeFormula, NewAmount, FeeRate, Memo, GljSort, Team, CalState
+  FROM ProjRationDetail WHERE RationID = v_from ORDER BY GljID;
 END
 GO
 CREATE PROCEDURE GS_ProjRation_Update(p_PriceID int, p_UserName varchar(50), p_ChangeFormula varchar(100), p_Amount decimal(18,4), p_RationCode varchar(50),

@@ -425,6 +425,19 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void APastedUnitPriceKeepsTheResourcesOfItsNorms()
+        {
+            FormItem win = PriceWithNorm("粘贴单价", "00010001", "10001");
+            BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid;
+            Edit(prices, 1, prices.ColFixed + PrjPriceCols.FeeSortID, 1);
+            prices.Row = 1;
+            Click(prices.UIElement.COMM_COPY);
+            Click(prices.UIElement.COMM_PASTE);
+            win.ActivePage.CalcluteAll();
+            Assert.Equal("C0001=306.15,C0001_复制=306.15", Query(win, "SELECT GROUP_CONCAT(CONCAT(PriceCode, '=', ROUND(Price, 2)) ORDER BY PriceCode) FROM ProjPrice"));
+        }
+
+        [Fact]
         public void CalculatingThePageRepricesAfterAFeeRateChange()
         {
             FormItem win = PriceWithNorm("单价计算", "00010001", "10001");
