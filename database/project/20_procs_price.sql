@@ -119,14 +119,14 @@ CREATE PROCEDURE GS_ProjRationDetail_SelectPriceDetail(p_PriceId int, INOUT p_Di
 BEGIN
   DROP TEMPORARY TABLE IF EXISTS tmp_PriceDetail;
   CREATE TEMPORARY TABLE tmp_PriceDetail AS
-  SELECT d.GljSort, d.GljCode, MAX(g.Name) AS Name, MAX(d.Unit) AS Unit,
+  SELECT CASE WHEN d.GljSort IN (16, 256, 512, 1024) THEN 2 ELSE d.GljSort END AS GljSort, d.GljCode, MAX(g.Name) AS Name, MAX(d.Unit) AS Unit,
     SUM(d.NewAmount * pr.Amount * CASE WHEN d.GljSort = 1 THEN r.ManualNum * p.ManualNum WHEN d.GljSort = 4 THEN r.MachineNum * p.MachineNum
       ELSE r.MaterialNum * p.MaterialNum END) AS Amount,
     MAX(d.Price) AS Price, MAX(CASE WHEN d.LimitPrice > 0 AND d.LimitPrice < d.Price AND d.GljSort NOT IN (1, 4) THEN d.LimitPrice ELSE d.Price END) AS FeePrice
   FROM ProjPriceAndRation pr JOIN ProjRation r ON r.RationID = pr.RationID JOIN ProjPrice p ON p.PriceID = pr.PriceID
   JOIN ProjRationDetail d ON d.RationID = pr.RationID LEFT JOIN GS_Glj g ON g.GljCode = d.GljCode
   WHERE pr.PriceID = p_PriceId AND IFNULL(d.Unit, '') <> '%'
-  GROUP BY d.GljSort, d.GljCode;
+  GROUP BY 1, d.GljCode;
   SELECT IFNULL(SUM(CASE WHEN GljSort = 1 THEN Amount * FeePrice END), 0),
     IFNULL(SUM(CASE WHEN GljSort IN (2, 16, 256, 512, 1024) THEN Amount * FeePrice END), 0),
     IFNULL(SUM(CASE WHEN GljSort = 4 THEN Amount * FeePrice END), 0),

@@ -438,6 +438,24 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void TheAnalysisListsAMixUnderMaterials()
+        {
+            FormItem win = PriceWithNorm("配合比分析", "00040001", "40001");
+            BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid;
+            Edit(prices, 1, prices.ColFixed + PrjPriceCols.FeeSortID, 1);
+            List<string> materials = new List<string>();
+            TheProgram.Answer(() => Click((C1.Win.C1Command.C1Command)prices.UIElement.CommandsTable["单价分析"]), f =>
+            {
+                BaseGrid tree = TheProgram.Field<BaseGrid>(f, "m_GridAnalyseGrid");
+                int row = RowOf(tree, 3, "材料费");   // AnalyseTableCols.Name
+                for (int r = row + 1; r < tree.Rows.Count && tree.Rows[r].Node.Level > tree.Rows[row].Node.Level; r++)
+                    materials.Add(Convert.ToString(Cell(tree, r, 3)));
+                return false;
+            });
+            Assert.Equal(new[] { "水", "混凝土 C20 二级配" }, materials);
+        }
+
+        [Fact]
         public void CalculatingThePageRepricesAfterAFeeRateChange()
         {
             FormItem win = PriceWithNorm("单价计算", "00010001", "10001");
