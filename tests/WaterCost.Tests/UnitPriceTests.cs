@@ -438,6 +438,42 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void NormsPickedTogetherEachKeepTheirChangeAndPriceTheUnit()
+        {
+            FormItem win = OpenPricePage("两条定额调整");
+            BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid;
+            Click(prices.UIElement.COMM_ADD);
+            Edit(prices, 1, prices.ColFixed + PrjPriceCols.FeeSortID, 1);
+            TheProgram.Answer(() => Click(win.m_PrjModule.m_prjPriceRationFoundation.TheGrid.UIElement.COMM_ADD), f =>
+            {
+                var change = f as Business.Dialog.DlgInsertDetail.DlgRationChangeAction;
+                if (change != null)   // Ⅲ类土 for 10001 only
+                    Edit(change.m_GridWay, change.m_GridWay.Rows.Fixed, change.m_GridWay.ColFixed + WaterCost.Ixtator.Dialog.PrjRationChangeWayCol.calISselect, change.Text.EndsWith("10001"));
+                if (f is Business.Dialog.DlgInsertDetail.DlgRationChangeAction || f is Business.Dialog.DlgInsertDetail.DlgRationChangeModel)
+                {
+                    ((Button)f.Controls.Find("btnOK", true)[0]).PerformClick();
+                    return true;
+                }
+                if (!(f is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)) return false;
+                var select = (WaterCost.Ixtator.Dialog.DlgInsertDetail.FoundationRationSelect)typeof(WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)
+                    .GetField("rationSelect", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
+                BaseGrid tree = select.m_TreeChapter, norms = select.m_GridDetail;
+                tree.Row = tree.FindRow("0001", tree.Rows.Fixed, tree.ColFixed + Business.Dialog.DlgInsertDetail.PrjRationChapterCols.TreeCode, false);
+                foreach (string code in new[] { "10001", "10002" })
+                {
+                    norms.Row = norms.FindRow(code, norms.Rows.Fixed, norms.ColFixed + (int)Business.Dialog.DlgInsertDetail.PrjRationCols.RationCode, false);
+                    select.funcGridDetail_DoubleClick(norms, EventArgs.Empty);
+                }
+                ((Button)f.Controls.Find("ButtonOk", true)[0]).PerformClick();
+                return true;
+            }, DialogResult.Yes);
+            Assert.Equal("10001A0004=101.66", Query(win, "SELECT GROUP_CONCAT(CONCAT(r.RationCode, d.GljCode, '=', d.NewAmount + 0e0)) FROM ProjRation r JOIN ProjRationDetail d ON d.RationID = r.RationID WHERE d.ChangeFormula <> '*1'"));
+            Assert.Equal(620.00, Convert.ToDouble(Cell(prices, 1, PrjPriceCols.Price)), 2);
+            win.ActivePage.CalcluteAll();
+            Assert.Equal("620.00", Query(win, "SELECT ROUND(Price, 2) FROM ProjPrice"));
+        }
+
+        [Fact]
         public void TheAnalysisListsAMixUnderMaterials()
         {
             FormItem win = PriceWithNorm("配合比分析", "00040001", "40001");

@@ -243,6 +243,7 @@ namespace Business.EngineePrice
 					grid.ParentGrid.Row=-1;
 					grid.ParentGrid.Row=currRow;
 
+					ISChangeRation=false;
 					InsertedBaseRationRows = new ArrayList();
 					InsertedAppendRationRows=new ArrayList();
 					InsertedSubpriceRows= new ArrayList();
@@ -374,17 +375,22 @@ namespace Business.EngineePrice
 		public override void OnAfterBatchInserted(BaseGrid grid, DataRowCollection custRows)
 		{
 			object priceId = this.curParentInfo[0];
-			// Detail prices are recomputed in the database before the item price is recalculated.
-			// The last row is then selected.
+			FiredChildWhenSelChanded=true;
+			// Each norm inserted now has its adjusted formulas evaluated first; detail prices are
+			// then recomputed in the database before the item price is recalculated. The last row
+			// is then selected.
+			if(ISChangeRation)
+				for(int r=grid.Rows.Count-custRows.Count;r<grid.Rows.Count;r++)
+				{
+					grid.Row=-1;
+					grid.Row=r;
+					TheDetail.updateformular();
+				}
 			SqlParameter[] param = new System.Data.SqlClient.SqlParameter[]{new SqlParameter("@PriceId",SqlDbType.Int,9,ParameterDirection.Input,false,0,0,"",DataRowVersion.Original,priceId)};
 			TheModule.ExecuteNonQuery(CommandType.StoredProcedure,"GS_ProjRationDetail_UpdatePrice",param);
 			TheDetail.CalcluteEngineePrice(TheGrid.ParentGrid.Row);
-			FiredChildWhenSelChanded=true;
 			grid.Row=-1;
 			grid.Row=grid.Rows.Count-1;
-
-			if(ISChangeRation)
-				TheDetail.updateformular();
 		}
 		//插入附属定额
 		public void InsertAppendRationDetail(ArrayList InsertedRows)
@@ -461,7 +467,6 @@ namespace Business.EngineePrice
 			if(curParentInfo==null)
 				return;
 			 
-			ISChangeRation=false;
 			string sql= null ;
 
 #region 默认分类替换
