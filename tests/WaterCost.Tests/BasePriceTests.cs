@@ -379,5 +379,18 @@ namespace WaterCost.Tests
                 + "(SELECT Price FROM PriceMachine WHERE GljCode = 'J1002'))"));
             item.Close();
         }
+
+        [Fact]
+        public void AMaterialPricedPerTonnePickedAsKilogramsHasBothPricesConverted()
+        {
+            FormItem item = Open("吨换千克", 4);
+            BaseGrid machines = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+            BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
+            machines.Row = machines.Rows.Fixed + 1;
+            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), "C00001");
+            // 水泥 is 300 / 300 per t
+            Assert.Equal("kg 0.3000 0.3000", Query(item, "SELECT CONCAT_WS(' ', Unit, Price, LimitPrice) FROM PriceMachineDetail WHERE GljCode = 'J1002' AND DetailCode = 'C00001'"));
+            item.Close();
+        }
     }
 }

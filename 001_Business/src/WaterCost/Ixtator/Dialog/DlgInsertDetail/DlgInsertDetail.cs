@@ -880,27 +880,31 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
             _selectRow["名称"] = this.materialCtrl.MaterialGrid[_row, nFixCol + (int)WaterCost.Ixtator.Dialog.DlgInsertDetail.PrjMaterialDetailCols.ColName];
             string tempUnit = this.materialCtrl.MaterialGrid[_row, nFixCol + (int)WaterCost.Ixtator.Dialog.DlgInsertDetail.PrjMaterialDetailCols.ColUnit].ToString() + "";
             object tempPrice = this.materialCtrl.MaterialGrid[_row, nFixCol + (int)WaterCost.Ixtator.Dialog.DlgInsertDetail.PrjMaterialDetailCols.ColPrice];
+            object tempLimitPrice = this.materialCtrl.MaterialGrid[_row, nFixCol + (int)WaterCost.Ixtator.Dialog.DlgInsertDetail.PrjMaterialDetailCols.ColLimitPrice];
 
             if (IsReplace)
             {
                 // Replace mode converts to the unit of the item being replaced. For example, 5.2
-                // per kg becomes 5200 per t, and 3000 per t becomes 3 per kg. Only 预算单价 is scaled;
-                // 基价 is read unconverted below.
+                // per kg becomes 5200 per t, and 3000 per t becomes 3 per kg. 预算单价 and 基价 are
+                // scaled alike.
                 if (_unitCode.ToLower().Trim().Equals("t") && tempUnit.Trim().ToLower().Equals("kg"))
                 {
                     tempUnit = "t";
                     tempPrice = CommonCSharp.Function.Multi(tempPrice, 1000);
+                    tempLimitPrice = CommonCSharp.Function.Multi(tempLimitPrice, 1000);
                 }
                 else if (_unitCode.ToLower().Trim().Equals("kg") && tempUnit.Trim().ToLower().Equals("t"))
                 {
                     tempUnit = "kg";
                     tempPrice = CommonCSharp.Function.Div(tempPrice, 1000);//将单位为t的材料转换为kg单位保存
+                    tempLimitPrice = CommonCSharp.Function.Div(tempLimitPrice, 1000);
                 }
             }
             else if (tempUnit.ToLower().Trim().Equals("t"))
             {
                 tempUnit = "kg";
                 tempPrice = CommonCSharp.Function.Div(tempPrice, 1000);//将单位为t的材料转换为kg单位保存
+                tempLimitPrice = CommonCSharp.Function.Div(tempLimitPrice, 1000);
             }
             _selectRow["单位"] = tempUnit;
 
@@ -908,7 +912,7 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
             {
                 _selectRow["预算单价"] = _selectRow["基价"] = 0;
                 _selectRow["预算单价"] = tempPrice;
-                _selectRow["基价"] = this.materialCtrl.MaterialGrid[_row, nFixCol + (int)WaterCost.Ixtator.Dialog.DlgInsertDetail.PrjMaterialDetailCols.ColLimitPrice];
+                _selectRow["基价"] = tempLimitPrice;
                 if (_selectRow["基价"] == null || "0".Equals(_selectRow["基价"].ToString()))
                     _selectRow["基价"] = _selectRow["预算单价"];
             }
