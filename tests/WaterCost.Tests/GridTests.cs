@@ -173,7 +173,8 @@ namespace WaterCost.Tests
             int result = 0;
             Answering(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), Press("ImportErrorAction", "以后都这样处理", "跳过"));
             Assert.Equal(ImportAction.Skip, result);
-            Assert.Equal(1, option);
+            Assert.Equal(0, option);
+            option = 1;
             Answering(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), Press("ImportErrorAction", "以后都这样处理", "取新编号"));
             Assert.Equal(ImportAction.New, result);
             Assert.Equal(2, option);

@@ -66,10 +66,13 @@ namespace Business.Function
                         // call while ImportOption stays 1.
                         fAlways = dlg.Always;
 
-                        // Result -1 or 1 skips the record; the skip never changes ImportOption,
-                        // even when Always is ticked.
+                        // Result -1 or 1 skips the record; with Always ticked, later clashes
+                        // are skipped without asking.
                         if ((dlg.Result == -1) || (dlg.Result == 1))
+                        {
+                            if (fAlways) ImportOption = 0;
                             return ImportAction.Skip;
+                        }
 
                         else if (dlg.Result == 2)//Replace  //覆寫
                         {
