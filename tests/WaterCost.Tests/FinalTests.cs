@@ -122,6 +122,35 @@ namespace WaterCost.Tests
             finally { win.Close(); }
         }
 
+        [Fact]
+        public void TheFirstResettlementItemGivenChildrenKeepsOnlyTheirTotal()
+        {
+            FormItem win = Open("移民首行", 2);
+            try
+            {
+                BaseGrid grid = win.m_PrjModule.m_prjMoneyPeopleMove.TheGrid;
+                grid.Row = grid.Rows.Fixed;
+                Application.RaiseIdle(EventArgs.Empty);
+                TheProgram.Answer(DialogResult.OK, () => TheProgram.Press(grid.UIElement.COMM_TREETOOLBAR, "同级插入"));
+                int row = grid.Row;
+                TheProgram.Edit(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colname, "自建");
+                TheProgram.Edit(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colamount, "2");
+                TheProgram.Edit(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colprice, "10");
+                grid.Row = row;
+                Application.RaiseIdle(EventArgs.Empty);
+                TheProgram.Answer(DialogResult.OK, () => TheProgram.Press(grid.UIElement.COMM_TREETOOLBAR, "上移"));
+                grid.Row = grid.Rows.Fixed;
+                Application.RaiseIdle(EventArgs.Empty);
+                TheProgram.Answer(DialogResult.OK, () => TheProgram.Press(grid.UIElement.COMM_TREETOOLBAR, "下级插入"));
+                row = grid.Row;
+                TheProgram.Edit(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colamount, "3");
+                TheProgram.Edit(grid, row, grid.ColFixed + PrjMoneyPeopleMoveCols.Colprice, "12.5");
+                Assert.Equal("0.0000 0.0000 37.5000", Convert.ToString(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text,
+                    "SELECT CONCAT_WS(' ', Amount, Price, Totol) FROM ProjMoneyPeopleMove WHERE Name = '自建'")));
+            }
+            finally { win.Close(); }
+        }
+
         /// <summary>A project with a planned and computed money flow, on 工程总概算 with rates 6% loan interest,
         /// 20% capital, 10% basic contingency and a 5% price index.</summary>
         static FormItem OpenFinal(string name)

@@ -381,8 +381,7 @@ namespace Business.PrjMoneyYyear
 		private void setNoSonZero(BaseGrid grid)
 		{
 			int fix=grid.ColFixed;
-			// The loop starts one row after the fixed rows, so the first data row is never zeroed.
-			for(int i = grid.Rows.Fixed+1; i <grid.Rows.Count; i++)
+			for(int i = grid.Rows.Fixed; i <grid.Rows.Count; i++)
 			{
 				Row row= grid.Rows[i];
 				if(!IshaveNoSon(row))
