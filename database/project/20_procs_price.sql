@@ -50,11 +50,16 @@ CREATE PROCEDURE GS_ProjRation_Insert(p_PriceID int, p_UserName varchar(50), p_C
   p_Name varchar(200), p_Unit varchar(50), p_ManualNum decimal(18,4), p_MaterialNum decimal(18,4), p_MachineNum decimal(18,4), p_Memo varchar(100), p_SubPrice bit,
   INOUT p_RationID int)
 BEGIN
+  DECLARE v_from int DEFAULT p_RationID;
   INSERT INTO ProjRation (RationCode, Name, Spell, Unit, ManualNum, MaterialNum, MachineNum, Memo, SubPrice, RationSort)
   SELECT p_RationCode, p_Name, FUN_GETSPELL(p_Name), p_Unit, IFNULL(p_ManualNum, 1), IFNULL(p_MaterialNum, 1), IFNULL(p_MachineNum, 1), p_Memo, IFNULL(p_SubPrice, 0), RationSort
   FROM ItemSetup LIMIT 1;
   SET p_RationID = LAST_INSERT_ID();
   INSERT INTO ProjPriceAndRation (PriceID, RationID, ChangeFormula, Amount) VALUES (p_PriceID, p_RationID, IFNULL(p_ChangeFormula, '1'), IFNULL(p_Amount, 1));
+  UPDATE ProjRation r JOIN ProjRation f ON f.RationID = v_from SET r.RationSort = f.RationSort, r.GljType = f.GljType WHERE r.RationID = p_RationID;
+  INSERT INTO ProjRationDetail (RationID, SmallOrder, GljCode, Unit, Price, LimitPrice, OldAmount, ChangeFormula, NewAmount, FeeRate, Memo, GljSort, Team, CalState)
+  SELECT p_RationID, SmallOrder, GljCode, Unit, Price, LimitPrice, OldAmount, ChangeFormula, NewAmount, FeeRate, Memo, GljSort, Team, CalState
+  FROM ProjRationDetail WHERE RationID = v_from ORDER BY GljID;
 END
 GO
 CREATE PROCEDURE GS_ProjRation_Update(p_PriceID int, p_UserName varchar(50), p_ChangeFormula varchar(100), p_Amount decimal(18,4), p_RationCode varchar(50),
@@ -114,14 +119,14 @@ CREATE PROCEDURE GS_ProjRationDetail_SelectPriceDetail(p_PriceId int, INOUT p_Di
 BEGIN
   DROP TEMPORARY TABLE IF EXISTS tmp_PriceDetail;
   CREATE TEMPORARY TABLE tmp_PriceDetail AS
-  SELECT d.GljSort, d.GljCode, MAX(g.Name) AS Name, MAX(d.Unit) AS Unit,
+  SELECT CASE WHEN d.GljSort IN (16, 256, 512, 1024) THEN 2 ELSE d.GljSort END AS GljSort, d.GljCode, MAX(g.Name) AS Name, MAX(d.Unit) AS Unit,
     SUM(d.NewAmount * pr.Amount * CASE WHEN d.GljSort = 1 THEN r.ManualNum * p.ManualNum WHEN d.GljSort = 4 THEN r.MachineNum * p.MachineNum
       ELSE r.MaterialNum * p.MaterialNum END) AS Amount,
     MAX(d.Price) AS Price, MAX(CASE WHEN d.LimitPrice > 0 AND d.LimitPrice < d.Price AND d.GljSort NOT IN (1, 4) THEN d.LimitPrice ELSE d.Price END) AS FeePrice
   FROM ProjPriceAndRation pr JOIN ProjRation r ON r.RationID = pr.RationID JOIN ProjPrice p ON p.PriceID = pr.PriceID
   JOIN ProjRationDetail d ON d.RationID = pr.RationID LEFT JOIN GS_Glj g ON g.GljCode = d.GljCode
   WHERE pr.PriceID = p_PriceId AND IFNULL(d.Unit, '') <> '%'
-  GROUP BY d.GljSort, d.GljCode;
+  GROUP BY 1, d.GljCode;
   SELECT IFNULL(SUM(CASE WHEN GljSort = 1 THEN Amount * FeePrice END), 0),
     IFNULL(SUM(CASE WHEN GljSort IN (2, 16, 256, 512, 1024) THEN Amount * FeePrice END), 0),
     IFNULL(SUM(CASE WHEN GljSort = 4 THEN Amount * FeePrice END), 0),
