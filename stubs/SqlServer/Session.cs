@@ -187,6 +187,9 @@ sealed partial class Session
         w = NewWr();
         w.EnvChange(1, curDb, "master");
         w.Message(true, 5701, 0, $"Changed database context to '{curDb}'.");
+        // Chinese_PRC_CI_AS first, then the collation without a code page: Mono's client takes a
+        // collation change whose code page is 0 as its default encoding (UTF-8), see DefaultCollation.
+        w.EnvChangeBytes(7, new byte[] { 0x04, 0x08, 0xD0, 0x00, 0x00 }, Array.Empty<byte>());
         w.EnvChangeBytes(7, TypeInfo.DefaultCollation, Array.Empty<byte>());
         w.EnvChange(2, "us_english", "");
         w.EnvChange(4, packetSize.ToString(), "4096");

@@ -113,8 +113,10 @@ sealed class TypeInfo
     public const byte IntN = 0x26, BitN = 0x68, FltN = 0x6D, DecN = 0x6A, NumN = 0x6C, MoneyN = 0x6E, DateTimeN = 0x6F,
         NVarChar = 0xE7, NChar = 0xEF, VarChar = 0xA7, Char = 0xAF, VarBin = 0xA5, Bin = 0xAD, Text = 0x23, NText = 0x63, Image = 0x22,
         Guid = 0x24, DateN = 0x28, TimeN = 0x29, DateTime2N = 0x2A, DtoN = 0x2B;
-    /// <summary>Chinese_PRC_CI_AS: LCID 0x0804 (code page 936), case-insensitive.</summary>
-    public static readonly byte[] DefaultCollation = { 0x04, 0x08, 0xD0, 0x00, 0x00 };
+    /// <summary>LCID 0x0439, case-insensitive: a locale without an ANSI code page, so Mono's client sends
+    /// varchar text in its default encoding, UTF-8, which keeps the private-use unit glyphs (U+E000) that
+    /// SQL Server keeps in code page 936 and Mono's 936 encoder turns into "?".</summary>
+    public static readonly byte[] DefaultCollation = { 0x39, 0x04, 0xD0, 0x00, 0x00 };
     public byte Type; public int MaxLen; public byte Prec, Scale; public byte[] Collation = DefaultCollation;
 
     public static TypeInfo Int(int len = 4) => new() { Type = IntN, MaxLen = len };
@@ -167,7 +169,7 @@ sealed class TypeInfo
     public static Encoding CodePage(byte[] coll)
     {
         int lcid = coll[0] | coll[1] << 8 | (coll[2] & 0x0F) << 16;
-        int cp = coll[4] != 0 ? 1252 : lcid switch { 0x804 or 0x1004 => 936, 0x404 or 0xC04 or 0x1404 => 950, 0x411 => 932, 0x412 => 949, _ => 1252 };
+        int cp = coll[4] != 0 ? 1252 : lcid switch { 0x804 or 0x1004 => 936, 0x404 or 0xC04 or 0x1404 => 950, 0x411 => 932, 0x412 => 949, 0x439 => 65001, _ => 1252 };
         return Encoding.GetEncoding(cp);
     }
 

@@ -82,6 +82,8 @@ namespace WaterCost.Tests
                 TheProgram.Edit(grid, row, c + PrjStepGysCols.colCalBase, "120");
                 Assert.Equal("00010001", grid[row, c + PrjStepGysCols.colTreeCode]);
                 Assert.Equal(120m, Scalar(win, "SELECT Amount FROM ProjTable WHERE Name = '土方开挖' AND SortID = 1 AND TreeCode = '00010001'"));
+                // The client's unit glyph for m3 is stored and read back as it is.
+                Assert.Equal("\uE000", Scalar(win, "SELECT Unit FROM ProjTable WHERE Name = '土方开挖' AND SortID = 1 AND TreeCode = '00010001'"));
             }
             finally { win.Close(); }
         }
