@@ -14,7 +14,7 @@ namespace WaterCost.Tests
     /// The grids of the 取费管理 and 人工预算单价 pages of an opened project, built and bound as the
     /// pages' LoadInitial and DataFromSource2UI do, and the user's clicks, edits and answers on them.
     /// </summary>
-    static class GridPages
+    public static class GridPages
     {
         /// <summary>A new project opened as its window opens it: the property page loads the project's settings first.</summary>
         public static PrjModule Open(string name)

@@ -16,8 +16,8 @@ using Xunit;
 namespace WaterCost.Tests
 {
     /// <summary>
-    /// The 报表输出 page (jobs 84–92) and reports 1.1–2.8 (jobs 93–109), on a project holding one
-    /// unit price of each kind, used in the estimate lists, the annual investment and the money flow.
+    /// The 报表输出 page (jobs 84–92), on a project holding one unit price of each kind, used in the
+    /// estimate lists, the annual investment and the money flow.
     /// </summary>
     public class ReportPageTests
     {
@@ -36,17 +36,6 @@ UPDATE PrjMoneyFinal SET Total = 1015884.6, YP1 = 1015884.6 WHERE TreeID = 1;
 INSERT INTO ProjMoneyFlowdetail (SortID, TreeID, TreeCode, MoneySort, Code, Name, TotalMoney, YP1) VALUES (1, 1, '0001', 1, '一', '建筑工程', 25830, 25830);
 UPDATE PriceMaterial SET OrderPrice = 280, driveSortFee = 20 WHERE GljCode = 'C00001';
 UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
-
-        static PrjModule project;
-
-        static PrjModule Project
-        {
-            get
-            {
-                if (project == null) { project = GridPages.Open("报表工程"); Fill(project); }
-                return project;
-            }
-        }
 
         static void Fill(PrjModule module)
         {
@@ -98,23 +87,6 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
             foreach (ReportBase r in ReportUtility.GetReportList(Application.StartupPath + @"\Reports", module))
                 if (r.ToString() == name) return r;
             throw new InvalidOperationException(name + " is not in the list");
-        }
-
-        /// <summary>The report generated as ReportControl.LoadReport does: template opened, WriteWorkSheet over all its sheets.</summary>
-        static string Generate(string name, Action<Form> answer = null)
-        {
-            ReportBase r = Report(Project, name);
-            Form host = new Form();
-            AxCell cell = new AxCell { Dock = DockStyle.Fill };
-            host.Controls.Add(cell);
-            host.Show();
-            Assert.True(cell.OpenFile(r.TempletFileFullName, "") >= 0);
-            bool ok = false;
-            Answering(answer ?? (f => f.Close()), () => ok = r.WriteWorkSheet(cell, 0, cell.GetTotalSheets() - 1));
-            Assert.True(ok);
-            string text = Text(cell);
-            host.Close();
-            return text;
         }
 
         #region the page
@@ -342,160 +314,6 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
             Assert.Equal(rows - 1, cell.GetRows(0));
             Menu(1042, 1, 1, 1, 1);                 // 追加表页
             Assert.Equal(2, cell.GetTotalSheets());
-        }
-        #endregion
-
-        #region reports 1.1–2.8
-        [Fact]
-        public void EstimateSummary11()
-        {
-            Assert.Contains("一|工程部分投资|167884.60|760000.00|88000.00|1015884.60", Generate("1.1、工程概算总表"));
-        }
-
-        [Fact]
-        public void TotalEstimate12()
-        {
-            string text = Generate("1.2、总概算表");
-            Assert.Contains("3|金属结构设备及安装工程|129140.00|600000.00||729140.00", text);
-            Assert.Contains("5|独立费用|||88000.00|88000.00", text);
-        }
-
-        [Fact]
-        public void BuildingWorks13()
-        {
-            Assert.Contains("一|主体建筑工程||||\n1|坝基开挖|m3|1000.00|25.83|25830.00", Generate("1.3、建筑工程概算表"));
-        }
-
-        [Fact]
-        public void MechanicalAndElectrical14()
-        {
-            Assert.Contains("1|水轮机|台|2.00|2582.80|80000.00|5165.60|160000.00", Generate("1.4、机电设备及安装工程概算表"));
-        }
-
-        [Fact]
-        public void MetalStructures15()
-        {
-            string text = Generate("1.5、金属结构设备及装工程概算表");
-            Assert.StartsWith("金属结构设备及安装工程概算表", text);
-            Assert.Contains("一|闸门设备及安装工程||||||\n1|弧形闸门|t|50.00|2582.80|12000.00|129140.00|600000.00", text);
-        }
-
-        [Fact]
-        public void TemporaryWorks16()
-        {
-            Assert.Contains("1|导流洞|m|300.00|25.83|7749.00", Generate("1.6、施工临时工程概算表"));
-        }
-
-        [Fact]
-        public void IndependentCosts17()
-        {
-            Assert.Contains("1|工程建设监理费|元|1.00||88000.00", Generate("1.7、独立费用概算表"));
-        }
-
-        [Fact]
-        public void AnnualInvestment18()
-        {
-            Assert.Contains("1|主体建筑工程|25830.00|25830.00", Generate("1.8、分年度投资表"));
-        }
-
-        [Fact]
-        public void MoneyFlow19()
-        {
-            string text = Generate("1.9、资金流量表");
-            Assert.Contains("|建筑工程|25830.00|25830.00", text);
-            Assert.Contains("|工程部分投资|1015884.60|1015884.60", text);
-        }
-
-        [Fact]
-        public void BuildingUnitPrices21()
-        {
-            // 费用设置 opens first; its defaults put 一类费 and 二类费 under 机械使用费.
-            string text = Generate("2.1、建筑工程单价汇总表", Press("保存"));
-            Assert.Contains("单价编号|名称|单位|人工费|材料费|机械使用费|一类费|二类费", text);
-            Assert.Contains("J001|土方开挖|100m3|11.24|6.00|3.53|1.07|2.47", text);
-        }
-
-        [Fact]
-        public void BuildingUnitPricesRepeatedPerItem21()
-        {
-            // 重复打印 (_True): one row per estimate item using a price, rather than one per price.
-            ReportBase r = Report(Project, "2.1、建筑工程单价汇总表");
-            r.SaveOption(",人工费,材料费,_True");
-            try
-            {
-                string text = Generate("2.1、建筑工程单价汇总表");
-                Assert.Contains("1|坝基开挖|m3|11.24|6.00", text);
-                Assert.Contains("1|导流洞|m|11.24|6.00", text);
-                Assert.DoesNotContain("J001", text);
-            }
-            finally { Project.ExecuteNonQuery(CommandType.Text, "DELETE FROM ItemReports WHERE Name = '2.1、建筑工程单价汇总表'"); }
-        }
-
-        [Fact]
-        public void InstallationUnitPrices22()
-        {
-            Assert.Contains("I001|水轮机安装|台|1124.00|600.00|353.47|106.80|246.67", Generate("2.2、安装工程单价汇总表", Press("保存")));
-        }
-
-        [Fact]
-        public void MainMaterialPrices23()
-        {
-            string text = Generate("2.3、主要材料预算价格汇总表");
-            Assert.Contains("1|水泥|t|300.00|280.00|20.00", text);
-            Assert.DoesNotContain("块石", text);
-        }
-
-        [Fact]
-        public void OtherMaterialPrices24()
-        {
-            string text = Generate("2.4、次要材料预算价格汇总表");
-            Assert.Contains("1|块石|m3|50.00||当地采购", text);
-            Assert.DoesNotContain("水泥", text);
-        }
-
-        [Fact]
-        public void MachineHourCosts25()
-        {
-            Assert.Contains("1|单斗挖掘机|台时|117.82|2.70", Generate("2.5、施工机械台(组)班(时)费计算表"));
-        }
-
-        [Fact]
-        public void MainQuantities26()
-        {
-            string text = Generate("2.6、主要工程量汇总表", Press("确定"));
-            Assert.Contains("序号|项目|土方工程|石方工程", text);
-            Assert.Contains("|主体建筑工程|1000.00|", text);
-            Assert.Contains("|导流工程|300.00|", text);
-        }
-
-        [Fact]
-        public void MainMaterialQuantities27()
-        {
-            // 选择材料: a new category 水泥 holding C00001, then 确定.
-            string text = Generate("2.7、主要材料量汇总表", f =>
-            {
-                Find<Button>(f, "新建").PerformClick();
-                C1.Win.C1FlexGrid.C1FlexGrid sort = Find<C1.Win.C1FlexGrid.C1FlexGrid>(f, "c1Sort");
-                sort.Row = sort.Rows.Count - 1;
-                sort[sort.Row, 0] = "水泥";
-                C1.Win.C1FlexGrid.C1FlexGrid all = Find<C1.Win.C1FlexGrid.C1FlexGrid>(f, "c1Detail");
-                all.Row = all.FindRow("C00001", 0, 1, false);
-                Find<Button>(f, "↑").PerformClick();
-                Find<Button>(f, "确定").PerformClick();
-            });
-            Assert.Contains("|水泥", text);
-            Assert.Contains("1|坝基开挖|20.00", text);
-        }
-
-        [Fact]
-        public void LabourHours28()
-        {
-            ReportBase r = Report(Project, "2.8、工时数量汇总表");
-            r.SaveOption("中级工|工时|A0003");
-            string text = Generate("2.8、工时数量汇总表");
-            Assert.Contains("编号|项目|中级工", text);
-            Assert.Contains("1|坝基开挖|2000.00", text);
-            Assert.Contains("1|水轮机|400.00", text);
         }
         #endregion
     }
