@@ -1,4 +1,5 @@
 Imports System.Data
+Imports System.Drawing
 Imports System.Windows.Forms
 Imports AxCELL50Lib
 Imports Business
@@ -45,8 +46,37 @@ Public Class ReportTests
         Dim ok As Boolean = False
         TheProgram.Answer(Sub() ok = r.WriteWorkSheet(cell, 0, cell.GetTotalSheets() - 1), user, DialogResult.OK, DialogResult.Cancel, False)
         Assert.True(ok, name & " failed")
+        Fits(cell)
         Return cell
     End Function
+
+    ''' <summary>Each figure fits its column as the report control draws it (9 pt, 2 pixels in from either side), so
+    ''' that none loses its leading digits; merged cells aside.</summary>
+    Private Shared Sub Fits(ByVal cell As AxCell)
+        Dim buffer As Object = Nothing
+        cell.SaveToBuffer(buffer)
+        Dim sheet As Integer = -1
+        Dim widths As New Dictionary(Of Integer, Integer)
+        Dim merged As New List(Of Integer())
+        Using bitmap As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(bitmap), font As New Font("宋体", 9)
+            For Each line As String In Encoding.UTF8.GetString(DirectCast(buffer, Byte())).Split(ChrW(10))
+                Dim f() As String = line.Split(ChrW(9))
+                If f(0) = "sheet" Then
+                    sheet += 1 : widths.Clear() : merged.Clear()
+                ElseIf f(0) = "col" Then
+                    widths(CInt(f(1))) = CInt(f(2))
+                ElseIf f(0) = "merge" Then
+                    merged.Add(New Integer() {CInt(f(1)), CInt(f(2)), CInt(f(3)), CInt(f(4))})
+                ElseIf f(0) = "c" AndAlso Array.Exists(f, Function(x) x.StartsWith("v=")) Then
+                    Dim c As Integer = CInt(f(1)), r As Integer = CInt(f(2))
+                    If merged.Exists(Function(a) c >= a(0) AndAlso c <= a(2) AndAlso r >= a(1) AndAlso r <= a(3)) Then Continue For
+                    Dim text As String = cell.GetCellString(c, r, sheet)
+                    Dim width As Integer = If(widths.ContainsKey(c), widths(c), 72)
+                    Assert.True(g.MeasureString(text, font).Width <= width - 4, text & " does not fit column " & c & " of " & cell.GetSheetLabel(sheet))
+                End If
+            Next
+        End Using
+    End Sub
 
     Private Shared Function Row(ByVal cell As AxCell, ByVal sheet As Integer, ByVal r As Integer) As String
         Dim texts(cell.GetCols(sheet) - 2) As String
