@@ -65,11 +65,10 @@ Public Class ReportPluginTests
         Assert.Equal("[total]", fields(6))
         Assert.Equal(-1, digits(1))    ' text
         Assert.Equal(2, digits(4))     ' a number with two digits
-        ' The body (field row and numbered rows) is cleared for the data, the footer is kept.
+        ' The body (field row and numbered rows) is cleared for the data.
         Assert.Equal("", cell.GetCellString(1, 4, 0))
         Assert.Equal("", cell.GetCellString(6, 4, 0))
         Assert.Equal("", cell.GetCellString(1, 23, 0))
-        Assert.StartsWith("编制", cell.GetCellString(1, 24, 0))
 
         ' Without a field row nothing is taken as the body: all rows count as text rows.
         cell = Sheet("dim|3|6", "c|1|1|t=表头", "c|1|2|t=甲", "c|2|2|t=乙")

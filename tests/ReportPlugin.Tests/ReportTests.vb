@@ -86,13 +86,14 @@ Public Class ReportTests
         Return String.Join("|", texts)
     End Function
 
-    ''' <summary>The first sheet's rows as "a|b|c" lines, empty rows left out.</summary>
+    ''' <summary>The first sheet's rows as "a|b|c" lines, empty rows left out; none shows a placeholder left unfilled.</summary>
     Private Shared Function Text(ByVal cell As AxCell) As String
         Dim sb As New StringBuilder()
         For r As Integer = 1 To cell.GetRows(0) - 1
             Dim line As String = Row(cell, 0, r)
             If line.Trim("|"c).Length > 0 Then sb.Append(line).Append(ChrW(10))
         Next
+        Assert.DoesNotMatch("&[^&|]+&", sb.ToString())
         Return sb.ToString()
     End Function
 
