@@ -121,7 +121,7 @@ Public Class ReportProjFixtureEngineerPrice
                     End If
                     Dim PriceID As Integer = CType(r("priceid"), Integer)
                     ' Appending "" turns DBNull into an empty string, which Val reads as 0. A
-                    ' missing unit factor therefore zeroes every multiplied fee.
+                    ' missing unit factor therefore divides every fee by zero.
                     Dim FeeSortID As Integer = CType(Val(r("FeesortId") & ""), Integer)
                     Dim NumUnit As Single = CType(Val(r("unitNum") & ""), Single)
                     Dim Ds As DataTable = VbLibrary.DataLayer.SqlHelper.ExecuteDataset(_module.Connection, CommandType.Text, "exec PR_Report_SumProjPriceOnePrice " & PriceID).Tables(0)
@@ -153,17 +153,17 @@ Public Class ReportProjFixtureEngineerPrice
                         For i As Integer = 1 To strFields.Length - 1
                             Amonut = 0
                             If strFields(i) = "一类费" Then
-                                ' 一类费 is the procedure total rounded to two places and is not
-                                ' scaled by the unit factor.
-                                Amonut = CType(Format(SumPriceTotal, "0.00"), Double)
+                                ' 一类费 is the procedure total rounded to two places, per unit
+                                ' like the other fees.
+                                Amonut = CType(Format(SumPriceTotal, "0.00"), Double) / NumUnit
                             ElseIf strFields(i) = "二类费" Then
                                 For Each rr As DataRow In TotalDt.Rows
                                     If rr("name") = sumFeeSortID Then
                                         ' Both totals are rounded to two places before
                                         ' subtracting. For example, 123.456 and 23.454 give 123.46
                                         ' − 23.45 = 100.01, and a unit factor of 10 makes that
-                                        ' 1000.1.
-                                        Amonut = (CType(Format(rr("total"), "0.00"), Double) - CType(Format(SumPriceTotal, "0.00"), Double)) * NumUnit
+                                        ' 10.001.
+                                        Amonut = (CType(Format(rr("total"), "0.00"), Double) - CType(Format(SumPriceTotal, "0.00"), Double)) / NumUnit
                                         Exit For
                                     End If
                                 Next
@@ -171,7 +171,7 @@ Public Class ReportProjFixtureEngineerPrice
                             Else
                                 For Each rr As DataRow In TotalDt.Rows
                                     If rr("name") = strFields(i) Then
-                                        Amonut = CType(Format(rr("total"), "0.00"), Double) * NumUnit
+                                        Amonut = CType(Format(rr("total"), "0.00"), Double) / NumUnit
                                         Exit For
                                     End If
                                 Next

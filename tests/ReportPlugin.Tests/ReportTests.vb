@@ -211,6 +211,13 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'"
     <Fact>
     Public Sub InstallationUnitPrices22()
         Assert.Contains("I001|水轮机安装|台|1124.00|600.00|353.47|106.80|246.67", Text(Generate(Estimate, "ReportProjFixtureEngineerPrice", Press("保存"))))
+        ' A price made per 100 m shows its fees per metre, as 2.1 does.
+        Estimate.ExecuteNonQuery(CommandType.Text, "UPDATE ProjPrice SET Unit = '100m' WHERE PriceID = 2")
+        Try
+            Assert.Contains("I001|水轮机安装|100m|11.24|6.00|3.53|1.07|2.47", Text(Generate(Estimate, "ReportProjFixtureEngineerPrice")))
+        Finally
+            Estimate.ExecuteNonQuery(CommandType.Text, "UPDATE ProjPrice SET Unit = '台' WHERE PriceID = 2")
+        End Try
     End Sub
 
     <Fact>
