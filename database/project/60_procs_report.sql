@@ -11,7 +11,7 @@ FROM PriceMachine m WHERE m.ToPrinter = 1 OR EXISTS (SELECT 1 FROM ProjRationDet
 GO
 CREATE PROCEDURE PR_Report_PriceMachineSelectDistinctDetail(p_Flag int)
 SELECT DISTINCT d.DetailCode AS code, g.Name AS name, g.Unit AS unit FROM PriceMachineDetail d JOIN GS_Glj g ON g.GljCode = d.DetailCode
-WHERE (p_Flag = 1 AND g.GljSort = 1) OR (IFNULL(p_Flag, 0) <> 1 AND g.GljSort <> 1) ORDER BY d.DetailCode
+WHERE p_Flag = 1 OR g.GljSort <> 1 ORDER BY d.DetailCode
 GO
 CREATE PROCEDURE PR_Report_PriceMachineDetail_SelectAll(p_GljCode varchar(20))
 SELECT d.GljCode, d.DetailCode, g.Name AS name, d.Unit AS unit, d.Price AS price, d.NewAmount AS amount, ROUND(d.Price * d.NewAmount, 4) AS total
