@@ -413,6 +413,7 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'"
             "INSERT INTO ProjMoneyFlowdetail (SortID, TreeID, TreeCode, MoneySort, Code, Name, TotalMoney, YP1, YP2) VALUES (1, 1, '0001', 1, '一', '主体建筑工程', 1000, 600, 400)",
             "INSERT INTO ProjMoneyFlowdetail (SortID, TreeID, TreeCode, MoneySort, Code, Name, TotalMoney, YP1) VALUES (1, 1, '0001', 4, '', '不计入', 5, 5)")
         Dim cell As AxCell = Generate(m, "ReportMoneyFlow")
+        Assert.Equal("单位：元", cell.GetCellString(1, 2, 0))   ' the unit the amounts are kept in
         Assert.Equal("|||1|2", Row(cell, 0, 4))
         Assert.Equal("一|主体建筑工程|1000.00|600.00|400.00", Row(cell, 0, 5))
         Assert.Equal(5 + 1 + 5, cell.GetRows(0))
