@@ -364,6 +364,15 @@ static class Translator
                 var name = t[into + 1]; t.RemoveRange(into, 2);
                 t.InsertRange(0, new[] { W("CREATE"), W(IsTemp(name) ? "TEMPORARY TABLE" : "TABLE"), name, W("AS") });
             }
+            // SQL Server makes a UNION distinct by sorting on the ORDER BY columns and then on the other columns of the
+            // select list, so rows equal on the ORDER BY come out in the order of those columns.
+            int un = Find(t, 1, t.Count, "UNION"), ob = un < 0 ? -1 : Find(t, un, t.Count, "ORDER");
+            if (into < 0 && ob > 0 && !t[un + 1].Is("ALL") && fr > 0 && fr < un)
+            {
+                int end = Find(t, ob, t.Count, "LIMIT"); if (end < 0) end = t.Count;
+                int n = SplitCommas(t.GetRange(1, fr - 1)).Count;
+                for (int c = 1; c <= n; c++) { t.Insert(end++, O(",")); t.Insert(end++, new Tok(K.Num, c.ToString())); }
+            }
         }
         if (f.Is("CREATE") && t[1].Is("TABLE") && t.Count > 2)
         {

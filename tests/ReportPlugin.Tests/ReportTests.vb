@@ -182,8 +182,9 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'"
     <Fact>
     Public Sub MoneyFlow19()
         Dim t As String = Text(Generate(Estimate, "ReportMoneyFlowMain"))
-        Assert.Contains("|建筑工程|25830.00|25830.00", t)
-        Assert.Contains("|工程部分投资|1015884.60|1015884.60", t)
+        Assert.Contains("1|建筑工程|25830.00|25830.00", t)
+        ' The totals of PrjMoneyFinal follow the flow in their own order.
+        Assert.Contains("2|工程部分投资|1015884.60|1015884.60" & ChrW(10) & "3|移民和环境投资||" & ChrW(10) & "4|基本预备费||" & ChrW(10) & "5|价差预备费||" & ChrW(10) & "6|建设期融资利息||", t)
     End Sub
 
     <Fact>
