@@ -237,10 +237,10 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'"
 
     <Fact>
     Public Sub MachineHourCosts25()
-        ' A column for each labour and each fuel or power item the machines use, with its amount per hour.
+        ' A column for each labour, fuel or power item and each fee part the machines use, with its amount per hour.
         Dim t As String = Text(Generate(Estimate, "ReportMachine"))
-        Assert.Contains("|中级工|柴油|电" & ChrW(10), t)
-        Assert.Contains("1|单斗挖掘机|台时|117.82|2.70|14.90|" & ChrW(10), t)
+        Assert.Contains("|中级工|柴油|电|一类费用|三类费用" & ChrW(10), t)
+        Assert.Contains("1|单斗挖掘机|台时|117.82|2.70|14.90||35.60|" & ChrW(10), t)
     End Sub
 
     <Fact>
