@@ -300,5 +300,27 @@ namespace WaterCost.Tests
             manager.Dispose();
             File.Delete(file);
         }
+
+        [Fact]
+        public void ProjectManagerLoadsAProjectFileUnderTheFirstFreeName()
+        {
+            string name = Unique("加载");
+            string db = TheProgram.CreateProject(name);
+            TheProgram.CreateProject(name + "1");
+            string dir = Path.Combine(Path.GetTempPath(), Unique("加载"));
+            Directory.CreateDirectory(dir);
+            string copy = "GS" + Guid.NewGuid().ToString("N");
+            Assert.True(DBUtility.BackupDataBase(db, Path.Combine(dir, copy + ".mdf")));
+            ItemManager manager = new ItemManager();
+            Click(manager, "ItemManager_Load");
+            TheProgram.Field<FolderBrowserDialog>(manager, "folderDialog").SelectedPath = dir;
+            Assert.Equal(new[] { Resource.Items["RESTORE_OLD_OK", 1] }, TheProgram.Answer(DialogResult.OK, () => Click(manager, "ButtonRestore_Click")));
+            C1.Win.C1FlexGrid.C1FlexGrid grid = Ctl<C1.Win.C1FlexGrid.C1FlexGrid>(manager, "m_GridItems");
+            Assert.Equal(copy, grid.Rows[grid.FindRow(name + "2", 1, 1, false)].UserData);
+            Assert.Equal(name + "2", Scalar("SELECT ItemName FROM [{0}]..ItemSetup", copy));
+            manager.Dispose();
+            Scalar("DROP DATABASE [{0}]", copy);
+            Directory.Delete(dir, true);
+        }
     }
 }

@@ -294,14 +294,11 @@ namespace Business.Dialog
 							itemName = nName.ToString();
 						//检查名称是否有重名。
 						tmpName = itemName;
-						// This loop tests database names, not item names. Each pass appends the
-						// counter to the previous result, so "A" becomes "A1", then "A12", and
-						// ITEMSETUP is rewritten on every pass.
-						for(int i=1;VbLibrary.DataLayer.DBUtility.ExistsDbName(tmpName);i++)
+						for(int i=1;VbLibrary.DataLayer.DBUtility.ExistsItemName(tmpName,dbName);i++)
 						{
-							tmpName += i.ToString();
-							VbLibrary.DataLayer.SqlHelper.ExecuteNonQuery(VbLibrary.DataLayer.FoundationConnstr.ConnStr, CommandType.Text, string.Format("UPDATE {0}..ITEMSETUP SET ITEMNAME = '{1}'" , QuoteDbName(dbName) , tmpName.Replace("'", "''")));
+							tmpName = itemName + i.ToString();
 						}
+						VbLibrary.DataLayer.SqlHelper.ExecuteNonQuery(VbLibrary.DataLayer.FoundationConnstr.ConnStr, CommandType.Text, string.Format("UPDATE {0}..ITEMSETUP SET ITEMNAME = '{1}'" , QuoteDbName(dbName) , tmpName.Replace("'", "''")));
 					}					
 					VbLibrary.DataLayer.DBUtility.ClearUsers(dbName);
 					C1.Win.C1FlexGrid.Row theRow = m_GridItems.Rows.Add();
