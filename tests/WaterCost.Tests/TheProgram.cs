@@ -56,6 +56,11 @@ namespace WaterCost.Tests
         {
             foreach (Form f in new List<Form>(EachForm()))
                 if (!(f is FormMain) && (f.Visible || f.IsMdiChild) && !f.IsDisposed) f.Close();
+            foreach (FormItem w in windows)
+                foreach (FieldInfo f in typeof(PrjModule).GetFields())
+                    if (f.GetValue(w.m_PrjModule) is PrjDataAccess && ((PrjDataAccess)f.GetValue(w.m_PrjModule)).TheGrid != null)
+                        Quiet(((PrjDataAccess)f.GetValue(w.m_PrjModule)).TheGrid);
+            windows.Clear();
             Application.DoEvents();
             string[] left;
             lock (faults) { left = faults.ToArray(); faults.Clear(); }
@@ -65,6 +70,16 @@ namespace WaterCost.Tests
                 left = new List<string>(left) { "the main window was closed" }.ToArray();
             }
             if (left.Length > 0) throw new Xunit.Sdk.XunitException(string.Join(Environment.NewLine, left));
+        }
+
+        static readonly List<FormItem> windows = new List<FormItem>();
+
+        /// <summary>A closed project window's grid stops answering the program's idle; one left on its list's top
+        /// row would flip 删除/汇总 on every idle, and Mono's timers (the answering above) would starve.</summary>
+        static void Quiet(BaseGrid grid)
+        {
+            Application.Idle -= (EventHandler)Delegate.CreateDelegate(typeof(EventHandler), grid,
+                typeof(BaseGrid).GetMethod("Application_Idle", BindingFlags.NonPublic | BindingFlags.Instance));
         }
 
         static void Fault(string what)
@@ -172,7 +187,7 @@ namespace WaterCost.Tests
             typeof(FormMain).GetMethod("OpenProject", BindingFlags.NonPublic | BindingFlags.Instance)
                 .Invoke(main, new object[] { db, (int)CanDoEnum.SAAllDo });
             foreach (Form f in main.MdiChildren)
-                if (((FormItem)f).DbName == db) { Application.DoEvents(); return (FormItem)f; }
+                if (((FormItem)f).DbName == db) { Application.DoEvents(); windows.Add((FormItem)f); return (FormItem)f; }
             throw new InvalidOperationException("no project window for " + db);
         }
 
