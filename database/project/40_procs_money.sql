@@ -37,7 +37,7 @@ BEGIN
 END
 GO
 CREATE PROCEDURE GS_MoneyYear_oneYear100()
-UPDATE ProjTableYear SET Y1 = 0, YP1 = 0, Y2 = 0, YP2 = 0, Y3 = 0, YP3 = 0, Y4 = 0, YP4 = 0, Y5 = 0, YP5 = 0, Y6 = 0, YP6 = 0, Y7 = 0, YP7 = 0, Y8 = 0, YP8 = 0, Y9 = 0, YP9 = 0, Y10 = 0, YP10 = 0, Y11 = 0, YP11 = 0, Y12 = 0, YP12 = 0, Y13 = 0, YP13 = 0, Y14 = 0, YP14 = 0, Y15 = 0, YP15 = 0, Y16 = 0, YP16 = 0, Y17 = 0, YP17 = 0, Y18 = 0, YP18 = 0, Y19 = 0, YP19 = 0, Y20 = 0, YP20 = 0, Y21 = 0, YP21 = 0, Y22 = 0, YP22 = 0, Y23 = 0, YP23 = 0, Y24 = 0, YP24 = 0, Y25 = 0, YP25 = 0, YP1 = 100, Y1 = TotalMoney
+UPDATE ProjTableYear SET Y1 = 0, YP1 = 0, Y2 = 0, YP2 = 0, Y3 = 0, YP3 = 0, Y4 = 0, YP4 = 0, Y5 = 0, YP5 = 0, Y6 = 0, YP6 = 0, Y7 = 0, YP7 = 0, Y8 = 0, YP8 = 0, Y9 = 0, YP9 = 0, Y10 = 0, YP10 = 0, Y11 = 0, YP11 = 0, Y12 = 0, YP12 = 0, Y13 = 0, YP13 = 0, Y14 = 0, YP14 = 0, Y15 = 0, YP15 = 0, Y16 = 0, YP16 = 0, Y17 = 0, YP17 = 0, Y18 = 0, YP18 = 0, Y19 = 0, YP19 = 0, Y20 = 0, YP20 = 0, Y21 = 0, YP21 = 0, Y22 = 0, YP22 = 0, Y23 = 0, YP23 = 0, Y24 = 0, YP24 = 0, Y25 = 0, YP25 = 0, Y1 = 100, YP1 = TotalMoney
 GO
 CREATE PROCEDURE GS_MoneyYear_UpdatePercentToZero()
 UPDATE ProjTableYear SET Y1 = 0, YP1 = 0, Y2 = 0, YP2 = 0, Y3 = 0, YP3 = 0, Y4 = 0, YP4 = 0, Y5 = 0, YP5 = 0, Y6 = 0, YP6 = 0, Y7 = 0, YP7 = 0, Y8 = 0, YP8 = 0, Y9 = 0, YP9 = 0, Y10 = 0, YP10 = 0, Y11 = 0, YP11 = 0, Y12 = 0, YP12 = 0, Y13 = 0, YP13 = 0, Y14 = 0, YP14 = 0, Y15 = 0, YP15 = 0, Y16 = 0, YP16 = 0, Y17 = 0, YP17 = 0, Y18 = 0, YP18 = 0, Y19 = 0, YP19 = 0, Y20 = 0, YP20 = 0, Y21 = 0, YP21 = 0, Y22 = 0, YP22 = 0, Y23 = 0, YP23 = 0, Y24 = 0, YP24 = 0, Y25 = 0, YP25 = 0
@@ -45,15 +45,15 @@ GO
 CREATE PROCEDURE Gs_Compute_TableYear_End()
 BEGIN
   UPDATE ProjTableYear y JOIN ProjTable t ON t.TreeID = y.TreeID SET y.TotalMoney = t.Total + t.FixtureTotal;
-  UPDATE ProjTableYear SET Y1 = ROUND(TotalMoney * YP1 / 100, 4), Y2 = ROUND(TotalMoney * YP2 / 100, 4), Y3 = ROUND(TotalMoney * YP3 / 100, 4), Y4 = ROUND(TotalMoney * YP4 / 100, 4), Y5 = ROUND(TotalMoney * YP5 / 100, 4),
-  Y6 = ROUND(TotalMoney * YP6 / 100, 4), Y7 = ROUND(TotalMoney * YP7 / 100, 4), Y8 = ROUND(TotalMoney * YP8 / 100, 4), Y9 = ROUND(TotalMoney * YP9 / 100, 4), Y10 = ROUND(TotalMoney * YP10 / 100, 4),
-  Y11 = ROUND(TotalMoney * YP11 / 100, 4), Y12 = ROUND(TotalMoney * YP12 / 100, 4), Y13 = ROUND(TotalMoney * YP13 / 100, 4), Y14 = ROUND(TotalMoney * YP14 / 100, 4), Y15 = ROUND(TotalMoney * YP15 / 100, 4),
-  Y16 = ROUND(TotalMoney * YP16 / 100, 4), Y17 = ROUND(TotalMoney * YP17 / 100, 4), Y18 = ROUND(TotalMoney * YP18 / 100, 4), Y19 = ROUND(TotalMoney * YP19 / 100, 4), Y20 = ROUND(TotalMoney * YP20 / 100, 4),
-  Y21 = ROUND(TotalMoney * YP21 / 100, 4), Y22 = ROUND(TotalMoney * YP22 / 100, 4), Y23 = ROUND(TotalMoney * YP23 / 100, 4), Y24 = ROUND(TotalMoney * YP24 / 100, 4), Y25 = ROUND(TotalMoney * YP25 / 100, 4);
+  UPDATE ProjTableYear SET YP1 = ROUND(TotalMoney * Y1 / 100, 4), YP2 = ROUND(TotalMoney * Y2 / 100, 4), YP3 = ROUND(TotalMoney * Y3 / 100, 4), YP4 = ROUND(TotalMoney * Y4 / 100, 4), YP5 = ROUND(TotalMoney * Y5 / 100, 4),
+  YP6 = ROUND(TotalMoney * Y6 / 100, 4), YP7 = ROUND(TotalMoney * Y7 / 100, 4), YP8 = ROUND(TotalMoney * Y8 / 100, 4), YP9 = ROUND(TotalMoney * Y9 / 100, 4), YP10 = ROUND(TotalMoney * Y10 / 100, 4),
+  YP11 = ROUND(TotalMoney * Y11 / 100, 4), YP12 = ROUND(TotalMoney * Y12 / 100, 4), YP13 = ROUND(TotalMoney * Y13 / 100, 4), YP14 = ROUND(TotalMoney * Y14 / 100, 4), YP15 = ROUND(TotalMoney * Y15 / 100, 4),
+  YP16 = ROUND(TotalMoney * Y16 / 100, 4), YP17 = ROUND(TotalMoney * Y17 / 100, 4), YP18 = ROUND(TotalMoney * Y18 / 100, 4), YP19 = ROUND(TotalMoney * Y19 / 100, 4), YP20 = ROUND(TotalMoney * Y20 / 100, 4),
+  YP21 = ROUND(TotalMoney * Y21 / 100, 4), YP22 = ROUND(TotalMoney * Y22 / 100, 4), YP23 = ROUND(TotalMoney * Y23 / 100, 4), YP24 = ROUND(TotalMoney * Y24 / 100, 4), YP25 = ROUND(TotalMoney * Y25 / 100, 4);
 END
 GO
 CREATE PROCEDURE GS_MoneyFLow_detail_Select(p_sortid int, p_treeid int)
-SELECT SortID, TreeID, TreeCode, MoneySort, Code, Name, TotalMoney, YP1, YP2, YP3, YP4, YP5, YP6, YP7, YP8, YP9, YP10, YP11, YP12, YP13, YP14, YP15, YP16, YP17, YP18, YP19, YP20, YP21, YP22, YP23, YP24, YP25, Memo, SomePercent, FixtureComYear
+SELECT SortID, TreeID, TreeCode, Code, Name, TotalMoney, SomePercent, FixtureComYear, YP1, YP2, YP3, YP4, YP5, YP6, YP7, YP8, YP9, YP10, YP11, YP12, YP13, YP14, YP15, YP16, YP17, YP18, YP19, YP20, YP21, YP22, YP23, YP24, YP25, MoneySort, Memo
 FROM ProjMoneyFlowdetail WHERE (IFNULL(p_sortid, 0) = 0 OR SortID = p_sortid) AND (IFNULL(p_treeid, 0) = 0 OR TreeID = p_treeid)
 ORDER BY SortID, TreeCode, MoneySort
 GO
@@ -86,12 +86,12 @@ UPDATE ProjMoneyFlowdetail SET YP1 = 0, YP2 = 0, YP3 = 0, YP4 = 0, YP5 = 0, YP6 
 GO
 CREATE PROCEDURE GS_MoneyFLow_ComputeOneToFour()
 UPDATE ProjMoneyFlowdetail f JOIN ProjTableYear y ON y.TreeID = f.TreeID
-SET f.TotalMoney = y.TotalMoney, f.YP1 = y.Y1, f.YP2 = y.Y2, f.YP3 = y.Y3, f.YP4 = y.Y4, f.YP5 = y.Y5, f.YP6 = y.Y6, f.YP7 = y.Y7, f.YP8 = y.Y8, f.YP9 = y.Y9, f.YP10 = y.Y10, f.YP11 = y.Y11, f.YP12 = y.Y12, f.YP13 = y.Y13, f.YP14 = y.Y14, f.YP15 = y.Y15, f.YP16 = y.Y16, f.YP17 = y.Y17, f.YP18 = y.Y18, f.YP19 = y.Y19, f.YP20 = y.Y20, f.YP21 = y.Y21, f.YP22 = y.Y22, f.YP23 = y.Y23, f.YP24 = y.Y24, f.YP25 = y.Y25
+SET f.TotalMoney = y.TotalMoney, f.YP1 = y.YP1, f.YP2 = y.YP2, f.YP3 = y.YP3, f.YP4 = y.YP4, f.YP5 = y.YP5, f.YP6 = y.YP6, f.YP7 = y.YP7, f.YP8 = y.YP8, f.YP9 = y.YP9, f.YP10 = y.YP10, f.YP11 = y.YP11, f.YP12 = y.YP12, f.YP13 = y.YP13, f.YP14 = y.YP14, f.YP15 = y.YP15, f.YP16 = y.YP16, f.YP17 = y.YP17, f.YP18 = y.YP18, f.YP19 = y.YP19, f.YP20 = y.YP20, f.YP21 = y.YP21, f.YP22 = y.YP22, f.YP23 = y.YP23, f.YP24 = y.YP24, f.YP25 = y.YP25
 WHERE f.MoneySort = 1 AND f.SortID IN (1, 3, 4)
 GO
 CREATE PROCEDURE GS_MoneyFLow_ComputeFiveToSix_Fixture()
 UPDATE ProjMoneyFlowdetail f JOIN ProjTableYear y ON y.TreeID = f.TreeID
-SET f.TotalMoney = y.TotalMoney, f.YP1 = y.Y1, f.YP2 = y.Y2, f.YP3 = y.Y3, f.YP4 = y.Y4, f.YP5 = y.Y5, f.YP6 = y.Y6, f.YP7 = y.Y7, f.YP8 = y.Y8, f.YP9 = y.Y9, f.YP10 = y.Y10, f.YP11 = y.Y11, f.YP12 = y.Y12, f.YP13 = y.Y13, f.YP14 = y.Y14, f.YP15 = y.Y15, f.YP16 = y.Y16, f.YP17 = y.Y17, f.YP18 = y.Y18, f.YP19 = y.Y19, f.YP20 = y.Y20, f.YP21 = y.Y21, f.YP22 = y.Y22, f.YP23 = y.Y23, f.YP24 = y.Y24, f.YP25 = y.Y25
+SET f.TotalMoney = y.TotalMoney, f.YP1 = y.YP1, f.YP2 = y.YP2, f.YP3 = y.YP3, f.YP4 = y.YP4, f.YP5 = y.YP5, f.YP6 = y.YP6, f.YP7 = y.YP7, f.YP8 = y.YP8, f.YP9 = y.YP9, f.YP10 = y.YP10, f.YP11 = y.YP11, f.YP12 = y.YP12, f.YP13 = y.YP13, f.YP14 = y.YP14, f.YP15 = y.YP15, f.YP16 = y.YP16, f.YP17 = y.YP17, f.YP18 = y.YP18, f.YP19 = y.YP19, f.YP20 = y.YP20, f.YP21 = y.YP21, f.YP22 = y.YP22, f.YP23 = y.YP23, f.YP24 = y.YP24, f.YP25 = y.YP25
 WHERE f.MoneySort = 1 AND f.SortID IN (2, 5)
 GO
 CREATE PROCEDURE GS_MoneyFLow_ComputeToTopEND()

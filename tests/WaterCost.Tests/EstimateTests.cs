@@ -27,11 +27,11 @@ namespace WaterCost.Tests
             win.m_PrjModule.ExecuteNonQuery(System.Data.CommandType.Text, sql);
         }
 
-        /// <summary>Adds a leaf under the first item of 建筑工程 and types its name, unit and quantity.</summary>
-        static int AddLeaf(FormItem win, BaseTree grid, string name, string unit, string quantity)
+        /// <summary>Adds a leaf under the list's top row, or under the item named <paramref name="under"/>, and types its name, unit and quantity.</summary>
+        static int AddLeaf(FormItem win, BaseTree grid, string name, string unit, string quantity, string under = null)
         {
             int c = grid.ColFixed;
-            Pick(grid, grid.Rows.Fixed);
+            Pick(grid, under == null ? grid.Rows.Fixed : grid.FindRow(under, grid.Rows.Fixed, c + PrjStepGysCols.colName, false));
             Assert.Empty(TheProgram.Answer(DialogResult.OK, () => TheProgram.Press((ToolStrip)grid.UserData4, "下级插入")));
             int row = grid.Row;
             TheProgram.Edit(grid, row, c + PrjStepGysCols.colName, name);
@@ -80,8 +80,8 @@ namespace WaterCost.Tests
                 TheProgram.Edit(grid, row, c + PrjStepGysCols.colName, "土方开挖");
                 TheProgram.Edit(grid, row, c + PrjStepGysCols.colUnit, "m3");
                 TheProgram.Edit(grid, row, c + PrjStepGysCols.colCalBase, "120");
-                Assert.Equal("00010001", grid[row, c + PrjStepGysCols.colTreeCode]);
-                Assert.Equal(120m, Scalar(win, "SELECT Amount FROM ProjTable WHERE Name = '土方开挖' AND SortID = 1 AND TreeCode = '00010001'"));
+                Assert.Equal("00010005", grid[row, c + PrjStepGysCols.colTreeCode]);
+                Assert.Equal(120m, Scalar(win, "SELECT Amount FROM ProjTable WHERE Name = '土方开挖' AND SortID = 1 AND TreeCode = '00010005'"));
             }
             finally { win.Close(); }
         }
@@ -172,15 +172,18 @@ namespace WaterCost.Tests
             {
                 Sql(win, "INSERT INTO ProjPrice (PriceCode, Name, Unit, Price, PriceSort) VALUES ('C0001', '土方开挖', 'm3', 8, 1)");
                 BaseTree grid = Fundation(win);
-                AddLeaf(win, grid, "土方开挖", "m3", "100");
+                AddLeaf(win, grid, "土方开挖", "m3", "100", "主体建筑工程");
                 PickPrice(win, "C0001");
                 Assert.Empty(Suit(win));
-                AddLeaf(win, grid, "石方开挖", "m3", "50");
+                AddLeaf(win, grid, "石方开挖", "m3", "50", "交通工程");
+                PickPrice(win, "C0001");
+                Assert.Empty(Suit(win));
                 Sql(win, "UPDATE ProjPrice SET Price = 10");
                 TheProgram.Press(FormMain.theMainForm.c1ToolBar, "计算当前(&C)");
                 Assert.Equal(1000m, Scalar(win, "SELECT Total FROM ProjTable WHERE Name = '土方开挖'"));
-                Assert.Equal(1000m, Scalar(win, "SELECT Total FROM ProjTable WHERE SortID = 1 AND TreeCode = '0001'"));
-                Assert.Equal(1000m, Scalar(win, "SELECT SortTotal FROM ProjTableSort WHERE SortID = 1"));
+                Assert.Equal(500m, Scalar(win, "SELECT Total FROM ProjTable WHERE Name = '交通工程'"));
+                Assert.Equal(1500m, Scalar(win, "SELECT Total FROM ProjTable WHERE SortID = 1 AND TreeCode = '0001'"));
+                Assert.Equal(1500m, Scalar(win, "SELECT SortTotal FROM ProjTableSort WHERE SortID = 1"));
             }
             finally { win.Close(); }
         }
@@ -231,7 +234,7 @@ namespace WaterCost.Tests
                 Assert.Empty(texts);
                 grid.UpdateData(true, null, null);
                 Assert.Equal("基础开挖,基础回填", Scalar(win, "SELECT GROUP_CONCAT(Name ORDER BY TreeCode) FROM ProjTable WHERE SortID = 1 AND TreeCode LIKE '0001____' AND Code IN ('1', '2')"));
-                Assert.Equal(7, grid.Rows.Count);
+                Assert.Equal(8, grid.Rows.Count);
             }
             finally { win.Close(); System.IO.File.Delete(xls); }
         }

@@ -51,6 +51,22 @@ namespace WaterCost.Tests
             TheProgram.Press(FormMain.theMainForm.c1ToolBar, button);
         }
 
+        /// <summary>Types 30/50/20 % into the first item's three years on 分年度投资 and computes the plan.</summary>
+        static void Plan(FormItem win)
+        {
+            BaseGrid grid = win.m_PrjModule.m_PrjMoneyYyear.TheGrid;
+            string[] percents = { "30", "50", "20" };
+            for (int i = 0; i < 3; i++)
+                TheProgram.Edit(grid, grid.Rows.Fixed, grid.ColFixed + PrjMoneyYyearCols.colY1 + 2 * i, percents[i]);
+            Press("计算当前(&C)");
+        }
+
+        static string Years(FormItem win, string table, string columns, string where)
+        {
+            return Convert.ToString(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text,
+                "SELECT CONCAT(" + columns + ") FROM " + table + " WHERE TreeID = " + FirstItem + where));
+        }
+
         [Fact]
         public void TheAnnualPlanPutsTheWholeInvestmentInItsOnlyYear()
         {
@@ -59,9 +75,9 @@ namespace WaterCost.Tests
             {
                 Assert.Empty(Build(win, 1, DialogResult.OK));
                 BaseGrid grid = win.m_PrjModule.m_PrjMoneyYyear.TheGrid;
-                Assert.Equal(16, grid.Rows.Count - grid.Rows.Fixed);
-                Assert.Equal(1000m, Scalar(win, "SELECT Y1 FROM ProjTableYear WHERE TreeID = " + FirstItem));
-                Assert.Equal(100m, Scalar(win, "SELECT YP1 FROM ProjTableYear WHERE TreeID = " + FirstItem));
+                Assert.Equal(5, grid.Rows.Count - grid.Rows.Fixed);
+                Assert.Equal(100m, Scalar(win, "SELECT Y1 FROM ProjTableYear WHERE TreeID = " + FirstItem));
+                Assert.Equal(1000m, Scalar(win, "SELECT YP1 FROM ProjTableYear WHERE TreeID = " + FirstItem));
             }
             finally { win.Close(); }
         }
@@ -76,10 +92,12 @@ namespace WaterCost.Tests
                 NumericUpDown years = (NumericUpDown)win.m_PrjModule.m_PrjMoneyYyear.TheGrid.UserData3;
                 Assert.Equal(new[] { "生成级别会导致以前输入无效，是否继续？" }, Build(win, 3, DialogResult.Cancel));
                 Assert.Equal(1m, years.Value);
-                Assert.Equal(100m, Scalar(win, "SELECT YP1 FROM ProjTableYear WHERE TreeID = " + FirstItem));
+                Assert.Equal(100m, Scalar(win, "SELECT Y1 FROM ProjTableYear WHERE TreeID = " + FirstItem));
                 Build(win, 3, DialogResult.OK);
                 Assert.Equal(3m, Scalar(win, "SELECT YearSum FROM ProjTableYearSetup"));
-                Assert.Equal(0m, Scalar(win, "SELECT SUM(YP1) FROM ProjTableYear"));
+                Assert.Equal(0m, Scalar(win, "SELECT SUM(Y1) FROM ProjTableYear"));
+                Plan(win);
+                Assert.Equal("30.0000,50.0000,20.0000|300.0000,500.0000,200.0000", Years(win, "ProjTableYear", "Y1, ',', Y2, ',', Y3, '|', YP1, ',', YP2, ',', YP3", ""));
             }
             finally { win.Close(); }
         }
@@ -90,14 +108,19 @@ namespace WaterCost.Tests
             FormItem win = Open("资金流量", 0);
             try
             {
-                Build(win, 1, DialogResult.OK);
+                Build(win, 3, DialogResult.OK);
+                Plan(win);
                 Tab(win, 1);
                 Press("刷新");
                 Press("计算当前(&C)");
                 BaseGrid tree = win.m_PrjModule.m_PrjmoneyFlow.TheGrid;
-                Assert.Equal(16, tree.Rows.Count - tree.Rows.Fixed);
+                Assert.Equal(5, tree.Rows.Count - tree.Rows.Fixed);
                 Assert.Equal(1000m, Convert.ToDecimal(tree[tree.Rows.Fixed, tree.ColFixed + PrjMoneyFlowCols.coltotalMoney]));
-                Assert.Equal(1000m, Scalar(win, "SELECT YP1 FROM ProjMoneyFlowdetail WHERE MoneySort = 1 AND TreeID = " + FirstItem));
+                Assert.Equal("300.0000,500.0000,200.0000", Years(win, "ProjMoneyFlowdetail", "YP1, ',', YP2, ',', YP3", " AND MoneySort = 1"));
+                BaseGrid detail = win.m_PrjModule.m_PrjMoneyFlowDetail.TheGrid;
+                int r = detail.Rows.Fixed, c = detail.ColFixed;
+                Assert.Equal("一|建筑工程|300", detail[r, c + PrjMoneyFlowDetailCols.colcode] + "|" + detail[r, c + PrjMoneyFlowDetailCols.colname] + "|"
+                    + Convert.ToDecimal(detail[r, c + PrjMoneyFlowDetailCols.colYP1]).ToString("0"));
             }
             finally { win.Close(); }
         }
