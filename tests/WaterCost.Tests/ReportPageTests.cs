@@ -25,6 +25,7 @@ namespace WaterCost.Tests
 INSERT INTO ProjRationDetail (RationID, GljCode, Unit, Price, NewAmount, GljSort) VALUES (1, 'A0003', '工时', 5.62, 200, 1), (1, 'C00001', 't', 300, 2, 2), (1, 'J1001', '台时', 117.824, 3, 4);
 INSERT INTO ProjPrice (PriceID, PriceCode, Name, Unit, Price, FeeSortID, PriceSort) VALUES (1, 'J001', '土方开挖', '100m3', 2582.8, 1, 1), (2, 'I001', '水轮机安装', '台', 2582.8, 2, 2);
 INSERT INTO ProjPriceAndRation (PriceID, RationID, Amount) VALUES (1, 1, 1), (2, 1, 1);
+DELETE FROM ProjTable WHERE TreeCode = '00010001';
 INSERT INTO ProjTable (SortID, TreeCode, Code, Name, Unit, Amount, PriceID, PriceCode, Price, Total, TypeName, FixturePrice, FixtureTotal) VALUES
   (1, '00010001', '1', '坝基开挖', 'm3', 1000, 1, 'J001', 25.83, 25830, 1, 0, 0), (2, '00010001', '1', '水轮机', '台', 2, 2, 'I001', 2582.8, 5165.6, 0, 80000, 160000),
   (3, '00010001', '1', '弧形闸门', 't', 50, 2, 'I001', 2582.8, 129140, 0, 12000, 600000), (4, '00010001', '1', '导流洞', 'm', 300, 1, 'J001', 25.83, 7749, 1, 0, 0),
@@ -363,7 +364,7 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
         [Fact]
         public void BuildingWorks13()
         {
-            Assert.Contains("一|主体建筑工程||||\n1|坝基开挖|m3|1000.00|25.83|25830.00", Generate("1.3、建筑工程概算表"));
+            Assert.Contains("一|建筑工程||||\n1|坝基开挖|m3|1000.00|25.83|25830.00", Generate("1.3、建筑工程概算表"));
         }
 
         [Fact]
@@ -377,7 +378,7 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
         {
             string text = Generate("1.5、金属结构设备及装工程概算表");
             Assert.StartsWith("金属结构设备及安装工程概算表", text);
-            Assert.Contains("一|闸门设备及安装工程||||||\n1|弧形闸门|t|50.00|2582.80|12000.00|129140.00|600000.00", text);
+            Assert.Contains("三|金属结构设备及安装工程||||||\n1|弧形闸门|t|50.00|2582.80|12000.00|129140.00|600000.00", text);
         }
 
         [Fact]
@@ -464,8 +465,8 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
         {
             string text = Generate("2.6、主要工程量汇总表", Press("确定"));
             Assert.Contains("序号|项目|土方工程|石方工程", text);
-            Assert.Contains("|主体建筑工程|1000.00|", text);
-            Assert.Contains("|导流工程|300.00|", text);
+            Assert.Contains("|建筑工程|1000.00|", text);
+            Assert.Contains("|施工临时工程|300.00|", text);
         }
 
         [Fact]
