@@ -25,6 +25,7 @@ namespace WaterCost.Tests
 INSERT INTO ProjRationDetail (RationID, GljCode, Unit, Price, NewAmount, GljSort) VALUES (1, 'A0003', '工时', 5.62, 200, 1), (1, 'C00001', 't', 300, 2, 2), (1, 'J1001', '台时', 117.824, 3, 4);
 INSERT INTO ProjPrice (PriceID, PriceCode, Name, Unit, Price, FeeSortID, PriceSort) VALUES (1, 'J001', '土方开挖', '100m3', 2582.8, 1, 1), (2, 'I001', '水轮机安装', '台', 2582.8, 2, 2);
 INSERT INTO ProjPriceAndRation (PriceID, RationID, Amount) VALUES (1, 1, 1), (2, 1, 1);
+DELETE FROM ProjTable WHERE TreeCode = '00010001';
 INSERT INTO ProjTable (SortID, TreeCode, Code, Name, Unit, Amount, PriceID, PriceCode, Price, Total, TypeName, FixturePrice, FixtureTotal) VALUES
   (1, '00010001', '1', '坝基开挖', 'm3', 1000, 1, 'J001', 25.83, 25830, 1, 0, 0), (2, '00010001', '1', '水轮机', '台', 2, 2, 'I001', 2582.8, 5165.6, 0, 80000, 160000),
   (3, '00010001', '1', '弧形闸门', 't', 50, 2, 'I001', 2582.8, 129140, 0, 12000, 600000), (4, '00010001', '1', '导流洞', 'm', 300, 1, 'J001', 25.83, 7749, 1, 0, 0),
