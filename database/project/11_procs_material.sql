@@ -150,7 +150,7 @@ SELECT driveSortID, driveSortName, driveunit, TranGoodGride, BoatGoodGrid, CarGo
 FROM priceMaterialDriveSort ORDER BY driveSortID
 GO
 CREATE PROCEDURE GS_MaterialDriveFee_SelectTOMaterial()
-SELECT driveSortID, driveSortName, Price FROM priceMaterialDriveSort ORDER BY driveSortID
+SELECT driveSortID AS 代号, driveSortName AS 运杂费名称, Price AS 价格 FROM priceMaterialDriveSort ORDER BY driveSortID
 GO
 CREATE PROCEDURE GS_MaterialDriveFee_Insert(p_driveSortName varchar(50), p_driveunit varchar(20), p_driveSortID int, p_Price decimal(18,4), p_TranGoodGride varchar(50),
   p_BoatGoodGrid varchar(50), p_CarGoodGrid varchar(50), p_OtherGoodGride varchar(50), p_TranGoodNum decimal(18,4), p_CarGoodNum decimal(18,4),

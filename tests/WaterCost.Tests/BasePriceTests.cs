@@ -1,6 +1,8 @@
 using System;
 using System.Data;
+using System.IO;
 using System.Reflection;
+using System.Runtime.Serialization.Formatters.Binary;
 using System.Windows.Forms;
 using Business;
 using Business.PrjManualCal;
@@ -377,6 +379,31 @@ namespace WaterCost.Tests
             // Each fee class is summed from the parts: J1002 has no first-class part, second class 61.188 + 2 × 60.
             Assert.Equal("2.0000,181.1880", Query(item, "SELECT CONCAT_WS(',', (SELECT NewAmount FROM PriceMachineDetail WHERE GljCode = 'J1002' AND DetailCode = 'C00003'), "
                 + "(SELECT Price FROM PriceMachine WHERE GljCode = 'J1002'))"));
+            item.Close();
+        }
+
+        [Fact]
+        public void ATransportFeeChosenForAMaterialReachesItsPriceThroughTheFormula()
+        {
+            FormItem item = Open("运杂费", 2);
+            item.m_PrjModule.ExecuteNonQuery("GS_PriceMaterialCalFormula_Insert", 0, "原价", "元");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE PriceMaterial SET 原价 = Price");
+            item.m_PrjModule.ExecuteNonQuery("GS_MaterialDriveFee_Insert", "水泥运费", "t", 1, 12.3m, "", "", "", "", 0, 0, 0, 0, 0, 0);
+            item.m_PrjModule.m_PrjProperty.MaterialCalFormula = "[原价]+[运杂费]";
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 0;
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 2;
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMaterialCalControl, "m_Grid_Material");
+            int row = GridPages.RowOf(grid, Business.PrjMaterialCal.PrjMaterialDetailCols.ColGLjCode, "C00001");
+            int fee = grid.ColFixed + Business.PrjMaterialCal.PrjMaterialDetailCols.ColDriveSortFeeName;
+            TheProgram.Click(grid, row, fee, false);
+            TheProgram.Click(grid, row, fee, true);
+            Form list = null;
+            foreach (Form f in Application.OpenForms)
+                if (f is FlexMultiColumnDropDown.MultiColumnDropDown) list = f;
+            BaseGrid fees = TheProgram.Field<BaseGrid>(list, "_flex");
+            fees.Row = FindRow(fees, "水泥运费");
+            typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(fees, new object[] { EventArgs.Empty });
+            Assert.Equal("1,12.3000,水泥运费,312.3000", Query(item, "SELECT CONCAT_WS(',', driveSortID, driveSortFee, driveSortFeename, Price) FROM PriceMaterial WHERE GljCode = 'C00001'"));
             item.Close();
         }
     }
