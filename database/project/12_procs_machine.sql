@@ -136,8 +136,9 @@ FROM PriceMaterialDFS WHERE Sort = p_Sort ORDER BY TreeCode
 GO
 CREATE PROCEDURE GS_FSTree_Insert(INOUT p_TreeID int, p_Sort int, p_GljCode varchar(20), p_TreeCode varchar(100), p_Level int)
 BEGIN
-  INSERT INTO PriceMaterialDFS (TreeCode, GljCode, Sort, Unit) VALUES (p_TreeCode, p_GljCode, IFNULL(p_Sort, 0),
-    (SELECT Unit FROM PriceMaterial WHERE GljCode = CASE IFNULL(p_Sort, 0) WHEN 0 THEN 'C110010' WHEN 3 THEN 'C110020' ELSE 'C110030' END));
+  DECLARE v_unit varchar(20);
+  SELECT Unit INTO v_unit FROM PriceMaterial WHERE GljCode = CASE IFNULL(p_Sort, 0) WHEN 0 THEN 'C110010' WHEN 3 THEN 'C110020' ELSE 'C110030' END;
+  INSERT INTO PriceMaterialDFS (TreeCode, GljCode, Sort, Unit) VALUES (p_TreeCode, p_GljCode, IFNULL(p_Sort, 0), v_unit);
   SET p_TreeID = LAST_INSERT_ID();
   INSERT INTO PriceMaterialDFSParMain (GljCode, FldEle_ID, FldEle_Para, FldEle_Unit, FldEle_Num, FldEle_Memo, FldEle_SPell, sort)
   SELECT p_GljCode, FldEle_ID, FldEle_Para, FldEle_Unit, FldEle_Num, FldEle_Memo, FldEle_SPell, sort FROM PriceMaterialDFSParMain
@@ -174,9 +175,39 @@ WHERE d.Sort = 2 AND d.TreeID <> IFNULL(p_treeid, 0) AND CHAR_LENGTH(d.TreeCode)
 GO
 CREATE PROCEDURE GS_ComputeDFS_Sort(p_Sort int)
 BEGIN
+  UPDATE PriceMaterialDFSParMain p SET p.FldEle_Num = (SELECT IFNULL(SUM(IF(p.FldEle_SPell IN ('_EngineSelfNumber', '_BengNum', '_WindMachineNum'), m.NumberGG * m.Number, m.PriceTotol)), 0)
+    FROM PriceMaterialDFSMachine m WHERE m.GljCode = p.GljCode
+      AND m.Sort = CASE WHEN p.FldEle_SPell IN ('_EngineSelfNumber', '_EngineTotalFee') THEN 0 WHEN p.FldEle_SPell IN ('_WindMachinefee', '_WindMachineNum') THEN 2 ELSE 1 END)
+  WHERE p.sort = p_Sort AND p.FldEle_SPell IN ('_EngineSelfNumber', '_EngineTotalFee', '_BengMachineFee', '_BengNum', '_WindMachinefee', '_WindWaterMachineFee', '_WindMachineNum');
+  IF p_Sort = 0 THEN
+    UPDATE PriceMaterialDFSParMain p JOIN (SELECT GljCode, IFNULL(b / NULLIF((1 - hl / 100) * (1 - cl / 100), 0), 0) + rn AS net,
+        IF(cap = 0, 0, IFNULL(tf / NULLIF(cap * k * (1 - fu / 100) * (1 - chl / 100), 0), 0) + cool + rc) AS eng, dn, en
+      FROM (SELECT GljCode, SUM(IF(FldEle_SPell = '_baseDFee', FldEle_Num, 0)) AS b, SUM(IF(FldEle_SPell = '_HighpressLineLost', FldEle_Num, 0)) AS hl,
+        SUM(IF(FldEle_SPell = '_Change35KVLost', FldEle_Num, 0)) AS cl, SUM(IF(FldEle_SPell = '_RepareFeeWithoutChanged', FldEle_Num, 0)) AS rn,
+        SUM(IF(FldEle_SPell = '_EngineTotalFee', FldEle_Num, 0)) AS tf, SUM(IF(FldEle_SPell = '_EngineSelfNumber', FldEle_Num, 0)) AS cap,
+        SUM(IF(FldEle_SPell = '_K', FldEle_Num, 0)) AS k, SUM(IF(FldEle_SPell = '_FactoryUsedNum', FldEle_Num, 0)) AS fu,
+        SUM(IF(FldEle_SPell = '_ChangeLost', FldEle_Num, 0)) AS chl, SUM(IF(FldEle_SPell = '_DfeeforCooling', FldEle_Num, 0)) AS cool,
+        SUM(IF(FldEle_SPell = '_RepareFeeWithChanged', FldEle_Num, 0)) AS rc, SUM(IF(FldEle_SPell = '_DnetFeeNum', FldEle_Num, 0)) AS dn,
+        SUM(IF(FldEle_SPell = '_EngineDFeeNum', FldEle_Num, 0)) AS en FROM PriceMaterialDFSParMain WHERE sort = 0 GROUP BY GljCode) v) d ON d.GljCode = p.GljCode
+    SET p.FldEle_Num = CASE p.FldEle_SPell WHEN '_DnetFee' THEN d.net WHEN '_EngineDfee' THEN d.eng ELSE d.net * d.dn / 100 + d.eng * d.en / 100 END
+    WHERE p.sort = 0 AND p.FldEle_SPell IN ('_DnetFee', '_EngineDfee', '_DFeeAll');
+  ELSEIF p_Sort = 2 THEN
+    UPDATE PriceMaterialDFSParMain p JOIN (SELECT GljCode, SUM(IF(FldEle_SPell = '_BengMachineFee', FldEle_Num, 0)) AS fee, SUM(IF(FldEle_SPell = '_BengNum', FldEle_Num, 0)) AS num,
+        SUM(IF(FldEle_SPell = '_K', FldEle_Num, 0)) AS k, SUM(IF(FldEle_SPell = '_WaterLostNum', FldEle_Num, 0)) AS lost,
+        SUM(IF(FldEle_SPell = '_MachineRepareFee', FldEle_Num, 0)) AS rep FROM PriceMaterialDFSParMain WHERE sort = 2 GROUP BY GljCode) v ON v.GljCode = p.GljCode
+    SET p.FldEle_Num = IF(v.num = 0, 0, v.fee / (v.num * IF(v.k = 0, 0.8, v.k)) / (1 - IF(v.lost >= 100, 0, v.lost) / 100) + v.rep)
+    WHERE p.sort = 2 AND p.FldEle_SPell = '_WaterFee';
+  ELSE
+    UPDATE PriceMaterialDFSParMain p JOIN (SELECT GljCode, SUM(IF(FldEle_SPell IN ('_WindMachinefee', '_WindWaterMachineFee'), FldEle_Num, 0)) AS fee,
+        SUM(IF(FldEle_SPell = '_WindMachineNum', FldEle_Num, 0)) AS num, SUM(IF(FldEle_SPell = '_K', FldEle_Num, 0)) AS k,
+        SUM(IF(FldEle_SPell = '_WindLost', FldEle_Num, 0)) AS lost, SUM(IF(FldEle_SPell IN ('_WindForCoolfee', '_WindmachineRepare'), FldEle_Num, 0)) AS rep
+      FROM PriceMaterialDFSParMain WHERE sort = 3 GROUP BY GljCode) v ON v.GljCode = p.GljCode
+    SET p.FldEle_Num = IFNULL(v.fee / NULLIF(v.num * 60 * IF(v.k = 0, 0.8, v.k), 0), 0) / (1 - IF(v.lost >= 100, 0, v.lost) / 100) + v.rep
+    WHERE p.sort = 3 AND p.FldEle_SPell = '_WindFee';
+  END IF;
   UPDATE PriceMaterialDFS r JOIN PriceMaterialDFSParMain p ON p.GljCode = r.GljCode AND p.sort = p_Sort
     AND p.FldEle_SPell = CASE p_Sort WHEN 0 THEN '_DFeeAll' WHEN 2 THEN '_WaterFee' ELSE '_WindFee' END
-  SET r.Price = p.FldEle_Num WHERE r.Sort = p_Sort AND r.IsByHand = 0 AND (p_Sort = 0 OR CHAR_LENGTH(r.TreeCode) = 12);
+  SET r.Price = p.FldEle_Num WHERE r.Sort = p_Sort AND r.IsByHand = 0;
   UPDATE PriceMaterialDFS SET baseAndPrice = Price + BasePrice WHERE Sort = p_Sort AND CHAR_LENGTH(TreeCode) = 12;
   UPDATE PriceMaterialDFS r SET r.baseAndPrice = IFNULL((SELECT SUM(c.baseAndPrice * c.SJPercent / 100) FROM (SELECT * FROM PriceMaterialDFS) c
     WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) = 12 AND LEFT(c.TreeCode, 8) = r.TreeCode), 0) WHERE r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 8;

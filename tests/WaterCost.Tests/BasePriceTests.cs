@@ -406,5 +406,35 @@ namespace WaterCost.Tests
             Assert.Equal("1,12.3000,水泥运费,312.3000", Query(item, "SELECT CONCAT_WS(',', driveSortID, driveSortFee, driveSortFeename, Price) FROM PriceMaterial WHERE GljCode = 'C00001'"));
             item.Close();
         }
+
+        [Fact]
+        public void WaterZonesInsertedUnderTheRootAreStoredAndWeighedByTheirShares()
+        {
+            FormItem item = Open("水价分区", 3);
+            BaseTree tree = item.ctrlBasePrice.PDFSCalCtrl.m_SCal_tree;
+            GridPages.Click(tree, tree.UIElement.COMM_TREE_INSERTSUBST, tree.Rows.Fixed);
+            GridPages.Click(tree, tree.UIElement.COMM_TREE_INSERTSUBST, tree.Rows.Fixed + 1);
+            int leaf = tree.Rows.Fixed + 2, col = tree.ColFixed;
+            tree[leaf, col + Business.PrjDfShui.PrjSTreeCalCols.ColIsByHand] = true;
+            TheProgram.Edit(tree, leaf, col + Business.PrjDfShui.PrjSTreeCalCols.Colprice, "2");
+            TheProgram.Edit(tree, leaf, col + Business.PrjDfShui.PrjSTreeCalCols.ColSJPercent, "60");
+            TheProgram.Edit(tree, tree.Rows.Fixed + 1, col + Business.PrjDfShui.PrjSTreeCalCols.ColSJPercent, "50");
+            Assert.Equal("0001 0.6000,00010001 1.2000,000100010001 2.0000", Query(item, "SELECT CONCAT(TreeCode, ' ', baseAndPrice) FROM PriceMaterialDFS WHERE Sort = 2 ORDER BY TreeCode"));
+            TheProgram.Click(TheProgram.Field<C1Command>(item, "ITEM_Func_All"));
+            Assert.Equal("0.6000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode = 'C110030'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void CalculateAllPricesElectricityWaterAndAirFromTheirParametersAndMachines()
+        {
+            FormItem item = Open("电风水计算", 3);
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "INSERT INTO PriceMaterialDFSMachine (GljCode, MachineCode, NumberGG, Number, Sort) VALUES ('C110030', 'J4002', 50, 1, 1), ('C110020', 'J4001', 20, 1, 2)");
+            TheProgram.Click(TheProgram.Field<C1Command>(item, "ITEM_Func_All"));
+            // 电 0.55 ÷ (0.95 × 0.96) + 0.03 prices J4001 (46.8 kW·h) at 46.2551 and the pump J4002 (16.8) at 19.2921;
+            // 风 46.2551 ÷ (20 × 60 × 0.75) ÷ 0.9 + 0.005 + 0.003; 水 19.2921 ÷ (50 × 0.8) ÷ 0.92 + 0.03.
+            Assert.Equal("0.6331,0.0651,0.5542,46.2551", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode LIKE 'C1100_0' UNION ALL SELECT Price FROM PriceMachine WHERE GljCode = 'J4001'"));
+            item.Close();
+        }
     }
 }
