@@ -6,8 +6,8 @@ INSERT INTO GljManual (RationSort, GljCode, Name, Spell, Unit, Grade, Price) VAL
   (1, 'A0001', '工长', 'GZ', '工时', 1, 7.11), (1, 'A0002', '高级工', 'GJG', '工时', 2, 6.61), (1, 'A0003', '中级工', 'ZJG', '工时', 3, 5.62),
   (1, 'A0004', '初级工', 'CJG', '工时', 4, 3.04)
 GO
-INSERT INTO GljMaterialSort (TreeID, RationSort, TreeCode, Name) VALUES (1, 1, '0001', '主要材料'), (2, 1, '0002', '其他材料'), (3, 1, '00020005', '油料'),
-  (4, 1, '0003', '电风水')
+INSERT INTO GljMaterialSort (TreeID, RationSort, TreeCode, Name) VALUES (5, 1, '0002', '材料'), (1, 1, '00020001', '主要材料'), (2, 1, '00020002', '其他材料'),
+  (3, 1, '00020005', '油料'), (4, 1, '00020003', '电风水')
 GO
 INSERT INTO GljMaterial (RationSort, GljCode, TreeID, Name, Spell, Unit, Price, IsMainMaterial) VALUES
   (1, 'C00001', 1, '水泥', 'SN', 't', 300, 1), (1, 'C00002', 1, '钢筋', 'GJ', 't', 3500, 1), (1, 'C00003', 1, '砂', 'S', 'm3', 60, 1),

@@ -251,7 +251,8 @@ namespace WaterCost.Tests
             BaseGrid grid = TheProgram.Field<BaseGrid>(page, "m_Grid_Material");
             int code = Business.PrjMaterialCal.PrjMaterialDetailCols.ColGLjCode;
             tree.Row = tree.Rows.Fixed + 1;
-            Assert.Equal("C00005,C00006,C00007", Shown(grid, code));
+            tree.Row = tree.Rows.Fixed;
+            Assert.Equal("C00001,C00002,C00003,C00004,C00005,C00006,C00007,C110010,C110020,C110030", Shown(grid, code));
             TheProgram.Field<TextBox>(page, "txtResult").Text = "油";
             Assert.Equal("C00006,C00007", Shown(grid, code));
             TheProgram.Field<CheckBox>(page, "CheckBoxSoSo").Checked = false;
@@ -434,6 +435,31 @@ namespace WaterCost.Tests
             // 电 0.55 ÷ (0.95 × 0.96) + 0.03 prices J4001 (46.8 kW·h) at 46.2551 and the pump J4002 (16.8) at 19.2921;
             // 风 46.2551 ÷ (20 × 60 × 0.75) ÷ 0.9 + 0.005 + 0.003; 水 19.2921 ÷ (50 × 0.8) ÷ 0.92 + 0.03.
             Assert.Equal("0.6331,0.0651,0.5542,46.2551", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode LIKE 'C1100_0' UNION ALL SELECT Price FROM PriceMachine WHERE GljCode = 'J4001'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void AMaterialExportHoldsEveryMaterial()
+        {
+            FormItem item = Open("材料导出", 2);
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMaterialCalControl, "m_Grid_Material");
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".Material");
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                FileDialog save = (FileDialog)dlg.GetType().GetField("owner", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(dlg);
+                TheProgram.Field<ComboBox>(save, "fileNameComboBox").Text = file;
+                TheProgram.Field<Button>(save, "openSaveButton").PerformClick();
+            }, () => TheProgram.Click(grid.UIElement.COMM_EXPORT));
+            DataSet exported;
+            using (FileStream s = File.OpenRead(file))
+            {
+                s.Position = 8;   // the norm library and version come first
+                exported = (DataSet)new BinaryFormatter().Deserialize(s);
+            }
+            File.Delete(file);
+            System.Collections.Generic.List<string> codes = new System.Collections.Generic.List<string>();
+            foreach (DataRow r in exported.Tables[2].Rows) codes.Add(Convert.ToString(r["GljCode"]));
+            Assert.Equal(Query(item, "SELECT GljCode FROM PriceMaterial ORDER BY GljCode"), string.Join(",", codes.ToArray()));
             item.Close();
         }
     }
