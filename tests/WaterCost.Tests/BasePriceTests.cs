@@ -462,5 +462,23 @@ namespace WaterCost.Tests
             Assert.Equal(Query(item, "SELECT GljCode FROM PriceMaterial ORDER BY GljCode"), string.Join(",", codes.ToArray()));
             item.Close();
         }
+
+        [Fact]
+        public void AMaterialEditedAfterAnotherProjectWithFormulaItemsIsStoredInItsOwnColumns()
+        {
+            FormItem first = Open("公式项目", 2);
+            foreach (string name in new[] { "原价", "系数" })
+                first.m_PrjModule.ExecuteNonQuery("GS_PriceMaterialCalFormula_Insert", 0, name, "");
+            first.ctrlBasePrice.CrownBasePrice.SelectedIndex = 0;
+            first.ctrlBasePrice.CrownBasePrice.SelectedIndex = 2;
+            first.Close();
+            FormItem item = Open("无公式项目", 2);
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMaterialCalControl, "m_Grid_Material");
+            int row = GridPages.RowOf(grid, Business.PrjMaterialCal.PrjMaterialDetailCols.ColGLjCode, "C00001");
+            TheProgram.Edit(grid, row, grid.ColFixed + Business.PrjMaterialCal.PrjMaterialDetailCols.ColPrice, "320");
+            grid.Row = row + 1;
+            Assert.Equal("320.0000,300.0000,0.0000,", Query(item, "SELECT CONCAT_WS(',', Price, LimitPrice, driveSortFee, IFNULL(Memo, '')) FROM PriceMaterial WHERE GljCode = 'C00001'"));
+            item.Close();
+        }
     }
 }

@@ -65,6 +65,7 @@ namespace Business.PrjMaterialCal
             {
                 base.TheModule = value;
                 PrjMaterialDetailCols.TheModule = value;
+                PrjMaterialDetailCols.NeedRefresh = true;
             }
         }
 
