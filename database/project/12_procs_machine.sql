@@ -170,7 +170,7 @@ CREATE PROCEDURE GS_DPar_Update(p_FldEle_Num decimal(18,4), p_parID int)
 UPDATE PriceMaterialDFSParMain SET FldEle_Num = IFNULL(p_FldEle_Num, 0) WHERE parID = p_parID
 GO
 CREATE PROCEDURE GS_WaterFee_SelectTOBasePrice(p_gljcode varchar(20), p_treeid int)
-SELECT d.TreeID, d.Name, d.Price, d.TreeCode FROM PriceMaterialDFS d
+SELECT d.TreeID AS 标示, d.Name AS 价区名称, d.baseAndPrice AS 基价, d.TreeCode FROM PriceMaterialDFS d
 WHERE d.Sort = 2 AND d.TreeID <> IFNULL(p_treeid, 0) AND CHAR_LENGTH(d.TreeCode) > 4 ORDER BY d.TreeCode
 GO
 CREATE PROCEDURE GS_ComputeDFS_Sort(p_Sort int)

@@ -421,6 +421,21 @@ namespace WaterCost.Tests
             TheProgram.Edit(tree, leaf, col + Business.PrjDfShui.PrjSTreeCalCols.ColSJPercent, "60");
             TheProgram.Edit(tree, tree.Rows.Fixed + 1, col + Business.PrjDfShui.PrjSTreeCalCols.ColSJPercent, "50");
             Assert.Equal("0001 0.6000,00010001 1.2000,000100010001 2.0000", Query(item, "SELECT CONCAT(TreeCode, ' ', baseAndPrice) FROM PriceMaterialDFS WHERE Sort = 2 ORDER BY TreeCode"));
+            // A second place takes the first one's total as its base price from the 取水基价 list.
+            GridPages.Click(tree, tree.UIElement.COMM_TREE_INSERTSUBST, tree.Rows.Fixed + 1);
+            int baseCol = col + Business.PrjDfShui.PrjSTreeCalCols.ColBaseprice;
+            TheProgram.Click(tree, leaf + 1, baseCol, false);
+            TheProgram.Click(tree, leaf + 1, baseCol, true);
+            foreach (Form f in Application.OpenForms)
+                if (f is FlexMultiColumnDropDown.MultiColumnDropDown)
+                {
+                    BaseGrid places = TheProgram.Field<BaseGrid>(f, "_flex");
+                    places.Row = FindRow(places, "000100010001");
+                    typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(places, new object[] { EventArgs.Empty });
+                    break;
+                }
+            Assert.Equal("2.0000,2.0000,1", Query(item, "SELECT CONCAT_WS(',', b.BasePrice, b.baseAndPrice, b.BasePriceNumber = a.TreeID) FROM PriceMaterialDFS a, PriceMaterialDFS b "
+                + "WHERE a.TreeCode = '000100010001' AND b.TreeCode = '000100010002'"));
             TheProgram.Click(TheProgram.Field<C1Command>(item, "ITEM_Func_All"));
             Assert.Equal("0.6000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode = 'C110030'"));
             item.Close();
