@@ -1,6 +1,8 @@
 using System;
 using System.Data;
+using System.IO;
 using System.Reflection;
+using System.Runtime.Serialization.Formatters.Binary;
 using System.Windows.Forms;
 using Business;
 using Business.PrjManualCal;
@@ -249,7 +251,8 @@ namespace WaterCost.Tests
             BaseGrid grid = TheProgram.Field<BaseGrid>(page, "m_Grid_Material");
             int code = Business.PrjMaterialCal.PrjMaterialDetailCols.ColGLjCode;
             tree.Row = tree.Rows.Fixed + 1;
-            Assert.Equal("C00005,C00006,C00007", Shown(grid, code));
+            tree.Row = tree.Rows.Fixed;
+            Assert.Equal("C00001,C00002,C00003,C00004,C00005,C00006,C00007,C110010,C110020,C110030", Shown(grid, code));
             TheProgram.Field<TextBox>(page, "txtResult").Text = "油";
             Assert.Equal("C00006,C00007", Shown(grid, code));
             TheProgram.Field<CheckBox>(page, "CheckBoxSoSo").Checked = false;
@@ -390,6 +393,119 @@ namespace WaterCost.Tests
             Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), "C00001");
             // 水泥 is 300 / 300 per t
             Assert.Equal("kg 0.3000 0.3000", Query(item, "SELECT CONCAT_WS(' ', Unit, Price, LimitPrice) FROM PriceMachineDetail WHERE GljCode = 'J1002' AND DetailCode = 'C00001'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void ATransportFeeChosenForAMaterialReachesItsPriceThroughTheFormula()
+        {
+            FormItem item = Open("运杂费", 2);
+            item.m_PrjModule.ExecuteNonQuery("GS_PriceMaterialCalFormula_Insert", 0, "原价", "元");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE PriceMaterial SET 原价 = Price");
+            item.m_PrjModule.ExecuteNonQuery("GS_MaterialDriveFee_Insert", "水泥运费", "t", 1, 12.3m, "", "", "", "", 0, 0, 0, 0, 0, 0);
+            item.m_PrjModule.m_PrjProperty.MaterialCalFormula = "[原价]+[运杂费]";
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 0;
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 2;
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMaterialCalControl, "m_Grid_Material");
+            int row = GridPages.RowOf(grid, Business.PrjMaterialCal.PrjMaterialDetailCols.ColGLjCode, "C00001");
+            int fee = grid.ColFixed + Business.PrjMaterialCal.PrjMaterialDetailCols.ColDriveSortFeeName;
+            TheProgram.Click(grid, row, fee, false);
+            TheProgram.Click(grid, row, fee, true);
+            Form list = null;
+            foreach (Form f in Application.OpenForms)
+                if (f is FlexMultiColumnDropDown.MultiColumnDropDown) list = f;
+            BaseGrid fees = TheProgram.Field<BaseGrid>(list, "_flex");
+            fees.Row = FindRow(fees, "水泥运费");
+            typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(fees, new object[] { EventArgs.Empty });
+            Assert.Equal("1,12.3000,水泥运费,312.3000", Query(item, "SELECT CONCAT_WS(',', driveSortID, driveSortFee, driveSortFeename, Price) FROM PriceMaterial WHERE GljCode = 'C00001'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void WaterZonesInsertedUnderTheRootAreStoredAndWeighedByTheirShares()
+        {
+            FormItem item = Open("水价分区", 3);
+            BaseTree tree = item.ctrlBasePrice.PDFSCalCtrl.m_SCal_tree;
+            GridPages.Click(tree, tree.UIElement.COMM_TREE_INSERTSUBST, tree.Rows.Fixed);
+            GridPages.Click(tree, tree.UIElement.COMM_TREE_INSERTSUBST, tree.Rows.Fixed + 1);
+            int leaf = tree.Rows.Fixed + 2, col = tree.ColFixed;
+            tree[leaf, col + Business.PrjDfShui.PrjSTreeCalCols.ColIsByHand] = true;
+            TheProgram.Edit(tree, leaf, col + Business.PrjDfShui.PrjSTreeCalCols.Colprice, "2");
+            TheProgram.Edit(tree, leaf, col + Business.PrjDfShui.PrjSTreeCalCols.ColSJPercent, "60");
+            TheProgram.Edit(tree, tree.Rows.Fixed + 1, col + Business.PrjDfShui.PrjSTreeCalCols.ColSJPercent, "50");
+            Assert.Equal("0001 0.6000,00010001 1.2000,000100010001 2.0000", Query(item, "SELECT CONCAT(TreeCode, ' ', baseAndPrice) FROM PriceMaterialDFS WHERE Sort = 2 ORDER BY TreeCode"));
+            // A second place takes the first one's total as its base price from the 取水基价 list.
+            GridPages.Click(tree, tree.UIElement.COMM_TREE_INSERTSUBST, tree.Rows.Fixed + 1);
+            int baseCol = col + Business.PrjDfShui.PrjSTreeCalCols.ColBaseprice;
+            TheProgram.Click(tree, leaf + 1, baseCol, false);
+            TheProgram.Click(tree, leaf + 1, baseCol, true);
+            foreach (Form f in Application.OpenForms)
+                if (f is FlexMultiColumnDropDown.MultiColumnDropDown)
+                {
+                    BaseGrid places = TheProgram.Field<BaseGrid>(f, "_flex");
+                    places.Row = FindRow(places, "000100010001");
+                    typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(places, new object[] { EventArgs.Empty });
+                    break;
+                }
+            Assert.Equal("2.0000,2.0000,1", Query(item, "SELECT CONCAT_WS(',', b.BasePrice, b.baseAndPrice, b.BasePriceNumber = a.TreeID) FROM PriceMaterialDFS a, PriceMaterialDFS b "
+                + "WHERE a.TreeCode = '000100010001' AND b.TreeCode = '000100010002'"));
+            TheProgram.Click(TheProgram.Field<C1Command>(item, "ITEM_Func_All"));
+            Assert.Equal("0.6000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode = 'C110030'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void CalculateAllPricesElectricityWaterAndAirFromTheirParametersAndMachines()
+        {
+            FormItem item = Open("电风水计算", 3);
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "INSERT INTO PriceMaterialDFSMachine (GljCode, MachineCode, NumberGG, Number, Sort) VALUES ('C110030', 'J4002', 50, 1, 1), ('C110020', 'J4001', 20, 1, 2)");
+            TheProgram.Click(TheProgram.Field<C1Command>(item, "ITEM_Func_All"));
+            // 电 0.55 ÷ (0.95 × 0.96) + 0.03 prices J4001 (46.8 kW·h) at 46.2551 and the pump J4002 (16.8) at 19.2921;
+            // 风 46.2551 ÷ (20 × 60 × 0.75) ÷ 0.9 + 0.005 + 0.003; 水 19.2921 ÷ (50 × 0.8) ÷ 0.92 + 0.03.
+            Assert.Equal("0.6331,0.0651,0.5542,46.2551", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode LIKE 'C1100_0' UNION ALL SELECT Price FROM PriceMachine WHERE GljCode = 'J4001'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void AMaterialExportHoldsEveryMaterial()
+        {
+            FormItem item = Open("材料导出", 2);
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMaterialCalControl, "m_Grid_Material");
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".Material");
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                FileDialog save = (FileDialog)dlg.GetType().GetField("owner", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(dlg);
+                TheProgram.Field<ComboBox>(save, "fileNameComboBox").Text = file;
+                TheProgram.Field<Button>(save, "openSaveButton").PerformClick();
+            }, () => TheProgram.Click(grid.UIElement.COMM_EXPORT));
+            DataSet exported;
+            using (FileStream s = File.OpenRead(file))
+            {
+                s.Position = 8;   // the norm library and version come first
+                exported = (DataSet)new BinaryFormatter().Deserialize(s);
+            }
+            File.Delete(file);
+            System.Collections.Generic.List<string> codes = new System.Collections.Generic.List<string>();
+            foreach (DataRow r in exported.Tables[2].Rows) codes.Add(Convert.ToString(r["GljCode"]));
+            Assert.Equal(Query(item, "SELECT GljCode FROM PriceMaterial ORDER BY GljCode"), string.Join(",", codes.ToArray()));
+            item.Close();
+        }
+
+        [Fact]
+        public void AMaterialEditedAfterAnotherProjectWithFormulaItemsIsStoredInItsOwnColumns()
+        {
+            FormItem first = Open("公式项目", 2);
+            foreach (string name in new[] { "原价", "系数" })
+                first.m_PrjModule.ExecuteNonQuery("GS_PriceMaterialCalFormula_Insert", 0, name, "");
+            first.ctrlBasePrice.CrownBasePrice.SelectedIndex = 0;
+            first.ctrlBasePrice.CrownBasePrice.SelectedIndex = 2;
+            first.Close();
+            FormItem item = Open("无公式项目", 2);
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMaterialCalControl, "m_Grid_Material");
+            int row = GridPages.RowOf(grid, Business.PrjMaterialCal.PrjMaterialDetailCols.ColGLjCode, "C00001");
+            TheProgram.Edit(grid, row, grid.ColFixed + Business.PrjMaterialCal.PrjMaterialDetailCols.ColPrice, "320");
+            grid.Row = row + 1;
+            Assert.Equal("320.0000,300.0000,0.0000,", Query(item, "SELECT CONCAT_WS(',', Price, LimitPrice, driveSortFee, IFNULL(Memo, '')) FROM PriceMaterial WHERE GljCode = 'C00001'"));
             item.Close();
         }
     }
