@@ -498,7 +498,6 @@ namespace C1.Win.C1FlexGrid
         public int Row { get { if (pendingRebuild) RebuildRows(); return row; } set { int r = Clamp(value, Rows.Count); int c = r < 0 ? col : col < 0 ? Math.Min(cols.Fixed, cols.Count - 1) : col; Select(r, c, r, c, true); } }
         public int Col { get { return col; } set { int c = Clamp(value, cols.Count); Select(row, c, row, c, true); } }
         public int RowSel => rowSel;
-        public int ColSel => colSel;
 
         static int Clamp(int v, int count) { return v < 0 || v >= count ? -1 : v; }
 
@@ -1185,7 +1184,7 @@ namespace C1.Win.C1FlexGrid
             rows.Renumber(f);
             if (cur != null) { row = rowSel = cur.index; }
             LayoutChanged();
-            AfterSort?.Invoke(this, new SortColEventArgs(c, sortDesc));
+            AfterSort?.Invoke(this, new SortColEventArgs(c));
         }
 
         static int CompareValues(object a, object b)

@@ -24,7 +24,7 @@ namespace C1.Win
 
 namespace C1.Win.C1FlexGrid.Util.BaseControls
 {
-    public enum BorderStyleEnum { None, FixedSingle, Fixed3D, Light3D }
+    public enum BorderStyleEnum { None, FixedSingle, Fixed3D }
 }
 
 namespace C1.Win.C1FlexGrid.Calculator
@@ -36,11 +36,11 @@ namespace C1.Win.C1FlexGrid.Calculator
 namespace C1.Win.C1FlexGrid
 {
     public enum AllowDraggingEnum { None, Columns, Rows, Both }
-    [Flags] public enum AllowMergingEnum { None = 0, Free = 1, FixedOnly = 2, Spill = 4 }
+    [Flags] public enum AllowMergingEnum { None = 0, FixedOnly = 2, Spill = 4 }
     public enum AllowSortingEnum { None, SingleColumn, MultiColumn }
-    public enum AutoSearchEnum { None, FromTop, FromCursor }
+    public enum AutoSearchEnum { None, FromCursor }
     public enum DrawModeEnum { Normal, OwnerDraw }
-    public enum FocusRectEnum { None, Light, Heavy, Solid }
+    public enum FocusRectEnum { None, Light, Solid }
     public enum KeyActionEnum { None, MoveDown, MoveAcross }
     public enum NodeTypeEnum { Root, Parent, FirstChild, LastChild, FirstSibling, LastSibling, NextSibling, PreviousSibling }
     public enum SelectionModeEnum { Default, Cell, CellRange, Row, RowRange, Column, ColumnRange, ListBox }
@@ -71,18 +71,16 @@ namespace C1.Win.C1FlexGrid
 
     public class SortColEventArgs : EventArgs
     {
-        public SortColEventArgs(int col, bool descending) { Col = col; Descending = descending; }
+        public SortColEventArgs(int col) { Col = col; }
         public int Col { get; }
-        public bool Descending { get; }
     }
 
     public class BeforeMouseDownEventArgs : EventArgs
     {
-        public BeforeMouseDownEventArgs(MouseEventArgs e) { Button = e.Button; X = e.X; Y = e.Y; Clicks = e.Clicks; }
+        public BeforeMouseDownEventArgs(MouseEventArgs e) { Button = e.Button; X = e.X; Y = e.Y; }
         public MouseButtons Button { get; }
         public int X { get; }
         public int Y { get; }
-        public int Clicks { get; }
         public bool Cancel { get; set; }
     }
 

@@ -76,8 +76,7 @@ namespace AxCELL50Lib
 			Area a = Selection;
 			col1 = a.C1; row1 = a.R1; col2 = a.C2; row2 = a.R2;
 		}
-		// A selection made with the mouse.
-		public void SetSelectRange(int col1, int row1, int col2, int row2)
+		void SetSelectRange(int col1, int row1, int col2, int row2)
 		{
 			ac = Clamp(col1, S.ColCount); ar = Clamp(row1, S.RowCount); ec = Clamp(col2, S.ColCount); er = Clamp(row2, S.RowCount);
 			Changed();

@@ -7,8 +7,8 @@ using System.Windows.Forms;
 
 namespace Crownwood.Magic.Common
 {
-    // The program only imports this namespace; one type makes it exist.
-    public enum VisualStyle { Plain }
+    // The program only imports this namespace; a type keeps it in the assembly.
+    internal static class NamespaceAnchor { }
 }
 
 namespace Crownwood.Magic.Controls

@@ -7,24 +7,10 @@ namespace SqlServerStandIn;
 
 static class Settings
 {
-    static readonly Dictionary<string, string> file = Load();
-    static Dictionary<string, string> Load()
-    {
-        var d = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
-        var f = Path.Combine(AppContext.BaseDirectory, "sqlserver.conf");
-        if (File.Exists(f))
-            foreach (var line in File.ReadAllLines(f))
-            {
-                int eq = line.IndexOf('=');
-                if (eq > 0 && !line.TrimStart().StartsWith("#")) d[line[..eq].Trim()] = line[(eq + 1)..].Trim();
-            }
-        return d;
-    }
-    /// <summary>An environment variable, else the same key in sqlserver.conf beside the program, else the default.</summary>
+    /// <summary>An environment variable, else the default.</summary>
     public static string Get(string key, string def)
     {
         var v = Environment.GetEnvironmentVariable(key);
-        if (string.IsNullOrEmpty(v)) file.TryGetValue(key, out v);
         return string.IsNullOrEmpty(v) ? def : v;
     }
     public static int Port => int.Parse(Get("WATERCOST_SQL_PORT", "1433"));

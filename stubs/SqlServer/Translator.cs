@@ -251,26 +251,12 @@ static class Translator
                     t[i] = new Tok(K.Word, rep + (alias ? "" : " AS " + k.Parts[^1]), k.Sp);
                 }
             }
-            else if (k.K == K.Var)
-            {
-                string u = k.U;
-                if (u == "@@IDENTITY") t[i] = W("LAST_INSERT_ID()");
-                else if (u == "@@ROWCOUNT") t[i] = W("ROW_COUNT()");
-                else if (u == "@@VERSION") t[i] = W("'Microsoft SQL Server 2008 R2 (stand-in over MariaDB)'");
-                else if (u == "@@ERROR" || u == "@@TRANCOUNT") t[i] = W("0");
-                else if (u == "@@SPID") t[i] = W("CONNECTION_ID()");
-            }
         }
         IntDiv(t);
         for (int i = 0; i < t.Count; i++)
         {
             if (Call(t, i, "ISNULL")) t[i] = W("IFNULL");
-            else if (Call(t, i, "GETDATE")) t[i] = W("NOW");
             else if (Call(t, i, "NEWID")) t[i] = W("UUID");
-            else if (Call(t, i, "SCOPE_IDENTITY")) t[i] = W("LAST_INSERT_ID");
-            else if (Call(t, i, "CHARINDEX")) t[i] = W("LOCATE");
-            else if (Call(t, i, "REPLICATE")) t[i] = W("REPEAT");
-            else if (Call(t, i, "DATALENGTH")) t[i] = W("LENGTH");
             else if (Call(t, i, "LEN"))
             {
                 int c = Match(t, i + 1); t.Insert(c, O(")"));
@@ -365,20 +351,7 @@ static class Translator
                 t.InsertRange(0, new[] { W("CREATE"), W(IsTemp(name) ? "TEMPORARY TABLE" : "TABLE"), name, W("AS") });
             }
         }
-        if (f.Is("CREATE") && t[1].Is("TABLE") && t.Count > 2)
-        {
-            if (IsTemp(t[2])) t[1] = W("TEMPORARY TABLE");
-            for (int i = 3; i < t.Count; i++)
-            {
-                bool max = i + 3 < t.Count && Open(t[i + 1]) && t[i + 2].Is("MAX");
-                string ty = t[i].K == K.Word ? t[i].U : "";
-                string rep = ty switch { "IMAGE" => "LONGBLOB", "NTEXT" => "LONGTEXT", "MONEY" => "DECIMAL(19,4)", "SMALLMONEY" => "DECIMAL(10,4)", "SMALLDATETIME" => "DATETIME", "UNIQUEIDENTIFIER" => "CHAR(36)", _ => null };
-                if (max && ty is "VARCHAR" or "NVARCHAR" or "VARBINARY") { t.RemoveRange(i + 1, 3); rep = ty == "VARBINARY" ? "LONGBLOB" : "LONGTEXT"; }
-                if (rep != null) t[i] = W(rep);
-                if (Call(t, i, "IDENTITY")) { int c = Match(t, i + 1); t.RemoveRange(i, c - i + 1); t.Insert(i, W("AUTO_INCREMENT UNIQUE")); }
-                else if (t[i].Is("IDENTITY")) t[i] = W("AUTO_INCREMENT UNIQUE");
-            }
-        }
+        if (f.Is("CREATE") && t[1].Is("TABLE") && t.Count > 2 && IsTemp(t[2])) t[1] = W("TEMPORARY TABLE");
         if (f.Is("DROP") && t[1].Is("TABLE") && t.Count > 2 && IsTemp(t[2])) t[1] = W("TEMPORARY TABLE");
         if (t.Any(x => x.Is("*=") || x.Is("=*"))) t = OldJoins(t);
         return t;

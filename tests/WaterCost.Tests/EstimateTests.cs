@@ -224,7 +224,7 @@ namespace WaterCost.Tests
                 {
                     string next = form is Business.Dialog.StepGys.ImportExcelDlg ? "下一步" : "确定";
                     if (next == "下一步")
-                        TheProgram.Find<AxCELL50Lib.AxCell>(form, x => true).SetSelectRange(1, 1, 2, 2);
+                        TheProgram.Select(TheProgram.Find<AxCELL50Lib.AxCell>(form, x => true), 1, 1, 2, 2);
                     TheProgram.Find<Button>(form, b => b.Text == next).PerformClick();
                     return true;
                 });

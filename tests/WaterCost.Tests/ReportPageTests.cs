@@ -317,7 +317,7 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
         static void Menu(int id, int col1, int row1, int col2, int row2)
         {
             AxCell cell = Cell;
-            cell.SetSelectRange(col1, row1, col2, row2);
+            TheProgram.Select(cell, col1, row1, col2, row2);
             typeof(AxCell).GetMethod("DoMenuCommand", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(cell, new object[] { id, 1, col1, row1 });
         }
 

@@ -239,15 +239,20 @@ namespace WaterCost.Tests
             DialogResult dialogs = DialogResult.Cancel, bool later = true, bool boxes = false)
         {
             List<string> texts = new List<string>();
-            List<Form> busy = new List<Form>();
+            // answered: until they close; a form shown again keeps its last DialogResult under Mono
+            List<Form> busy = new List<Form>(), answered = new List<Form>();
             Timer timer = new Timer();
             timer.Interval = 50;
             timer.Tick += delegate
             {
                 Form top = null;
                 foreach (Form f in EachForm())
-                    if (Waiting(f) && (f.DialogResult == DialogResult.None || MessageText(f) != null)) top = f;
+                    if (Waiting(f) && (f.DialogResult == DialogResult.None || !answered.Contains(f) || MessageText(f) != null)) top = f;
                 if (top == null || busy.Contains(top)) return;
+                answered.Add(top);
+                FormClosedEventHandler closed = null;
+                closed = delegate { answered.Remove(top); top.FormClosed -= closed; };
+                top.FormClosed += closed;
                 string text = MessageText(top);
                 if (text != null && !boxes) { texts.Add(text); top.DialogResult = messages; return; }
                 if (user == null) { top.DialogResult = dialogs; return; }
@@ -295,6 +300,23 @@ namespace WaterCost.Tests
             foreach (string name in new[] { "OnMouseDown", "OnMouseUp" })
                 typeof(Control).GetMethod(name, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { e });
             Application.DoEvents();
+        }
+
+        /// <summary>Selects cells of a report as the user does from the keyboard: the first cell, then Shift and arrows.</summary>
+        public static void Select(AxCELL50Lib.AxCell cell, int col1, int row1, int col2, int row2)
+        {
+            cell.GoTo((char)('A' + col1 - 1) + row1.ToString(), cell.GetCurSheet());
+            int c1 = 0, r1 = 0, c2 = 0, r2 = 0;
+            for (cell.GetSelectRange(ref c1, ref r1, ref c2, ref r2); c2 < col2; cell.GetSelectRange(ref c1, ref r1, ref c2, ref r2))
+                Key(cell, Keys.Shift | Keys.Right);
+            for (; r2 < row2; cell.GetSelectRange(ref c1, ref r1, ref c2, ref r2))
+                Key(cell, Keys.Shift | Keys.Down);
+        }
+
+        /// <summary>A key pressed on a control.</summary>
+        public static void Key(Control control, Keys key)
+        {
+            typeof(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control, new object[] { new KeyEventArgs(key) });
         }
 
         static string RepoRoot()
