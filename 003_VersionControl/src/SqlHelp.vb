@@ -20,8 +20,6 @@ Public NotInheritable Class SqlHelp
     End Function
 
     Private Shared Function CreateCommand(ByVal transaction As SqlTransaction, ByVal commandType As CommandType, ByVal commandText As String) As SqlCommand
-        If transaction Is Nothing Then Throw New ArgumentNullException("transaction")
-        If transaction.Connection Is Nothing Then Throw New ArgumentException("The transaction was committed or rolled back.", "transaction")
         Dim cmd As New SqlCommand(commandText, transaction.Connection, transaction)
         cmd.CommandType = commandType
         Return cmd

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Progress of a report while it fills its sheets. Closing it or pressing 取消 asks the report to stop.
+''' Progress of a report while it fills its sheets. Pressing 取消 asks the report to stop.
 ''' </summary>
 Public Class frmReportPB
     Inherits System.Windows.Forms.Form
@@ -26,8 +26,8 @@ Public Class frmReportPB
     End Sub
 
     Public Sub setPB(ByVal max As Integer, Optional ByVal start As Integer = 0)
-        pbReport.Maximum = Math.Max(max, 1)
-        pbReport.Value = Math.Min(Math.Max(start, 0), pbReport.Maximum)
+        pbReport.Maximum = max
+        pbReport.Value = start
         Application.DoEvents()
     End Sub
 

@@ -134,7 +134,6 @@ Namespace DataLayer
 #End Region
 
         Private Shared Function PrepareCommand(ByVal connection As SqlConnection, ByVal commandType As CommandType, ByVal commandText As String, ByVal commandParameters() As SqlParameter, ByRef mustClose As Boolean) As SqlCommand
-            If connection Is Nothing Then Throw New ArgumentNullException("connection")
             mustClose = connection.State <> ConnectionState.Open
             If mustClose Then connection.Open()
             Dim cmd As New SqlCommand(commandText, connection)
@@ -169,7 +168,6 @@ Namespace DataLayer
                     m_ParamCache(key) = cached
                 End SyncLock
             End If
-            If cached.Length <> values.Length Then Throw New ArgumentException("Parameter count does not match Parameter Value count.")
             Dim result(cached.Length - 1) As SqlParameter
             For i As Integer = 0 To cached.Length - 1
                 result(i) = CType(CType(cached(i), ICloneable).Clone(), SqlParameter)

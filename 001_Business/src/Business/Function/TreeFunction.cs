@@ -56,7 +56,6 @@ namespace Business.Function
 		/// </summary>
 		public static void AggreteNode(BaseGrid grid, Node node, int col, int colPercent, bool save, AggreteFunction func, ref ArrayList rows)
 		{
-			if (grid == null || node == null || func == null) return;
 			ArrayList children = ChildNodes(grid, node.Row.Index);
 			if (children.Count == 0) return;
 			foreach (Node child in children)
@@ -70,7 +69,6 @@ namespace Business.Function
 		/// </summary>
 		public static void AggreteNode(BaseGrid grid, Node node, int[] cols, int colPercent, bool save, AggreteMultiColsFunction func, ref ArrayList rows)
 		{
-			if (grid == null || node == null || func == null) return;
 			ArrayList children = ChildNodes(grid, node.Row.Index);
 			if (children.Count == 0) return;
 			foreach (Node child in children)

@@ -23,27 +23,22 @@ namespace Business.prjfinalGYS
 		{
 		}
 
-		private bool HasRow
-		{
-			get { return TheDataTable != null && TheDataTable.Rows.Count > 0; }
-		}
-
 		/// <summary>
-		/// 级别; 1 while nothing is loaded.
+		/// 级别
 		/// </summary>
 		public int GYSlevel
 		{
-			get { return HasRow ? int.Parse(m_Row[PrjmoneyinformCols.Collevel].ToString()) : 1; }
-			set { if (HasRow) m_Row[PrjmoneyinformCols.Collevel] = value; }
+			get { return int.Parse(m_Row[PrjmoneyinformCols.Collevel].ToString()); }
+			set { m_Row[PrjmoneyinformCols.Collevel] = value; }
 		}
 
 		/// <summary>
-		/// 年数; 1 while nothing is loaded.
+		/// 年数
 		/// </summary>
 		public int GYSyear
 		{
-			get { return HasRow ? int.Parse(m_Row[PrjmoneyinformCols.Colyearsum].ToString()) : 1; }
-			set { if (HasRow) m_Row[PrjmoneyinformCols.Colyearsum] = value; }
+			get { return int.Parse(m_Row[PrjmoneyinformCols.Colyearsum].ToString()); }
+			set { m_Row[PrjmoneyinformCols.Colyearsum] = value; }
 		}
 
 		public override SqlCommand Get_SelectCommand(object row)
