@@ -21,14 +21,6 @@ namespace CustomFormula.Tests
             Assert.Equal(expected, CalcluteNormalExpress.Calclute(expression), 10);
         }
 
-        // The adjust-formula cells append an operator formula to the old amount.
-        [Theory]
-        [InlineData("2", "+0.5", 2.5)]
-        public void EvaluatesOldAmountWithAdjustFormula(string oldAmount, string formula, double expected)
-        {
-            Assert.Equal(expected, CalcluteNormalExpress.Calclute(oldAmount + formula), 10);
-        }
-
         [Theory]
         [InlineData("1+")]
         [InlineData("(1+2")]

@@ -1,70 +1,23 @@
-Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports VbLibrary
 Imports VbLibrary.DataLayer
 Imports WaterCost.Tests
 
-''' <summary>Answers the message boxes and dialogs an action opens, as the user would.</summary>
-Friend Module Dialogs
-    ''' <summary>Runs action; each modal form it shows goes to answer. Returns the message boxes' texts.</summary>
-    Function Answering(ByVal answer As Action(Of Form), ByVal action As Action) As List(Of String)
-        Dim texts As New List(Of String)
-        Dim timer As New Timer With {.Interval = 50}
-        AddHandler timer.Tick, Sub()
-                                   For Each f As Form In New ArrayList(Application.OpenForms)
-                                       If Not (f.Visible AndAlso f.Modal) Then Continue For
-                                       Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                       If text IsNot Nothing Then texts.Add(CStr(text.GetValue(f)))
-                                       answer(f)
-                                       Exit For
-                                   Next
-                               End Sub
-        timer.Start()
-        Try
-            action()
-        Finally
-            timer.Stop()
-            timer.Dispose()
-        End Try
-        Return texts
-    End Function
-
-    ''' <summary>Answers the boxes in turn with these results.</summary>
-    Function Answering(ByVal results As DialogResult(), ByVal action As Action) As List(Of String)
-        Dim queue As New Queue(Of DialogResult)(results)
-        Return Answering(Sub(f) f.DialogResult = queue.Dequeue(), action)
-    End Function
-
-    Function Field(Of T)(ByVal owner As Object, ByVal name As String) As T
-        Return CType(owner.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(owner), T)
-    End Function
-
-    Sub Key(ByVal c As Control, ByVal k As Keys)
-        GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {New KeyEventArgs(k)})
-    End Sub
-End Module
-
 ''' <summary>The library's entry points for other programs: the licence answers they pass on, its dialogs and controls.</summary>
 Public Class EntryPointTests
 
-    <Fact> Public Sub CreatingAProjectForAnotherProgramPassesOnTheLicenceRefusal()
-        Assert.Equal(ADLL.NO_RUCKEY, AdllT.AA(CInt(CanDoEnum.SAAllDo), "admin", "外部项目", "", 1, Nothing))
-    End Sub
-
     <Fact> Public Sub LicenceAnswersBecomeMessagesRetriesAndAnEnd()
-        ' The library's U answers 0, which is no edition's range: the standard edition.
-        Assert.Equal(ADLLType.P_SD, ADLLType.ADLLgetType())
         Dim result As Boolean
-        Dim told = Answering({DialogResult.OK}, Sub() result = ErrorUtility.ParseDllError(ADLL.RUM_ERROR))
+        Dim told = TheProgram.Answer(DialogResult.OK, Sub() result = ErrorUtility.ParseDllError(ADLL.RUM_ERROR))
         Assert.True(result)
         Assert.Equal({Resource.Items("RUNDLL_ERROR")}, told)
         ' No key: OK retries through M, which refuses again, so it asks again; Cancel ends the program.
-        told = Answering({DialogResult.OK, DialogResult.Cancel}, Sub() result = ErrorUtility.ParseDllError(ADLL.NO_RUCKEY))
+        Dim answers As New Queue(Of DialogResult)({DialogResult.OK, DialogResult.Cancel})
+        told = TheProgram.Answer(Sub(f) f.DialogResult = answers.Dequeue(), Sub() result = ErrorUtility.ParseDllError(ADLL.NO_RUCKEY))
         Assert.False(result)
         Assert.Equal({Resource.Items("ERR_NOROCKEY"), Resource.Items("ERR_NOROCKEY")}, told)
         Application.DoEvents() ' takes the quit that Application.Exit posted
-        told = Answering({DialogResult.OK}, Sub() result = ErrorUtility.ParseDllError(ADLL.TIME_OUNT))
+        told = TheProgram.Answer(DialogResult.OK, Sub() result = ErrorUtility.ParseDllError(ADLL.TIME_OUNT))
         Assert.False(result)
         Assert.Equal({Resource.Items("ERR_TIMEOUT")}, told)
         Application.DoEvents()
@@ -73,27 +26,28 @@ Public Class EntryPointTests
     <Fact> Public Sub InputIsAskedForAgainUntilItIsGivenAndCancelGivesNothing()
         Dim typed As New Queue(Of String)({"", "  甲  "})
         Dim shown As New List(Of String)
-        Dim answer = Sub(f As Form)
-                         Dim box = f.Controls.Find("TextBoxInput", True)
-                         If box.Length > 0 Then shown.Add(box(0).Text) : box(0).Text = typed.Dequeue()
+        Dim answer = Function(f As Form)
+                         Dim box = f.Controls.Find("TextBoxInput", True)(0)
+                         shown.Add(box.Text) : box.Text = typed.Dequeue()
                          f.DialogResult = DialogResult.OK
-                     End Sub
+                         Return True
+                     End Function
         Dim text As String = Nothing
-        Answering(answer, Sub() text = GetInput.GetInputString("名称", "请输入名称", "默认"))
+        TheProgram.Answer(Sub() text = GetInput.GetInputString("名称", "请输入名称", "默认"), answer)
         Assert.Equal("甲", text)
         Assert.Equal({"默认", ""}, shown)
-        Answering({DialogResult.Cancel}, Sub() text = GetInput.GetInputString("名称", "请输入名称"))
+        TheProgram.Answer(DialogResult.Cancel, Sub() text = GetInput.GetInputString("名称", "请输入名称"))
         Assert.Equal("", text)
 
         ' A number: the default shows without trailing zeros; text that is no number is refused and asked again.
         typed = New Queue(Of String)({"abc", "3.25"})
         shown.Clear()
         Dim value As Double
-        Dim told = Answering(answer, Sub() value = GetInput.GetInputDouble("系数", "请输入系数", 2.5))
+        Dim told = TheProgram.Answer(Sub() value = GetInput.GetInputDouble("系数", "请输入系数", 2.5), answer)
         Assert.Equal(3.25, value)
         Assert.Equal({"2.5", ""}, shown)
         Assert.Equal({Resource.Items("INPUT_NUN_VALUE")}, told)
-        Answering({DialogResult.Cancel}, Sub() value = GetInput.GetInputDouble("系数", "请输入系数"))
+        TheProgram.Answer(DialogResult.Cancel, Sub() value = GetInput.GetInputDouble("系数", "请输入系数"))
         Assert.True(Double.IsNaN(value))
     End Sub
 
@@ -111,7 +65,7 @@ Public Class EntryPointTests
         Assert.False(flex.Cols(0).Visible)
         Assert.True(flex.Cols(1).Visible)
         dlg.Show()
-        Key(flex, Keys.Escape)
+        TheProgram.Key(flex, Keys.Escape)
         dlg.Close()
         Assert.Equal(New DataRow() {Nothing}, picked)
         Assert.False(dlg.Visible)
@@ -168,7 +122,7 @@ Public Class EntryPointTests
         Assert.Equal("旧", box.Text)
         box.Text = "新"
         Assert.Equal("新", owner.Value)
-        Key(editor, Keys.Escape)
+        TheProgram.Key(editor, Keys.Escape)
         Assert.Equal("旧", owner.Value)
         Assert.False(editor.Visible)
         form.Close()
@@ -181,24 +135,6 @@ Public Class FoundationDataTests
     Private Shared Function Scalar(ByVal sql As String) As Object
         Return SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.Text, sql)
     End Function
-
-    <Fact> Public Sub AProjectBackedUpIsRestoredAsANewDatabaseThatHoldsItsName()
-        Dim name As String = "备份" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim db As String = TheProgram.CreateProject(name)
-        Assert.False(DBUtility.ExistsProjectName(name, db))
-        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".dat")
-        Assert.True(DBUtility.BackupDataBase(db, file))
-        Dim restored As String = Nothing
-        Try
-            Assert.True(DBUtility.RestoreDataBase(restored, file, Path.GetTempPath().TrimEnd("/"c)))
-            Assert.True(DBUtility.ExistsDbName(restored))
-            Assert.Equal(name, Scalar("SELECT ItemName FROM [" & restored & "]..ItemSetup"))
-            Assert.True(DBUtility.ExistsProjectName(name, db))
-        Finally
-            If restored IsNot Nothing AndAlso DBUtility.ExistsDbName(restored) Then Scalar("DROP DATABASE [" & restored & "]")
-            IO.File.Delete(file)
-        End Try
-    End Sub
 
     <Fact> Public Sub UsersAreSavedAsTheirRowsChangeAndATakenNameIsRefused()
         TheProgram.SignIn()

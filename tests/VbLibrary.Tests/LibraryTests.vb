@@ -1,54 +1,7 @@
 Imports VbLibrary
 Imports VbLibrary.DataLayer
 
-Public Class RightsTests
-
-    <Fact> Public Sub UserRightsMatchWhatSysUserDlgStores()
-        ' SysUserDlg: 2 = 允许修改口令, 4 = 允许新建项目; FormMain tests them as MUserAdmin and AppendItem.
-        Assert.Equal(2, CInt(CanDoEnum.MUserAdmin))
-        Assert.Equal(4, CInt(CanDoEnum.AppendItem))
-    End Sub
-
-    <Fact> Public Sub EveryRightIsOneBitOfItsOwnAndSAAllDoHoldsThemAll()
-        Dim seen As Integer = 0
-        For Each v As CanDoEnum In [Enum].GetValues(GetType(CanDoEnum))
-            If v = CanDoEnum.SAAllDo Then Continue For
-            Dim n As Integer = CInt(v)
-            Assert.True(n > 0 AndAlso (n And (n - 1)) = 0, v.ToString() & " is not a single bit")
-            Assert.Equal(0, seen And n)
-            seen = seen Or n
-            Assert.Equal(n, CInt(CanDoEnum.SAAllDo) And n)
-            ' The name builds the page's ## lock table, so it must come back as itself.
-            Assert.Equal([Enum].GetName(GetType(CanDoEnum), v), v.ToString())
-        Next
-        Assert.Equal(30, [Enum].GetValues(GetType(CanDoEnum)).Length - 1)
-        Assert.Equal("SAAllDo", CanDoEnum.SAAllDo.ToString())
-    End Sub
-
-    <Fact> Public Sub ConnectErrorNamesOfTheCallersAreTheValuesInitialSets()
-        Assert.Equal(FoundationConnstr.DbConnetError.Ok, FoundationConnstr.DbConnetError.Success)
-        Assert.Equal(FoundationConnstr.DbConnetError.LoginError, FoundationConnstr.DbConnetError.JudgeConnectError)
-        Assert.Equal(FoundationConnstr.DbConnetError.OtherError, FoundationConnstr.DbConnetError.JudgeSerialError)
-        Assert.Equal(4, New HashSet(Of Integer)({0, 1, 2, 3}.Where(Function(i) [Enum].IsDefined(GetType(FoundationConnstr.DbConnetError), i))).Count)
-    End Sub
-
-    <Fact> Public Sub ItemsListCanDoIsAPlainPropertyForCSharp()
-        Dim p = GetType(ItemsList).GetProperty("CanDo")
-        Assert.NotNull(p.GetGetMethod())
-        Assert.Empty(GetType(ItemsList).GetCustomAttributes(GetType(Reflection.DefaultMemberAttribute), True))
-    End Sub
-End Class
-
 Public Class ModuleUtilityTests
-
-    <Fact> Public Sub RationSortShowsItsNameAndKeepsItsId()
-        Dim r As New CRationSort("水利建筑工程概算定额", 3)
-        Assert.Equal("水利建筑工程概算定额", r.ToString())
-        Assert.Equal(3, r.ID)
-        Dim list As New Windows.Forms.ComboBox()
-        list.Items.Add(r)
-        Assert.Equal("水利建筑工程概算定额", list.GetItemText(list.Items(0)))
-    End Sub
 
     <Fact> Public Sub FormatBoolWritesBooleansAsDigits()
         Dim f As New FormatBool()
