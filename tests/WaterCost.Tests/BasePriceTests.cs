@@ -267,7 +267,7 @@ namespace WaterCost.Tests
             item.Close();
         }
 
-        [Fact(Skip = "selects the column through the real mouse cursor, which Xvfb does not deliver reliably: the run hangs on the open dialog")]
+        [Fact]
         public void ACoefficientSetOnAMaterialColumnRepricesItsRows()
         {
             FormItem item = Open("设置系数", 0);
@@ -282,14 +282,11 @@ namespace WaterCost.Tests
             int col = grid.Cols["系数"].Index;
             Action<string, bool> set = delegate(string value, bool all)
             {
-                // The first click on a coefficient column turns on column selection, the next selects the column.
-                for (int n = 0; n < 2; n++)
-                {
-                    System.Drawing.Rectangle rc = grid.GetCellRect(grid.Rows.Fixed, col, true);
-                    Cursor.Position = grid.PointToScreen(new System.Drawing.Point(rc.Left + 4, rc.Top + 4));
-                    TheProgram.Click(grid, grid.Rows.Fixed, col, false);
-                    typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { EventArgs.Empty });
-                }
+                // A click with the pointer on a coefficient column turns on column selection and the button, as the
+                // grid's Click handler does (it reads the pointer, which Xvfb does not move); the next selects the column.
+                grid.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.ColumnRange;
+                setup.Enabled = true;
+                TheProgram.Click(grid, grid.Rows.Fixed, col, false);
                 TheProgram.Answer(delegate(Form dlg)
                 {
                     var input = (Business.Dialog.Common.ImputValue)dlg;
@@ -309,16 +306,7 @@ namespace WaterCost.Tests
             item.Close();
         }
 
-        /// <summary>Runs action once the dialog has idled (its buttons are enabled on Application.Idle).</summary>
-        static void Later(Action action)
-        {
-            Timer timer = new Timer();
-            timer.Interval = 100;
-            timer.Tick += delegate { timer.Stop(); timer.Dispose(); action(); };
-            timer.Start();
-        }
-
-        [Fact(Skip = "failed in the last run of its class; cause not found yet")]
+        [Fact]
         public void ImportedShiftCoefficientsRepriceTheMachinesTheyName()
         {
             FormItem item = Open("导入机械系数", 4);
@@ -326,7 +314,8 @@ namespace WaterCost.Tests
             TheProgram.Answer(delegate(Form dlg)
             {
                 TheProgram.Field<ListBox>(dlg, "listMachineOneNumSort").SelectedIndex = 0;
-                Later(TheProgram.Field<Button>(dlg, "ButtonImport").PerformClick);
+                Application.RaiseIdle(EventArgs.Empty);   // the dialog enables 导入 when the program is idle
+                TheProgram.Field<Button>(dlg, "ButtonImport").PerformClick();
             }, () => TheProgram.Press(MachineBar(item), "导入系数"));
             // J1001: 35.6 × 1.1 + 82.224; J2001 is not in the table.
             Assert.Equal("1.1000,121.3840,1.0000", Query(item, "SELECT CONCAT_WS(',', (SELECT OneNum FROM PriceMachine WHERE GljCode = 'J1001'), "
