@@ -5,14 +5,12 @@ using System.Reflection;
 using System.Windows.Forms;
 using Business;
 using C1.Win.C1Command;
-using UI;
 using WaterCost.Ixtator;
 
 namespace WaterCost.Tests
 {
     /// <summary>
-    /// The grids of the 取费管理 and 人工预算单价 pages of an opened project, built and bound as the
-    /// pages' LoadInitial and DataFromSource2UI do, and the user's clicks, edits and answers on them.
+    /// The grids of the 取费管理 and 人工预算单价 pages of a project's window, and the user's clicks on them.
     /// </summary>
     static class GridPages
     {
@@ -24,50 +22,25 @@ namespace WaterCost.Tests
             return module;
         }
 
-        /// <summary>FetchFeeCtrl: the fee classes, and the fee items of the selected class in a tree.</summary>
-        public static BaseGrid FetchFee(PrjModule module, out BaseTree tree)
+        /// <summary>工程单价's 取费管理 tab in a project's window, as the user opens it: the fee classes, and the fee
+        /// items of the selected class in a tree.</summary>
+        public static BaseGrid FetchFee(FormItem win, out BaseTree tree)
         {
-            C1CommandHolder holder = new C1CommandHolder();
-            BaseGrid grid = new BaseGrid();
-            tree = new BaseTree();
-            Show(grid, tree);
-            grid.InitialBaseGrid(null, module.m_PrjFetchfee);
-            grid.GridName = "FetchFee_Main";
-            grid.UIElement = new UIElement(holder);
-            grid.TheClipFormatFormatEnum = Business.Static.ClipBoardFormatEnum.FetchFee;
-            tree.UserData = new TextBox();
-            tree.InitialBaseTree(null, module.m_PrjFetchFeeDetail);
-            tree.GridName = "FetchFee_detail";
-            tree.ParentGrid = grid;
-            tree.UIElement = new UIElement(holder);
-            grid.UpdateData(true, null, null);
-            grid.Row = grid.Rows.Fixed;
-            return grid;
+            win.tabControl.SelectedIndex = 2;
+            TheProgram.Field<Crownwood.Magic.Controls.TabControl>(win.ctrlPrjEngineerMain, "CrownEngineerMain").SelectedIndex = 3;
+            Application.DoEvents();
+            object page = TheProgram.Field<object>(win.ctrlPrjEngineerMain, "FetchFeeCtrl");
+            tree = TheProgram.Field<BaseTree>(page, "m_FetchFeeTree");
+            return TheProgram.Field<BaseGrid>(page, "m_GridFetchFee");
         }
 
-        /// <summary>PManualCalCtrl's labour price list.</summary>
-        public static BaseGrid Manual(PrjModule module)
+        /// <summary>基础价格's 人工预算单价 tab in a project's window: the labour price list.</summary>
+        public static BaseGrid Manual(FormItem win)
         {
-            BaseGrid grid = new BaseGrid();
-            Show(grid);
-            grid.InitialBaseGrid(null, module.m_PrjManual);
-            grid.GridName = "ManualCal_Main";
-            grid.UIElement = new UIElement(new C1CommandHolder());
-            grid.TheClipFormatFormatEnum = Business.Static.ClipBoardFormatEnum.ManualMain;
-            grid.UpdateData(true, null, null);
-            return grid;
-        }
-
-        static void Show(params Control[] grids)
-        {
-            Form form = new Form();
-            foreach (Control c in grids)
-            {
-                c.Dock = DockStyle.Top;
-                c.Height = 300;
-                form.Controls.Add(c);
-            }
-            form.Show();
+            win.tabControl.SelectedIndex = 1;
+            win.ctrlBasePrice.CrownBasePrice.SelectedIndex = 0;
+            Application.DoEvents();
+            return TheProgram.Field<BaseGrid>(win.ctrlBasePrice.PrjManCtl, "m_GridManual");
         }
 
         /// <summary>The grid row whose column col (counted after the fixed column) shows text.</summary>

@@ -25,9 +25,10 @@ namespace WaterCost.Tests
         [Fact]
         public void AClassInUseIsRefusedAndAnUnusedOneGoesWithItsItems()
         {
-            PrjModule module = GridPages.Open("删除测试");
+            FormItem win = TheProgram.OpenWindow("删除测试");
+            PrjModule module = win.m_PrjModule;
             BaseTree tree;
-            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            BaseGrid grid = GridPages.FetchFee(win, out tree);
             module.ExecuteNonQuery(CommandType.Text, "INSERT INTO ProjPrice (PriceCode, Name, FeeSortID, UserName) VALUES ('JZ001', '土方开挖', 1, 'admin')");
 
             var told = GridPages.Answering(DialogResult.Yes, () => GridPages.Click(grid, grid.UIElement.COMM_DELETE, grid.Rows.Fixed));
@@ -43,16 +44,18 @@ namespace WaterCost.Tests
         [Fact]
         public void ACopiedClassIsPastedWithItsItemsOnlyIntoItsOwnProject()
         {
-            PrjModule module = GridPages.Open("复制测试");
+            FormItem win = TheProgram.OpenWindow("复制测试");
+            PrjModule module = win.m_PrjModule;
             BaseTree tree;
-            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            BaseGrid grid = GridPages.FetchFee(win, out tree);
             Assert.False(grid.UIElement.COMM_PASTE.Enabled);
             GridPages.Click(grid, grid.UIElement.COMM_COPY, grid.Rows.Fixed + 1);
             Assert.True(grid.UIElement.COMM_PASTE.Enabled);
 
-            PrjModule other = GridPages.Open("复制测试2");
+            FormItem otherWin = TheProgram.OpenWindow("复制测试2");
+            PrjModule other = otherWin.m_PrjModule;
             BaseTree otherTree;
-            BaseGrid otherGrid = GridPages.FetchFee(other, out otherTree);
+            BaseGrid otherGrid = GridPages.FetchFee(otherWin, out otherTree);
             ClipboardFunction.Paste(otherGrid);
             ClipboardFunction.Paste(tree);
             Assert.Equal("建筑工程,安装工程", GridPages.Column(other, Classes));
@@ -67,9 +70,10 @@ namespace WaterCost.Tests
         [Fact]
         public void AnAddedClassIsSavedAndShownLast()
         {
-            PrjModule module = GridPages.Open("添加测试");
+            FormItem win = TheProgram.OpenWindow("添加测试");
+            PrjModule module = win.m_PrjModule;
             BaseTree tree;
-            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            BaseGrid grid = GridPages.FetchFee(win, out tree);
             GridPages.Click(grid, grid.UIElement.COMM_ADD, grid.Rows.Fixed);
             Assert.Equal(3, GridPages.Column(module, Classes).Split(',').Length);
             Assert.Equal(grid.Rows.Count - 1, grid.Row);
@@ -82,9 +86,10 @@ namespace WaterCost.Tests
             byte[] saved = File.ReadAllBytes(config);
             try
             {
-                PrjModule module = GridPages.Open("列宽测试");
+                FormItem win = TheProgram.OpenWindow("列宽测试");
+                PrjModule module = win.m_PrjModule;
                 BaseTree tree;
-                BaseGrid grid = GridPages.FetchFee(module, out tree);
+                BaseGrid grid = GridPages.FetchFee(win, out tree);
                 int c = grid.ColFixed + PrjFetchFeeCols.ColFeeSort;
                 Rectangle rc = grid.GetCellRect(0, c);
                 Mouse(grid, "OnMouseDown", rc.Right, rc.Top + 3);
@@ -92,7 +97,7 @@ namespace WaterCost.Tests
                 Mouse(grid, "OnMouseUp", rc.Right + 40, rc.Top + 3);
                 Assert.Equal(rc.Width + 40, ((GridStatus)ConfigManager.Read(grid.GridName)).colWidths[c]);
 
-                BaseGrid again = GridPages.FetchFee(module, out tree);
+                BaseGrid again = GridPages.FetchFee(TheProgram.OpenWindow("列宽测试2"), out tree);
                 Assert.Equal(rc.Width + 40, again.Cols[c].Width);
             }
             finally { File.WriteAllBytes(config, saved); }
@@ -101,9 +106,10 @@ namespace WaterCost.Tests
         [Fact]
         public void FeeClassesAreExportedWithTheProjectsNormLibraryAndVersion()
         {
-            PrjModule module = GridPages.Open("导出测试");
+            FormItem win = TheProgram.OpenWindow("导出测试");
+            PrjModule module = win.m_PrjModule;
             BaseTree tree;
-            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            BaseGrid grid = GridPages.FetchFee(win, out tree);
             string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".FetchFee");
             Answering(() => TheProgram.Click(grid.UIElement.COMM_EXPORT), FileName(file));
             using (FileStream s = File.OpenRead(file))
@@ -121,13 +127,15 @@ namespace WaterCost.Tests
         [Fact]
         public void LabourPricesImportedFromAFileReplaceTheClashingOnesAfterOneQuestion()
         {
-            PrjModule from = GridPages.Open("导入来源");
-            BaseGrid source = GridPages.Manual(from);
+            FormItem fromWin = TheProgram.OpenWindow("导入来源");
+            PrjModule from = fromWin.m_PrjModule;
+            BaseGrid source = GridPages.Manual(fromWin);
             string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".Manual");
             Answering(() => TheProgram.Click(source.UIElement.COMM_EXPORT), FileName(file));
 
-            PrjModule module = GridPages.Open("导入测试");
-            BaseGrid grid = GridPages.Manual(module);
+            FormItem win = TheProgram.OpenWindow("导入测试");
+            PrjModule module = win.m_PrjModule;
+            BaseGrid grid = GridPages.Manual(win);
             module.ExecuteNonQuery(CommandType.Text, "UPDATE PriceManual SET Name = CONCAT(Name, '改')");
             int asked = 0;
             Answering(() => TheProgram.Click(grid.UIElement.COMM_IMPORT), FileName(file), Press("ImportPre", "确 定"),
@@ -141,9 +149,10 @@ namespace WaterCost.Tests
         public void FeeClassesImportedFromAnotherProjectComeWithTheirItems()
         {
             PrjModule from = GridPages.Open("项目来源");
-            PrjModule module = GridPages.Open("项目导入");
+            FormItem win = TheProgram.OpenWindow("项目导入");
+            PrjModule module = win.m_PrjModule;
             BaseTree tree;
-            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            BaseGrid grid = GridPages.FetchFee(win, out tree);
             Answering(() => TheProgram.Click(grid.UIElement.COMM_IMPORTOTHER), f =>
             {
                 if (!(f is OtemItemDlg)) return false;
@@ -185,9 +194,10 @@ namespace WaterCost.Tests
         [Fact]
         public void AFileHoldingOtherTypesThanDataIsRefusedBeforeAnythingIsImported()
         {
-            PrjModule module = GridPages.Open("导入拒绝测试");
+            FormItem win = TheProgram.OpenWindow("导入拒绝测试");
+            PrjModule module = win.m_PrjModule;
             BaseTree tree;
-            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            BaseGrid grid = GridPages.FetchFee(win, out tree);
             string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".FetchFee");
             using (FileStream s = File.Create(file))
             {

@@ -20,8 +20,9 @@ namespace WaterCost.Tests
 
         public TreeTests()
         {
-            module = GridPages.Open("树表测试");
-            GridPages.FetchFee(module, out tree);
+            FormItem win = TheProgram.OpenWindow("树表测试");
+            module = win.m_PrjModule;
+            GridPages.FetchFee(win, out tree);
         }
 
         string Shown()
