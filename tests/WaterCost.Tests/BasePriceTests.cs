@@ -82,7 +82,7 @@ namespace WaterCost.Tests
             GridPages.Click(tree, tree.UIElement.COMM_ADD, tree.Rows.Fixed);
             int row = tree.Rows.Count - 1;
             tree[row, tree.ColFixed + PrjManualCalCols.ColIsPrice] = true;
-            GridPages.Edit(tree, row, tree.ColFixed + PrjManualCalCols.ColFormula, "8*1.5");
+            TheProgram.Edit(tree, row, tree.ColFixed + PrjManualCalCols.ColFormula, "8*1.5");
             Assert.Equal("8*1.5,12.0000,1", Query(item, "SELECT CONCAT_WS(',', Formula, Price, IsPrice + 0) FROM PriceManualCAL WHERE GljCode = '" + code + "'"));
             Assert.Equal("12.0000", Query(item, "SELECT Price FROM PriceManual WHERE GljCode = '" + code + "'"));
             item.Close();
@@ -95,7 +95,7 @@ namespace WaterCost.Tests
             var page = item.ctrlBasePrice.PDFSCalCtrl;
             BaseGrid grid = TheProgram.Field<BaseGrid>(page, "m_DPar_grid");
             int row = ((Business.PrjDfShui.PrjDParCal)grid.PrjDataAccess).getRow("_baseDFee", grid);
-            GridPages.Edit(grid, row, grid.Cols.Fixed + Business.PrjDfShui.PrjDParCalCols.ColFldEle_Num, "0.6");
+            TheProgram.Edit(grid, row, grid.Cols.Fixed + Business.PrjDfShui.PrjDParCalCols.ColFldEle_Num, "0.6");
             Assert.Equal("0.6000,0.6879,0.6879", Query(item, "SELECT GROUP_CONCAT(FldEle_Num ORDER BY FldEle_ID) FROM PriceMaterialDFSParMain WHERE FldEle_SPell IN ('_baseDFee', '_DnetFee', '_DFeeAll')"));
             Assert.Equal("0.688", TheProgram.Field<TextBox>(page, "txtEndDnum").Text);
             Assert.Equal("0.6880,0.6880", Query(item, "SELECT CONCAT_WS(',', d.Price, m.Price) FROM PriceMaterialDFS d JOIN PriceMaterial m ON m.GljCode = d.GljCode WHERE d.Sort = 0"));
@@ -193,7 +193,7 @@ namespace WaterCost.Tests
             GridPages.Click(tree, tree.UIElement.COMM_ADD, tree.Rows.Fixed);
             int row = tree.Rows.Count - 1;
             tree[row, tree.ColFixed + PrjManualCalCols.ColIsPrice] = true;
-            GridPages.Edit(tree, row, tree.ColFixed + PrjManualCalCols.ColFormula, formula);
+            TheProgram.Edit(tree, row, tree.ColFixed + PrjManualCalCols.ColFormula, formula);
         }
 
         [Fact]

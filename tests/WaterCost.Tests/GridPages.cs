@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
-using System.Reflection;
 using System.Windows.Forms;
 using Business;
 using C1.Win.C1Command;
@@ -63,23 +62,6 @@ namespace WaterCost.Tests
         public static void Click(BaseGrid grid, C1Command command, int row)
         {
             Click(grid, command, row, row);
-        }
-
-        /// <summary>Types text into a cell and leaves it, as the user edits one.</summary>
-        public static void Edit(BaseGrid grid, int row, int col, string text)
-        {
-            grid.Select(grid.GetCellRange(row, col));
-            typeof(C1.Win.C1FlexGrid.C1FlexGridBase).GetMethod("StartEditing", BindingFlags.NonPublic | BindingFlags.Instance)
-                .Invoke(grid, new object[] { row, col, null, false });
-            foreach (Control c in grid.Controls)
-                if (c is TextBox && c.Visible) c.Text = text;
-            grid.FinishEditing();
-        }
-
-        /// <summary>Runs action, answering each message box it shows; returns their texts.</summary>
-        public static List<string> Answering(DialogResult answer, Action action)
-        {
-            return TheProgram.Answer(action, null, answer);
         }
 
         /// <summary>One column of a query's rows, joined by commas.</summary>

@@ -31,11 +31,11 @@ namespace WaterCost.Tests
             BaseGrid grid = GridPages.FetchFee(win, out tree);
             module.ExecuteNonQuery(CommandType.Text, "INSERT INTO ProjPrice (PriceCode, Name, FeeSortID, UserName) VALUES ('JZ001', '土方开挖', 1, 'admin')");
 
-            var told = GridPages.Answering(DialogResult.Yes, () => GridPages.Click(grid, grid.UIElement.COMM_DELETE, grid.Rows.Fixed));
+            var told = TheProgram.Answer(DialogResult.Yes, () => GridPages.Click(grid, grid.UIElement.COMM_DELETE, grid.Rows.Fixed));
             Assert.Equal(new[] { "确认是否删除，点击[是]删除,[否]取消", "该记录在项目中已经被使用，无法删除!" }, told);
             Assert.Equal("建筑工程,安装工程", GridPages.Column(module, Classes));
 
-            GridPages.Answering(DialogResult.Yes, () => GridPages.Click(grid, grid.UIElement.COMM_DELETE, grid.Rows.Fixed + 1));
+            TheProgram.Answer(DialogResult.Yes, () => GridPages.Click(grid, grid.UIElement.COMM_DELETE, grid.Rows.Fixed + 1));
             Assert.Equal("建筑工程", GridPages.Column(module, Classes));
             Assert.Equal("0", GridPages.Column(module, "SELECT COUNT(*) FROM ItemFetchFee WHERE FeeSortID = 2"));
             Assert.Equal(grid.Rows.Fixed + 1, grid.Rows.Count);
@@ -111,7 +111,7 @@ namespace WaterCost.Tests
             BaseTree tree;
             BaseGrid grid = GridPages.FetchFee(win, out tree);
             string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".FetchFee");
-            Answering(() => TheProgram.Click(grid.UIElement.COMM_EXPORT), FileName(file));
+            TheProgram.Answer(() => TheProgram.Click(grid.UIElement.COMM_EXPORT), FileName(file));
             using (FileStream s = File.OpenRead(file))
             {
                 BinaryReader r = new BinaryReader(s);
@@ -131,15 +131,15 @@ namespace WaterCost.Tests
             PrjModule from = fromWin.m_PrjModule;
             BaseGrid source = GridPages.Manual(fromWin);
             string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".Manual");
-            Answering(() => TheProgram.Click(source.UIElement.COMM_EXPORT), FileName(file));
+            TheProgram.Answer(() => TheProgram.Click(source.UIElement.COMM_EXPORT), FileName(file));
 
             FormItem win = TheProgram.OpenWindow("导入测试");
             PrjModule module = win.m_PrjModule;
             BaseGrid grid = GridPages.Manual(win);
             module.ExecuteNonQuery(CommandType.Text, "UPDATE PriceManual SET Name = CONCAT(Name, '改')");
             int asked = 0;
-            Answering(() => TheProgram.Click(grid.UIElement.COMM_IMPORT), FileName(file), Press("ImportPre", "确 定"),
-                Press("ImportActionOption", "确定"), f => f is ImportErrorAction && ++asked > 0 && Press("ImportErrorAction", "以后都这样处理", "覆盖")(f));
+            TheProgram.Answer(() => TheProgram.Click(grid.UIElement.COMM_IMPORT), f => FileName(file)(f) || Press("ImportPre", "确 定")(f)
+                || Press("ImportActionOption", "确定")(f) || f is ImportErrorAction && ++asked > 0 && Press("ImportErrorAction", "以后都这样处理", "覆盖")(f));
             File.Delete(file);
             Assert.Equal(1, asked);
             Assert.Equal(GridPages.Column(from, "SELECT Name FROM PriceManual ORDER BY GljCode"), GridPages.Column(module, "SELECT Name FROM PriceManual ORDER BY GljCode"));
@@ -153,13 +153,13 @@ namespace WaterCost.Tests
             PrjModule module = win.m_PrjModule;
             BaseTree tree;
             BaseGrid grid = GridPages.FetchFee(win, out tree);
-            Answering(() => TheProgram.Click(grid.UIElement.COMM_IMPORTOTHER), f =>
+            TheProgram.Answer(() => TheProgram.Click(grid.UIElement.COMM_IMPORTOTHER), f =>
             {
-                if (!(f is OtemItemDlg)) return false;
+                if (!(f is OtemItemDlg)) return Press("ImportActionOption", "确定")(f);
                 C1.Win.C1FlexGrid.C1FlexGrid items = TheProgram.Field<C1.Win.C1FlexGrid.C1FlexGrid>(f, "gridItems");
                 items.Row = items.FindRow(from.Connection.Database, items.Rows.Fixed, items.Cols["DbName"].Index, false, true, false);
                 return Press("OtemItemDlg", "确定")(f);
-            }, Press("ImportActionOption", "确定"));
+            });
             Assert.Equal("建筑工程,安装工程,建筑工程,安装工程", GridPages.Column(module, Classes));
             Assert.Equal(GridPages.Column(module, "SELECT CONCAT(TreeCode, Name) FROM ItemFetchFee WHERE FeeSortID = 1 ORDER BY TreeCode"),
                 GridPages.Column(module, "SELECT CONCAT(TreeCode, Name) FROM ItemFetchFee WHERE FeeSortID = 3 ORDER BY TreeCode"));
@@ -180,13 +180,13 @@ namespace WaterCost.Tests
             Assert.Equal(ImportAction.Replace, ImportExportFunction.ImportRecord(insert, replace, newCode, ref option));
             option = 1;
             int result = 0;
-            Answering(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), Press("ImportErrorAction", "以后都这样处理", "跳过"));
+            TheProgram.Answer(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), Press("ImportErrorAction", "以后都这样处理", "跳过"));
             Assert.Equal(ImportAction.Skip, result);
             Assert.Equal(1, option);
-            Answering(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), Press("ImportErrorAction", "以后都这样处理", "取新编号"));
+            TheProgram.Answer(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), Press("ImportErrorAction", "以后都这样处理", "取新编号"));
             Assert.Equal(ImportAction.New, result);
             Assert.Equal(2, option);
-            Answering(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option));
+            TheProgram.Answer(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), null);
             Assert.Equal(ImportAction.New, result);
             Assert.Equal("建筑工程+,安装工程,新编号,新编号", GridPages.Column(module, Classes));
         }
@@ -206,7 +206,7 @@ namespace WaterCost.Tests
                 new BinaryFormatter().Serialize(s, new Uri("http://127.0.0.1/"));
             }
             TargetInvocationException e = Assert.Throws<TargetInvocationException>(() =>
-                Answering(() => TheProgram.Click(grid.UIElement.COMM_IMPORT), FileName(file), Press("ImportActionOption", "确定")));
+                TheProgram.Answer(() => TheProgram.Click(grid.UIElement.COMM_IMPORT), f => FileName(file)(f) || Press("ImportActionOption", "确定")(f)));
             File.Delete(file);
             Assert.IsType<SerializationException>(e.InnerException);
             Assert.Equal("建筑工程,安装工程", GridPages.Column(module, Classes));
@@ -216,12 +216,6 @@ namespace WaterCost.Tests
         {
             typeof(Control).GetMethod(what, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control,
                 new object[] { new MouseEventArgs(what == "OnMouseMove" ? MouseButtons.Left : MouseButtons.Left, 1, x, y, 0) });
-        }
-
-        /// <summary>Runs action; each dialog it opens is answered by the first answer that takes it, or cancelled.</summary>
-        static void Answering(Action action, params Func<Form, bool>[] answers)
-        {
-            TheProgram.Answer(action, f => Array.Exists(answers, answer => answer(f)), DialogResult.Cancel, DialogResult.Cancel, false);
         }
 
         /// <summary>Types a file name into the open or save dialog and presses its button.</summary>

@@ -33,14 +33,6 @@ namespace WaterCost.Tests
             catch (TargetInvocationException e) { throw e.InnerException; }
         }
 
-        /// <summary>Runs a click; each modal window it opens is answered as a user would: message boxes are
-        /// read and closed with <paramref name="answer"/>, other dialogs go to <paramref name="fill"/>, again
-        /// while they stay open. Returns the message boxes' texts.</summary>
-        static List<string> Run(Action click, Action<Form> fill = null, DialogResult answer = DialogResult.OK)
-        {
-            return TheProgram.Answer(click, fill == null ? null : (Func<Form, bool>)(f => { fill(f); return true; }), answer);
-        }
-
         static object Scalar(string sql, params object[] args)
         {
             return SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.Text, string.Format(sql, args));
@@ -69,10 +61,10 @@ namespace WaterCost.Tests
             {
                 DlgLogin dlg = new DlgLogin(TheProgram.Config("admin", "wrong"), true);
                 Click(dlg, "DlgLogin_Load");
-                Assert.Equal(new[] { Resource.Items["KEY_WAR_LOGIN"] }, Run(() => Click(dlg, "Button_Login_Click")));
+                Assert.Equal(new[] { Resource.Items["KEY_WAR_LOGIN"] }, TheProgram.Answer(() => Click(dlg, "Button_Login_Click"), null));
                 Assert.False(dlg.LoginSuccess);
                 Ctl<TextBox>(dlg, "TextBox_UserPassW").Text = "admin";
-                Assert.Empty(Run(() => Click(dlg, "Button_Login_Click")));
+                Assert.Empty(TheProgram.Answer(() => Click(dlg, "Button_Login_Click"), null));
                 Assert.True(dlg.LoginSuccess);
                 Assert.Equal("admin", FoundationConnstr.UserName);
                 LoginConfig saved = (LoginConfig)ConfigManager.Read("LoginConfig");
@@ -91,9 +83,9 @@ namespace WaterCost.Tests
             Click(dlg, "DlgLogin_Load");
             Click(dlg, "Button_SqlConfig_Click");
             Assert.Equal(cfg.MAX_HEIGHT, dlg.Height);
-            Assert.Equal(new[] { Resource.Items["KEY_OK_LOGINTEST"] }, Run(() => Click(dlg, "Button_ConfigOk_Click")));
+            Assert.Equal(new[] { Resource.Items["KEY_OK_LOGINTEST"] }, TheProgram.Answer(() => Click(dlg, "Button_ConfigOk_Click"), null));
             Ctl<TextBox>(dlg, "TextBox_SqlPassW").Text = "not-the-password";
-            Assert.Equal(new[] { Resource.Items["KEY_WAR_LOGINTEST"] }, Run(() => Click(dlg, "Button_ConfigOk_Click")));
+            Assert.Equal(new[] { Resource.Items["KEY_WAR_LOGINTEST"] }, TheProgram.Answer(() => Click(dlg, "Button_ConfigOk_Click"), null));
             Click(dlg, "Button_SqlConfig_Click");
             Assert.Equal(cfg.MIN_HEIGHT, dlg.Height);
             TheProgram.SignIn();
@@ -124,13 +116,14 @@ namespace WaterCost.Tests
             TheProgram.SignIn();
             string[] attempts = { "wrong|new1|new1", "admin|new1|new2", "admin|新口令|新口令" };
             int step = 0;
-            List<string> texts = Run(() => Click(FormMain.theMainForm, "MAIN_TOOL_Password_Click"), dlg =>
+            List<string> texts = TheProgram.Answer(() => Click(FormMain.theMainForm, "MAIN_TOOL_Password_Click"), dlg =>
             {
                 string[] a = attempts[step++].Split('|');
                 Ctl<TextBox>(dlg, "TextBoxOldPass").Text = a[0];
                 Ctl<TextBox>(dlg, "TextBoxPassWord").Text = a[1];
                 Ctl<TextBox>(dlg, "TextBoxAgain").Text = a[2];
                 Ctl<Button>(dlg, "ButtonOk").PerformClick();
+                return true;
             });
             try
             {
@@ -148,7 +141,7 @@ namespace WaterCost.Tests
             SysUserDlg users = new SysUserDlg();
             string[] repeats = { "x", "p" };
             int step = 0;
-            texts.AddRange(Run(() => Click(users, "ButtonAdd_Click"), dlg =>
+            texts.AddRange(TheProgram.Answer(() => Click(users, "ButtonAdd_Click"), dlg =>
             {
                 Ctl<TextBox>(dlg, "TextBoxUserName").Text = name;
                 Ctl<TextBox>(dlg, "TextBoxPassWord").Text = "p";
@@ -157,6 +150,7 @@ namespace WaterCost.Tests
                 Ctl<CheckBox>(dlg, "CheckBoxNewItem").Checked = newItem;
                 Ctl<TextBox>(dlg, "TextBoxMemo").Text = "测试";
                 Ctl<Button>(dlg, "ButtonOk").PerformClick();
+                return true;
             }));
             C1.Win.C1FlexGrid.C1FlexGrid grid = Ctl<C1.Win.C1FlexGrid.C1FlexGrid>(users, "m_Grid");
             row = grid.FindRow(name, 1, 1, false);
@@ -205,9 +199,9 @@ namespace WaterCost.Tests
             TheProgram.CreateProject(Unique("他的项目"), owner);
             grid = Ctl<C1.Win.C1FlexGrid.C1FlexGrid>(users, "m_Grid");
             grid.Row = ownerRow;
-            Assert.Equal(new[] { Resource.Items["USER_HAVEITEM_NOTDELETE", owner] }, Run(() => Click(users, "ButtonDelete_Click")));
+            Assert.Equal(new[] { Resource.Items["USER_HAVEITEM_NOTDELETE", owner] }, TheProgram.Answer(() => Click(users, "ButtonDelete_Click"), null));
             grid.Row = grid.FindRow(name, 1, 1, false);
-            Assert.Empty(Run(() => Click(users, "ButtonDelete_Click")));
+            Assert.Empty(TheProgram.Answer(() => Click(users, "ButtonDelete_Click"), null));
             Assert.Equal(-1, grid.FindRow(name, 1, 1, false));
             Assert.Null(Scalar("SELECT UserName FROM SoftUser WHERE UserName = '{0}'", name));
             users.Dispose();
@@ -217,10 +211,11 @@ namespace WaterCost.Tests
         public void HelpMenuShowsTheAboutBoxWithoutAUserId()
         {
             string userId = null;
-            Run(() => Click(FormMain.theMainForm, "MAIN_HELP_Click"), dlg =>
+            TheProgram.Answer(() => Click(FormMain.theMainForm, "MAIN_HELP_Click"), dlg =>
             {
                 userId = Ctl<Label>(dlg, "LabelUserId").Text;
                 dlg.Close();
+                return true;
             });
             Assert.Equal("", userId);
         }
@@ -232,17 +227,18 @@ namespace WaterCost.Tests
             string db = TheProgram.CreateProject(name);
             FormMain main = FormMain.theMainForm;
             List<string> listed = new List<string>();
-            Action<Form> choose = dlg =>
+            Func<Form, bool> choose = dlg =>
             {
                 ListBox list = Ctl<ListBox>(dlg, "ListBoxItems");
                 listed.Clear();
                 foreach (object item in list.Items) listed.Add(item.ToString().Substring(item.ToString().IndexOf('.') + 1));
                 list.SelectedIndex = listed.IndexOf(name);
                 Click(dlg, "ButtonOk_Click");
+                return true;
             };
-            Assert.Empty(Run(() => Click(main, "MAIN_PRJ_Open_Click"), choose));
+            Assert.Empty(TheProgram.Answer(() => Click(main, "MAIN_PRJ_Open_Click"), choose));
             Assert.Contains(name, listed);
-            Assert.Empty(Run(() => Click(main, "MAIN_PRJ_Open_Click"), choose));
+            Assert.Empty(TheProgram.Answer(() => Click(main, "MAIN_PRJ_Open_Click"), choose));
             List<FormItem> windows = new List<FormItem>();
             foreach (Form f in main.MdiChildren) if (((FormItem)f).DbName == db) windows.Add((FormItem)f);
             Assert.Single(windows);
@@ -259,13 +255,14 @@ namespace WaterCost.Tests
             int children = FormMain.theMainForm.MdiChildren.Length;
             string[] names = { taken, name };
             int step = 0;
-            List<string> texts = Run(() => Click(FormMain.theMainForm, "MAIN_PRJ_New_Click"), dlg =>
+            List<string> texts = TheProgram.Answer(() => Click(FormMain.theMainForm, "MAIN_PRJ_New_Click"), dlg =>
             {
                 ComboBox rations = Ctl<ComboBox>(dlg, "CoboRationSort");
                 Assert.NotEmpty(rations.Items);
                 rations.SelectedIndex = 0;
                 Ctl<TextBox>(dlg, "TPrjName").Text = names[step++];
                 Click(dlg, "ButtonOk_Click");
+                return true;
             });
             Assert.Equal(new[] { Resource.Items["MSG_ITEMNAME_REPEATED", taken] }, texts);
             Assert.False(DBUtility.ExistsProjectName(name, null));
@@ -284,17 +281,18 @@ namespace WaterCost.Tests
             Click(manager, "ItemManager_Load");
             MethodInfo import = typeof(ItemManager).GetMethod("ImportItem", Any);
             string copy = null;
-            List<string> texts = Run(() => copy = (string)import.Invoke(manager, new object[] { file }), dlg =>
+            List<string> texts = TheProgram.Answer(() => copy = (string)import.Invoke(manager, new object[] { file }), dlg =>
             {
                 Ctl<TextBox>(dlg, "TextBoxInput").Text = name + "副本";
                 Ctl<Button>(dlg, "ButtonOk").PerformClick();
+                return true;
             });
             Assert.NotEqual("", copy);
             Assert.Equal(name + "副本", Scalar("SELECT ItemName FROM [{0}]..ItemSetup", copy));
 
             C1.Win.C1FlexGrid.C1FlexGrid grid = Ctl<C1.Win.C1FlexGrid.C1FlexGrid>(manager, "m_GridItems");
             grid.Row = grid.FindRow(name, 1, 1, false);
-            Assert.Empty(Run(() => Click(manager, "ButtonDelete_Click"), null, DialogResult.Yes).FindAll(t => t != Resource.Items["SURE_DELETE_ITEM", name]));
+            Assert.Empty(TheProgram.Answer(() => Click(manager, "ButtonDelete_Click"), null, DialogResult.Yes).FindAll(t => t != Resource.Items["SURE_DELETE_ITEM", name]));
             Assert.Equal(-1, grid.FindRow(name, 1, 1, false));
             Assert.False(DBUtility.ExistsDbName(db));
             manager.Dispose();

@@ -86,10 +86,10 @@ namespace WaterCost.Tests
         public void DeletingANodeTakesItsSubtreeWhenConfirmedAndRecodesTheRest()
         {
             Click(tree.UIElement.COMM_TREE_INSERTSUBST, "直接费");
-            GridPages.Answering(DialogResult.No, () => Click(tree.UIElement.COMM_DELETE, "直接费"));
+            TheProgram.Answer(DialogResult.No, () => Click(tree.UIElement.COMM_DELETE, "直接费"));
             Assert.Equal(12, tree.Rows.Count);
 
-            var asked = GridPages.Answering(DialogResult.Yes, () => Click(tree.UIElement.COMM_DELETE, "直接费"));
+            var asked = TheProgram.Answer(DialogResult.Yes, () => Click(tree.UIElement.COMM_DELETE, "直接费"));
             Assert.Equal(new[] { "确认是否删除，点击[是]删除,[否]取消" }, asked);
             string expected = "0001 人工费,0002 材料费,0003 机械使用费,0004 基本直接费,0005 其他直接费,0006 间接费,0007 利润,0008 材料补差,0009 税金";
             Assert.Equal(expected, Shown());
@@ -109,13 +109,13 @@ namespace WaterCost.Tests
                 tree[r, unit, true] = "%";
                 tree[r, calBase, true] = "直接费";
             }
-            GridPages.Edit(tree, first, fee, "3.5");
-            GridPages.Edit(tree, first + 1, fee, "2");
+            TheProgram.Edit(tree, first, fee, "3.5");
+            TheProgram.Edit(tree, first + 1, fee, "2");
             Assert.Equal(5.5m, System.Convert.ToDecimal(tree[first - 1, fee]));
             Assert.Equal("5.5000", GridPages.Column(module, "SELECT Fee FROM ItemFetchFee WHERE FeeSortID = 1 AND TreeCode = '0007'"));
 
             tree[first + 1, calBase, true] = "间接费";
-            GridPages.Edit(tree, first, fee, "4");
+            TheProgram.Edit(tree, first, fee, "4");
             Assert.Equal(5.5m, System.Convert.ToDecimal(tree[first - 1, fee]));
         }
     }

@@ -23,17 +23,6 @@ namespace WaterCost.Tests
 
         static void Click(C1.Win.C1Command.C1Command cmd) { TheProgram.Click(cmd); }
 
-        /// <summary>Runs action; each dialog it opens is handed to handler after the opening tick (so that a dialog the
-        /// handler opens is seen too) and closed if the handler does not take it; message boxes are answered Yes.</summary>
-        static List<string> Answering(Action action, Func<Form, bool> handler = null)
-        {
-            return TheProgram.Answer(action, f =>
-            {
-                try { return handler != null && handler(f); }
-                catch (Exception e) { Console.WriteLine(f.Text + ": " + e); return false; }
-            }, DialogResult.Yes);
-        }
-
         /// <summary>Picks the norm code in 选择组成's 基础定额 tab (chapter, then a double-click on the norm) and presses 确定.</summary>
         static bool PickNorm(Form f, string chapter, string code)
         {
@@ -69,8 +58,8 @@ namespace WaterCost.Tests
         {
             FormItem win = OpenPricePage(project);
             Click(win.m_PrjModule.m_prjPriceFoundation.TheGrid.UIElement.COMM_ADD);
-            Answering(() => Click(win.m_PrjModule.m_prjPriceRationFoundation.TheGrid.UIElement.COMM_ADD),
-                f => PickNorm(f, chapter, code) || (change != null && change(f)));
+            TheProgram.Answer(() => Click(win.m_PrjModule.m_prjPriceRationFoundation.TheGrid.UIElement.COMM_ADD),
+                f => PickNorm(f, chapter, code) || (change != null && change(f)), DialogResult.Yes);
             return win;
         }
 
@@ -140,7 +129,7 @@ namespace WaterCost.Tests
             FormItem win = OpenPricePage(project);
             Click(win.m_PrjModule.m_prjPriceFoundation.TheGrid.UIElement.COMM_ADD);
             ComboBox books = null;
-            Answering(() => Click(win.m_PrjModule.m_prjPriceRationFoundation.TheGrid.UIElement.COMM_ADD), f =>
+            TheProgram.Answer(() => Click(win.m_PrjModule.m_prjPriceRationFoundation.TheGrid.UIElement.COMM_ADD), f =>
             {
                 var dlg = f as Business.Dialog.DlgInsertDetail.DlgRationReplace;
                 if (dlg != null) { replace(dlg); ((Button)f.Controls.Find("buttonOK", true)[0]).PerformClick(); return true; }
@@ -149,7 +138,7 @@ namespace WaterCost.Tests
                     .GetField("rationSelect", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null), "comboRationSort");
                 books.SelectedIndex = 1;
                 return PickNorm(f, "00010001", "20001");
-            });
+            }, DialogResult.Yes);
             books.SelectedIndex = 0;
             return win;
         }
@@ -168,16 +157,16 @@ namespace WaterCost.Tests
             BaseGrid norms = page.m_AppendRationMain, details = page.m_AppendRationDetail;
             Click(norms.UIElement.COMM_ADD);
             TheProgram.Edit(norms, norms.Rows.Fixed, norms.ColFixed + Business.AppendRation.PrjAppendrationCols.ColName, "人工清理");
-            Answering(() => Click(details.UIElement.COMM_ADD), f => Choose(f, "manualCtrl", "GridManual", "A0003", "A0004"));
+            TheProgram.Answer(() => Click(details.UIElement.COMM_ADD), f => Choose(f, "manualCtrl", "GridManual", "A0003", "A0004"), DialogResult.Yes);
             TheProgram.Edit(details, details.Rows.Fixed, details.ColFixed + Business.AppendRation.PrjAppendrationDetailCols.ColAmount, "10");
             Assert.Throws<InvalidOperationException>(() => TheProgram.Edit(details, details.Rows.Fixed, details.ColFixed + Business.AppendRation.PrjAppendrationDetailCols.ColDetailCode, "A0001"));
             Click(norms.UIElement.COMM_ADD);
-            Answering(() => Click(details.UIElement.COMM_ADD), f => Choose(f, "manualCtrl", "GridManual", "A0001"));
+            TheProgram.Answer(() => Click(details.UIElement.COMM_ADD), f => Choose(f, "manualCtrl", "GridManual", "A0001"), DialogResult.Yes);
             Assert.Equal("BC0001 人工清理,BC0002 ", Query(win, "SELECT GROUP_CONCAT(CONCAT(AppendRationCode, ' ', IFNULL(Name, '')) ORDER BY AppendRationCode) FROM AppendRation"));
             Assert.Equal("BC0001A0003=10,BC0001A0004=1,BC0002A0001=1", Query(win, "SELECT GROUP_CONCAT(CONCAT(AppendRationCode, DetailCode, '=', Amount + 0e0) ORDER BY AppendRationCode, DetailCode) FROM AppendRationDetail"));
             ShowTab(win, 0);
             Click(win.m_PrjModule.m_prjPriceFoundation.TheGrid.UIElement.COMM_ADD);
-            Answering(() => Click(win.m_PrjModule.m_prjPriceRationFoundation.TheGrid.UIElement.COMM_ADD), f => Choose(f, "appendCtrl", "m_GridAppend", "BC0001", "BC0002"));
+            TheProgram.Answer(() => Click(win.m_PrjModule.m_prjPriceRationFoundation.TheGrid.UIElement.COMM_ADD), f => Choose(f, "appendCtrl", "m_GridAppend", "BC0001", "BC0002"), DialogResult.Yes);
             Assert.Equal("BC0001A0003=10,BC0001A0004=1,BC0002A0001=1", Query(win, "SELECT GROUP_CONCAT(CONCAT(r.RationCode, d.GljCode, '=', d.NewAmount + 0e0) ORDER BY r.RationCode, d.GljCode) "
                 + "FROM ProjRation r JOIN ProjRationDetail d ON d.RationID = r.RationID"));
         }
@@ -220,7 +209,7 @@ namespace WaterCost.Tests
             ShowTab(win, 2);
             BaseGrid semi = win.m_PrjModule.m_prjPriceSemi.TheGrid;
             Click(semi.UIElement.COMM_ADD);
-            Answering(() => Click(win.m_PrjModule.m_prjPriceRationSemi.TheGrid.UIElement.COMM_ADD), f => PickNorm(f, "00040001", "40001"));
+            TheProgram.Answer(() => Click(win.m_PrjModule.m_prjPriceRationSemi.TheGrid.UIElement.COMM_ADD), f => PickNorm(f, "00040001", "40001"), DialogResult.Yes);
             Edit(semi, 1, semi.ColFixed + PrjPriceCols.FeeSortID, 1);
             object code = Cell(semi, 1, PrjPriceCols.PriceCode), price = Cell(semi, 1, PrjPriceCols.Price);
             Assert.Equal("R0001", code);
@@ -229,8 +218,8 @@ namespace WaterCost.Tests
             Click(install.UIElement.COMM_ADD);
             Assert.Equal(1, install.Rows.Count - install.Rows.Fixed);
             Assert.StartsWith("I", Convert.ToString(Cell(install, 1, PrjPriceCols.PriceCode)));
-            Answering(() => Click(win.m_PrjModule.m_prjPriceRationSetup.TheGrid.UIElement.COMM_ADD), f => PickNorm(f, "00010002", "10002"));
-            Answering(() => Click(details.UIElement.COMM_ADD), f => Choose(f, "semiPriceSelect", "m_GridSemiPrice", (string)code));
+            TheProgram.Answer(() => Click(win.m_PrjModule.m_prjPriceRationSetup.TheGrid.UIElement.COMM_ADD), f => PickNorm(f, "00010002", "10002"), DialogResult.Yes);
+            TheProgram.Answer(() => Click(details.UIElement.COMM_ADD), f => Choose(f, "semiPriceSelect", "m_GridSemiPrice", (string)code), DialogResult.Yes);
             int row = RowOf(details, PrjRationFetailCols.GljCode, "R0001");
             Assert.Equal(Math.Round(Convert.ToDouble(price), 4), Convert.ToDouble(Cell(details, row, PrjRationFetailCols.Price)), 4);
             Assert.Equal(Business.Static.GljType.Semi, Convert.ToInt32(Cell(details, row, PrjRationFetailCols.GljSort)));
@@ -244,13 +233,13 @@ namespace WaterCost.Tests
             BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid, rations = win.m_PrjModule.m_prjPriceRationFoundation.TheGrid;
             Edit(rations, rations.Rows.Count - 1, rations.ColFixed + PrjPriceRationCols.SubPrice, true);
             Click(prices.UIElement.COMM_ADD);
-            Answering(() => Click(rations.UIElement.COMM_ADD), f => Choose(f, "subPriceSelect", "m_GridSubprice", "40001"));
+            TheProgram.Answer(() => Click(rations.UIElement.COMM_ADD), f => Choose(f, "subPriceSelect", "m_GridSubprice", "40001"), DialogResult.Yes);
             Click(prices.UIElement.COMM_ADD);
-            Answering(() => Click(rations.UIElement.COMM_ADD), f =>
+            TheProgram.Answer(() => Click(rations.UIElement.COMM_ADD), f =>
             {
                 if (f is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail) TheProgram.Field<WaterCost.Ixtator.Dialog.DlgInsertDetail.SubpriceSelect>(f, "subPriceSelect").CheckBoxLink.Checked = true;
                 return Choose(f, "subPriceSelect", "m_GridSubprice", "40001");
-            });
+            }, DialogResult.Yes);
             // price 2 has a copy of the norm with its 8 resources; price 3 shares price 1's norm
             Assert.Equal("1:1:8,2:2:8,3:1:8", Query(win, "SELECT GROUP_CONCAT(CONCAT(pr.PriceID, ':', pr.RationID, ':', (SELECT COUNT(*) FROM ProjRationDetail d WHERE d.RationID = pr.RationID)) "
                 + "ORDER BY pr.PriceID) FROM ProjPriceAndRation pr"));
@@ -262,7 +251,7 @@ namespace WaterCost.Tests
             FormItem win = PriceWithNorm("替换人材机", "00010001", "10001");
             BaseGrid details = win.m_PrjModule.m_prjRationDetailFoundation.TheGrid;
             details.Row = RowOf(details, PrjRationFetailCols.GljCode, "A0004");
-            Answering(() => Click(details.UIElement.COMM_REPLACE), f => Choose(f, "manualCtrl", "GridManual", "A0003"));
+            TheProgram.Answer(() => Click(details.UIElement.COMM_REPLACE), f => Choose(f, "manualCtrl", "GridManual", "A0003"), DialogResult.Yes);
             int row = RowOf(details, PrjRationFetailCols.GljCode, "A0003");
             Assert.Equal(78.2m, Convert.ToDecimal(Cell(details, row, PrjRationFetailCols.NewAmount)));
             Assert.Equal(5.62m, Convert.ToDecimal(Cell(details, row, PrjRationFetailCols.Price)));
@@ -274,7 +263,7 @@ namespace WaterCost.Tests
         {
             FormItem win = PriceWithNorm("系数", "00010002", "10002");
             var bar = TheProgram.Find<C1.Win.C1Command.C1ToolBar>(TheProgram.Field<Control>(TheProgram.Field<Control>(win.ctrlPrjEngineerMain, "PEngineePrice"), "pnlRationDetail"), b => true);
-            Answering(() => TheProgram.Press(bar, "系数"), f =>
+            TheProgram.Answer(() => TheProgram.Press(bar, "系数"), f =>
             {
                 var dlg = (Business.Dialog.EngineePrice.RationXsSetup)f;
                 dlg.checkManual.Checked = true;
@@ -282,7 +271,7 @@ namespace WaterCost.Tests
                 TheProgram.Field<TextBox>(dlg, "textMachine").Text = "2";
                 ((Button)f.Controls.Find("buttonOK", true)[0]).PerformClick();
                 return true;
-            });
+            }, DialogResult.Yes);
             Assert.Equal("A0001=0.22,A0004=5.94,J1001=1.05,J1002=0.53", Details(win));
             Assert.Equal("*1.1", Query(win, "SELECT ChangeFormula FROM ProjRationDetail WHERE GljCode = 'A0004'"));
         }
@@ -309,7 +298,7 @@ namespace WaterCost.Tests
             int row = RowOf(tree, Business.FetchFee.PrjFetchFeedetailCols.ColName, "利润"), col = tree.ColFixed + Business.FetchFee.PrjFetchFeedetailCols.ColCalBase;
             bool refused = false;
             TheProgram.Click((C1.Win.C1FlexGrid.C1FlexGrid)tree, row, col, false);
-            List<string> said = Answering(() => TheProgram.Click((C1.Win.C1FlexGrid.C1FlexGrid)tree, row, col, true), f =>
+            List<string> said = TheProgram.Answer(() => TheProgram.Click((C1.Win.C1FlexGrid.C1FlexGrid)tree, row, col, true), f =>
             {
                 TheProgram.Field<TextBox>(f, "txtFormula").Text = "直接费+管理费";
                 TheProgram.Field<Button>(f, "btnok").PerformClick();
@@ -317,16 +306,16 @@ namespace WaterCost.Tests
                 TheProgram.Field<TextBox>(f, "txtFormula").Text = "直接费";
                 TheProgram.Field<Button>(f, "btnok").PerformClick();
                 return true;
-            });
+            }, DialogResult.Yes);
             Assert.True(refused);
             Assert.Equal(new[] { "公式不正确，请检查！" }, said);
             Assert.Equal("直接费", Query(win, "SELECT CalBase FROM ItemFetchFee WHERE FeeSortID = 1 AND Name = '利润'"));
-            Answering(() => TheProgram.Field<Button>(ctrl, "btnSetFormula").PerformClick(), f =>
+            TheProgram.Answer(() => TheProgram.Field<Button>(ctrl, "btnSetFormula").PerformClick(), f =>
             {
                 TheProgram.Field<TextBox>(f, "txtFormula").Text = "直接费+利润+税金";
                 TheProgram.Field<Button>(f, "btnok").PerformClick();
                 return true;
-            });
+            }, DialogResult.Yes);
             Assert.Equal("直接费+利润+税金", Query(win, "SELECT CalFormula FROM ItemFetchFeeSort WHERE FeeSortID = 1"));
             Assert.Equal("直接费+利润+税金", TheProgram.Field<TextBox>(ctrl, "txtFormual").Text);
         }
@@ -348,7 +337,7 @@ namespace WaterCost.Tests
             FormItem win = OpenPricePage("单价上限");
             BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid;
             List<string> said = new List<string>();
-            for (int i = 0; i < 11; i++) said.AddRange(Answering(() => Click(prices.UIElement.COMM_ADD)));
+            for (int i = 0; i < 11; i++) said.AddRange(TheProgram.Answer(() => Click(prices.UIElement.COMM_ADD), null, DialogResult.Yes));
             Assert.Equal("试用版单价条数限制,请购买正版!", Assert.Single(new HashSet<string>(said)));
             long stored = Convert.ToInt64(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, "SELECT COUNT(*) FROM ProjPrice WHERE PriceSort=1"));
             Assert.Equal(prices.Rows.Count - prices.Rows.Fixed, (int)stored);
@@ -409,17 +398,17 @@ namespace WaterCost.Tests
             BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid;
             C1.Win.C1Command.C1Command analyse = (C1.Win.C1Command.C1Command)prices.UIElement.CommandsTable["单价分析"];
             List<string> opened = new List<string>();
-            Answering(() => Click(analyse), f => { opened.Add(f.Text); return false; });
+            TheProgram.Answer(() => Click(analyse), f => { opened.Add(f.Text); return false; }, DialogResult.Yes);
             Assert.Empty(opened);
             Edit(prices, 1, prices.ColFixed + PrjPriceCols.FeeSortID, 1);
             List<string> rows = new List<string>();
-            Answering(() => Click(analyse), f =>
+            TheProgram.Answer(() => Click(analyse), f =>
             {
                 BaseGrid tree = TheProgram.Field<BaseGrid>(f, "m_GridAnalyseGrid");
                 for (int r = tree.Rows.Fixed; r < tree.Rows.Count; r++)
                     for (int c = tree.Cols.Fixed; c < tree.Cols.Count; c++) rows.Add(Convert.ToString(tree[r, c]));
                 return false;
-            });
+            }, DialogResult.Yes);
             Assert.Contains("人工费", rows);
             Assert.Contains("税金", rows);
         }
@@ -444,7 +433,7 @@ namespace WaterCost.Tests
             Application.DoEvents();
             BaseGrid classes = win.m_PrjModule.m_PrjFetchfee.TheGrid;
             int before = classes.Rows.Count;
-            Answering(() => Click(classes.UIElement.COMM_ADD));
+            TheProgram.Answer(() => Click(classes.UIElement.COMM_ADD), null, DialogResult.Yes);
             Assert.Equal(before + 1, classes.Rows.Count);
             Assert.Equal(3L, Convert.ToInt64(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, "SELECT COUNT(*) FROM ItemFetchFeeSort")));
             Assert.Equal(4, new Business.Static.FetchFeeSort(win.m_PrjModule).dic.Count); // with the blank "none" entry
