@@ -244,7 +244,7 @@ namespace AxCELL50Lib
 		}
 
 		/// <summary>Replaces the workbook with the sheets of an Excel file (.xls or .xlsx): values, merges, sizes; 1 on success, 0 on failure.</summary>
-		public int ImportExcelFile(string path)
+		int ImportExcelFile(string path)
 		{
 			try
 			{
