@@ -84,7 +84,7 @@ namespace WaterCost.Tests
             GridPages.Click(tree, tree.UIElement.COMM_ADD, tree.Rows.Fixed);
             int row = tree.Rows.Count - 1;
             tree[row, tree.ColFixed + PrjManualCalCols.ColIsPrice] = true;
-            GridPages.Edit(tree, row, tree.ColFixed + PrjManualCalCols.ColFormula, "8*1.5");
+            TheProgram.Edit(tree, row, tree.ColFixed + PrjManualCalCols.ColFormula, "8*1.5");
             Assert.Equal("8*1.5,12.0000,1", Query(item, "SELECT CONCAT_WS(',', Formula, Price, IsPrice + 0) FROM PriceManualCAL WHERE GljCode = '" + code + "'"));
             Assert.Equal("12.0000", Query(item, "SELECT Price FROM PriceManual WHERE GljCode = '" + code + "'"));
             item.Close();
@@ -97,7 +97,7 @@ namespace WaterCost.Tests
             var page = item.ctrlBasePrice.PDFSCalCtrl;
             BaseGrid grid = TheProgram.Field<BaseGrid>(page, "m_DPar_grid");
             int row = ((Business.PrjDfShui.PrjDParCal)grid.PrjDataAccess).getRow("_baseDFee", grid);
-            GridPages.Edit(grid, row, grid.Cols.Fixed + Business.PrjDfShui.PrjDParCalCols.ColFldEle_Num, "0.6");
+            TheProgram.Edit(grid, row, grid.Cols.Fixed + Business.PrjDfShui.PrjDParCalCols.ColFldEle_Num, "0.6");
             Assert.Equal("0.6000,0.6879,0.6879", Query(item, "SELECT GROUP_CONCAT(FldEle_Num ORDER BY FldEle_ID) FROM PriceMaterialDFSParMain WHERE FldEle_SPell IN ('_baseDFee', '_DnetFee', '_DFeeAll')"));
             Assert.Equal("0.688", TheProgram.Field<TextBox>(page, "txtEndDnum").Text);
             Assert.Equal("0.6880,0.6880", Query(item, "SELECT CONCAT_WS(',', d.Price, m.Price) FROM PriceMaterialDFS d JOIN PriceMaterial m ON m.GljCode = d.GljCode WHERE d.Sort = 0"));
@@ -195,7 +195,7 @@ namespace WaterCost.Tests
             GridPages.Click(tree, tree.UIElement.COMM_ADD, tree.Rows.Fixed);
             int row = tree.Rows.Count - 1;
             tree[row, tree.ColFixed + PrjManualCalCols.ColIsPrice] = true;
-            GridPages.Edit(tree, row, tree.ColFixed + PrjManualCalCols.ColFormula, formula);
+            TheProgram.Edit(tree, row, tree.ColFixed + PrjManualCalCols.ColFormula, formula);
         }
 
         [Fact]
@@ -270,7 +270,7 @@ namespace WaterCost.Tests
             item.Close();
         }
 
-        [Fact(Skip = "selects the column through the real mouse cursor, which Xvfb does not deliver reliably: the run hangs on the open dialog")]
+        [Fact]
         public void ACoefficientSetOnAMaterialColumnRepricesItsRows()
         {
             FormItem item = Open("设置系数", 0);
@@ -285,14 +285,11 @@ namespace WaterCost.Tests
             int col = grid.Cols["系数"].Index;
             Action<string, bool> set = delegate(string value, bool all)
             {
-                // The first click on a coefficient column turns on column selection, the next selects the column.
-                for (int n = 0; n < 2; n++)
-                {
-                    System.Drawing.Rectangle rc = grid.GetCellRect(grid.Rows.Fixed, col, true);
-                    Cursor.Position = grid.PointToScreen(new System.Drawing.Point(rc.Left + 4, rc.Top + 4));
-                    TheProgram.Click(grid, grid.Rows.Fixed, col, false);
-                    typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { EventArgs.Empty });
-                }
+                // A click with the pointer on a coefficient column turns on column selection and the button, as the
+                // grid's Click handler does (it reads the pointer, which Xvfb does not move); the next selects the column.
+                grid.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.ColumnRange;
+                setup.Enabled = true;
+                TheProgram.Click(grid, grid.Rows.Fixed, col, false);
                 TheProgram.Answer(delegate(Form dlg)
                 {
                     var input = (Business.Dialog.Common.ImputValue)dlg;
@@ -312,16 +309,7 @@ namespace WaterCost.Tests
             item.Close();
         }
 
-        /// <summary>Runs action once the dialog has idled (its buttons are enabled on Application.Idle).</summary>
-        static void Later(Action action)
-        {
-            Timer timer = new Timer();
-            timer.Interval = 100;
-            timer.Tick += delegate { timer.Stop(); timer.Dispose(); action(); };
-            timer.Start();
-        }
-
-        [Fact(Skip = "failed in the last run of its class; cause not found yet")]
+        [Fact]
         public void ImportedShiftCoefficientsRepriceTheMachinesTheyName()
         {
             FormItem item = Open("导入机械系数", 4);
@@ -329,7 +317,8 @@ namespace WaterCost.Tests
             TheProgram.Answer(delegate(Form dlg)
             {
                 TheProgram.Field<ListBox>(dlg, "listMachineOneNumSort").SelectedIndex = 0;
-                Later(TheProgram.Field<Button>(dlg, "ButtonImport").PerformClick);
+                Application.RaiseIdle(EventArgs.Empty);   // the dialog enables 导入 when the program is idle
+                TheProgram.Field<Button>(dlg, "ButtonImport").PerformClick();
             }, () => TheProgram.Press(MachineBar(item), "导入系数"));
             // J1001: 35.6 × 1.1 + 82.224; J2001 is not in the table.
             Assert.Equal("1.1000,121.3840,1.0000", Query(item, "SELECT CONCAT_WS(',', (SELECT OneNum FROM PriceMachine WHERE GljCode = 'J1001'), "

@@ -25,16 +25,17 @@ namespace WaterCost.Tests
         [Fact]
         public void AClassInUseIsRefusedAndAnUnusedOneGoesWithItsItems()
         {
-            PrjModule module = GridPages.Open("删除测试");
+            FormItem win = TheProgram.OpenWindow("删除测试");
+            PrjModule module = win.m_PrjModule;
             BaseTree tree;
-            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            BaseGrid grid = GridPages.FetchFee(win, out tree);
             module.ExecuteNonQuery(CommandType.Text, "INSERT INTO ProjPrice (PriceCode, Name, FeeSortID, UserName) VALUES ('JZ001', '土方开挖', 1, 'admin')");
 
-            var told = GridPages.Answering(DialogResult.Yes, () => GridPages.Click(grid, grid.UIElement.COMM_DELETE, grid.Rows.Fixed));
+            var told = TheProgram.Answer(DialogResult.Yes, () => GridPages.Click(grid, grid.UIElement.COMM_DELETE, grid.Rows.Fixed));
             Assert.Equal(new[] { "确认是否删除，点击[是]删除,[否]取消", "该记录在项目中已经被使用，无法删除!" }, told);
             Assert.Equal("建筑工程,安装工程", GridPages.Column(module, Classes));
 
-            GridPages.Answering(DialogResult.Yes, () => GridPages.Click(grid, grid.UIElement.COMM_DELETE, grid.Rows.Fixed + 1));
+            TheProgram.Answer(DialogResult.Yes, () => GridPages.Click(grid, grid.UIElement.COMM_DELETE, grid.Rows.Fixed + 1));
             Assert.Equal("建筑工程", GridPages.Column(module, Classes));
             Assert.Equal("0", GridPages.Column(module, "SELECT COUNT(*) FROM ItemFetchFee WHERE FeeSortID = 2"));
             Assert.Equal(grid.Rows.Fixed + 1, grid.Rows.Count);
@@ -43,16 +44,18 @@ namespace WaterCost.Tests
         [Fact]
         public void ACopiedClassIsPastedWithItsItemsOnlyIntoItsOwnProject()
         {
-            PrjModule module = GridPages.Open("复制测试");
+            FormItem win = TheProgram.OpenWindow("复制测试");
+            PrjModule module = win.m_PrjModule;
             BaseTree tree;
-            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            BaseGrid grid = GridPages.FetchFee(win, out tree);
             Assert.False(grid.UIElement.COMM_PASTE.Enabled);
             GridPages.Click(grid, grid.UIElement.COMM_COPY, grid.Rows.Fixed + 1);
             Assert.True(grid.UIElement.COMM_PASTE.Enabled);
 
-            PrjModule other = GridPages.Open("复制测试2");
+            FormItem otherWin = TheProgram.OpenWindow("复制测试2");
+            PrjModule other = otherWin.m_PrjModule;
             BaseTree otherTree;
-            BaseGrid otherGrid = GridPages.FetchFee(other, out otherTree);
+            BaseGrid otherGrid = GridPages.FetchFee(otherWin, out otherTree);
             ClipboardFunction.Paste(otherGrid);
             ClipboardFunction.Paste(tree);
             Assert.Equal("建筑工程,安装工程", GridPages.Column(other, Classes));
@@ -67,9 +70,10 @@ namespace WaterCost.Tests
         [Fact]
         public void AnAddedClassIsSavedAndShownLast()
         {
-            PrjModule module = GridPages.Open("添加测试");
+            FormItem win = TheProgram.OpenWindow("添加测试");
+            PrjModule module = win.m_PrjModule;
             BaseTree tree;
-            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            BaseGrid grid = GridPages.FetchFee(win, out tree);
             GridPages.Click(grid, grid.UIElement.COMM_ADD, grid.Rows.Fixed);
             Assert.Equal(3, GridPages.Column(module, Classes).Split(',').Length);
             Assert.Equal(grid.Rows.Count - 1, grid.Row);
@@ -82,9 +86,10 @@ namespace WaterCost.Tests
             byte[] saved = File.ReadAllBytes(config);
             try
             {
-                PrjModule module = GridPages.Open("列宽测试");
+                FormItem win = TheProgram.OpenWindow("列宽测试");
+                PrjModule module = win.m_PrjModule;
                 BaseTree tree;
-                BaseGrid grid = GridPages.FetchFee(module, out tree);
+                BaseGrid grid = GridPages.FetchFee(win, out tree);
                 int c = grid.ColFixed + PrjFetchFeeCols.ColFeeSort;
                 Rectangle rc = grid.GetCellRect(0, c);
                 Mouse(grid, "OnMouseDown", rc.Right, rc.Top + 3);
@@ -92,7 +97,7 @@ namespace WaterCost.Tests
                 Mouse(grid, "OnMouseUp", rc.Right + 40, rc.Top + 3);
                 Assert.Equal(rc.Width + 40, ((GridStatus)ConfigManager.Read(grid.GridName)).colWidths[c]);
 
-                BaseGrid again = GridPages.FetchFee(module, out tree);
+                BaseGrid again = GridPages.FetchFee(TheProgram.OpenWindow("列宽测试2"), out tree);
                 Assert.Equal(rc.Width + 40, again.Cols[c].Width);
             }
             finally { File.WriteAllBytes(config, saved); }
@@ -101,11 +106,12 @@ namespace WaterCost.Tests
         [Fact]
         public void FeeClassesAreExportedWithTheProjectsNormLibraryAndVersion()
         {
-            PrjModule module = GridPages.Open("导出测试");
+            FormItem win = TheProgram.OpenWindow("导出测试");
+            PrjModule module = win.m_PrjModule;
             BaseTree tree;
-            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            BaseGrid grid = GridPages.FetchFee(win, out tree);
             string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".FetchFee");
-            Answering(() => TheProgram.Click(grid.UIElement.COMM_EXPORT), FileName(file));
+            TheProgram.Answer(() => TheProgram.Click(grid.UIElement.COMM_EXPORT), FileName(file));
             using (FileStream s = File.OpenRead(file))
             {
                 BinaryReader r = new BinaryReader(s);
@@ -121,17 +127,19 @@ namespace WaterCost.Tests
         [Fact]
         public void LabourPricesImportedFromAFileReplaceTheClashingOnesAfterOneQuestion()
         {
-            PrjModule from = GridPages.Open("导入来源");
-            BaseGrid source = GridPages.Manual(from);
+            FormItem fromWin = TheProgram.OpenWindow("导入来源");
+            PrjModule from = fromWin.m_PrjModule;
+            BaseGrid source = GridPages.Manual(fromWin);
             string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".Manual");
-            Answering(() => TheProgram.Click(source.UIElement.COMM_EXPORT), FileName(file));
+            TheProgram.Answer(() => TheProgram.Click(source.UIElement.COMM_EXPORT), FileName(file));
 
-            PrjModule module = GridPages.Open("导入测试");
-            BaseGrid grid = GridPages.Manual(module);
+            FormItem win = TheProgram.OpenWindow("导入测试");
+            PrjModule module = win.m_PrjModule;
+            BaseGrid grid = GridPages.Manual(win);
             module.ExecuteNonQuery(CommandType.Text, "UPDATE PriceManual SET Name = CONCAT(Name, '改')");
             int asked = 0;
-            Answering(() => TheProgram.Click(grid.UIElement.COMM_IMPORT), FileName(file), Press("ImportPre", "确 定"),
-                Press("ImportActionOption", "确定"), f => f is ImportErrorAction && ++asked > 0 && Press("ImportErrorAction", "以后都这样处理", "覆盖")(f));
+            TheProgram.Answer(() => TheProgram.Click(grid.UIElement.COMM_IMPORT), f => FileName(file)(f) || Press("ImportPre", "确 定")(f)
+                || Press("ImportActionOption", "确定")(f) || f is ImportErrorAction && ++asked > 0 && Press("ImportErrorAction", "以后都这样处理", "覆盖")(f));
             File.Delete(file);
             Assert.Equal(1, asked);
             Assert.Equal(GridPages.Column(from, "SELECT Name FROM PriceManual ORDER BY GljCode"), GridPages.Column(module, "SELECT Name FROM PriceManual ORDER BY GljCode"));
@@ -141,16 +149,17 @@ namespace WaterCost.Tests
         public void FeeClassesImportedFromAnotherProjectComeWithTheirItems()
         {
             PrjModule from = GridPages.Open("项目来源");
-            PrjModule module = GridPages.Open("项目导入");
+            FormItem win = TheProgram.OpenWindow("项目导入");
+            PrjModule module = win.m_PrjModule;
             BaseTree tree;
-            BaseGrid grid = GridPages.FetchFee(module, out tree);
-            Answering(() => TheProgram.Click(grid.UIElement.COMM_IMPORTOTHER), f =>
+            BaseGrid grid = GridPages.FetchFee(win, out tree);
+            TheProgram.Answer(() => TheProgram.Click(grid.UIElement.COMM_IMPORTOTHER), f =>
             {
-                if (!(f is OtemItemDlg)) return false;
+                if (!(f is OtemItemDlg)) return Press("ImportActionOption", "确定")(f);
                 C1.Win.C1FlexGrid.C1FlexGrid items = TheProgram.Field<C1.Win.C1FlexGrid.C1FlexGrid>(f, "gridItems");
                 items.Row = items.FindRow(from.Connection.Database, items.Rows.Fixed, items.Cols["DbName"].Index, false, true, false);
                 return Press("OtemItemDlg", "确定")(f);
-            }, Press("ImportActionOption", "确定"));
+            });
             Assert.Equal("建筑工程,安装工程,建筑工程,安装工程", GridPages.Column(module, Classes));
             Assert.Equal(GridPages.Column(module, "SELECT CONCAT(TreeCode, Name) FROM ItemFetchFee WHERE FeeSortID = 1 ORDER BY TreeCode"),
                 GridPages.Column(module, "SELECT CONCAT(TreeCode, Name) FROM ItemFetchFee WHERE FeeSortID = 3 ORDER BY TreeCode"));
@@ -171,14 +180,14 @@ namespace WaterCost.Tests
             Assert.Equal(ImportAction.Replace, ImportExportFunction.ImportRecord(insert, replace, newCode, ref option));
             option = 1;
             int result = 0;
-            Answering(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), Press("ImportErrorAction", "以后都这样处理", "跳过"));
+            TheProgram.Answer(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), Press("ImportErrorAction", "以后都这样处理", "跳过"));
             Assert.Equal(ImportAction.Skip, result);
             Assert.Equal(0, option);
             option = 1;
-            Answering(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), Press("ImportErrorAction", "以后都这样处理", "取新编号"));
+            TheProgram.Answer(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), Press("ImportErrorAction", "以后都这样处理", "取新编号"));
             Assert.Equal(ImportAction.New, result);
             Assert.Equal(2, option);
-            Answering(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option));
+            TheProgram.Answer(() => result = ImportExportFunction.ImportRecord(insert, replace, newCode, ref option), null);
             Assert.Equal(ImportAction.New, result);
             Assert.Equal("建筑工程+,安装工程,新编号,新编号", GridPages.Column(module, Classes));
         }
@@ -186,9 +195,10 @@ namespace WaterCost.Tests
         [Fact]
         public void AFileHoldingOtherTypesThanDataIsRefusedBeforeAnythingIsImported()
         {
-            PrjModule module = GridPages.Open("导入拒绝测试");
+            FormItem win = TheProgram.OpenWindow("导入拒绝测试");
+            PrjModule module = win.m_PrjModule;
             BaseTree tree;
-            BaseGrid grid = GridPages.FetchFee(module, out tree);
+            BaseGrid grid = GridPages.FetchFee(win, out tree);
             string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".FetchFee");
             using (FileStream s = File.Create(file))
             {
@@ -197,7 +207,7 @@ namespace WaterCost.Tests
                 new BinaryFormatter().Serialize(s, new Uri("http://127.0.0.1/"));
             }
             TargetInvocationException e = Assert.Throws<TargetInvocationException>(() =>
-                Answering(() => TheProgram.Click(grid.UIElement.COMM_IMPORT), FileName(file), Press("ImportActionOption", "确定")));
+                TheProgram.Answer(() => TheProgram.Click(grid.UIElement.COMM_IMPORT), f => FileName(file)(f) || Press("ImportActionOption", "确定")(f)));
             File.Delete(file);
             Assert.IsType<SerializationException>(e.InnerException);
             Assert.Equal("建筑工程,安装工程", GridPages.Column(module, Classes));
@@ -207,12 +217,6 @@ namespace WaterCost.Tests
         {
             typeof(Control).GetMethod(what, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control,
                 new object[] { new MouseEventArgs(what == "OnMouseMove" ? MouseButtons.Left : MouseButtons.Left, 1, x, y, 0) });
-        }
-
-        /// <summary>Runs action; each dialog it opens is answered by the first answer that takes it, or cancelled.</summary>
-        static void Answering(Action action, params Func<Form, bool>[] answers)
-        {
-            TheProgram.Answer(action, f => Array.Exists(answers, answer => answer(f)), DialogResult.Cancel, DialogResult.Cancel, false);
         }
 
         /// <summary>Types a file name into the open or save dialog and presses its button.</summary>
