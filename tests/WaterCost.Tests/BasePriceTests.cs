@@ -298,11 +298,11 @@ namespace WaterCost.Tests
                     TheProgram.Field<Button>(dlg, "btnOk").PerformClick();
                 }, setup.PerformClick);
             };
-            // The column is selected whole: the shown category's materials; 所有材料 goes through the tree's first row.
-            set("2", false);
-            Assert.Equal("600.0000,120.0000,4.5000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode IN ('C00001', 'C00003', 'C00006') ORDER BY GljCode"));
+            // The column is selected whole: the shown category's materials (主要材料); 所有材料 goes through the tree's first row.
             BaseGrid tree = TheProgram.Field<BaseGrid>(page, "m_Grid_Tree");
             tree.Row = tree.Rows.Fixed + 1;
+            set("2", false);
+            Assert.Equal("600.0000,120.0000,4.5000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode IN ('C00001', 'C00003', 'C00006') ORDER BY GljCode"));
             set("1.5", true);
             Assert.Equal("450.0000,90.0000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode IN ('C00001', 'C00003') ORDER BY GljCode"));
             Assert.Equal(tree.Rows.Fixed + 1, tree.Row);
