@@ -609,13 +609,13 @@ namespace C1.Win.C1FlexGrid
             if (clip.Width <= 0 || clip.Height <= 0) return;
             var state = g.Save();
             g.SetClip(clip);
-            for (int r = r0; r < r1; r++)
+            for (int r = r0; r < r1 && Fits(r, c0); r++)
             {
                 if (rowTop[r + 1] == rowTop[r]) continue;
                 Rectangle rr = CellRect(r, c0);
                 if (rr.Bottom <= clip.Top) continue;
                 if (rr.Top >= clip.Bottom) break;
-                for (int c = c0; c < c1; c++)
+                for (int c = c0; c < c1 && Fits(r, c); c++)
                 {
                     if (colLeft[c + 1] == colLeft[c]) continue;
                     Rectangle rc = CellRect(r, c);
@@ -635,6 +635,9 @@ namespace C1.Win.C1FlexGrid
             }
             g.Restore(state);
         }
+
+        /// <summary>False once an owner-draw handler has changed the rows or columns under the paint; the repaint that the change asked for follows.</summary>
+        bool Fits(int r, int c) { return r < rows.Count && c < cols.Count && rowTop.Length == rows.Count + 1 && colLeft.Length == cols.Count + 1; }
 
         /// <summary>Fixed cells with equal text merge across a row that allows merging, else down a column that does.</summary>
         void Merged(int r, int c, out int r1, out int c1, out int r2, out int c2)
@@ -695,6 +698,7 @@ namespace C1.Win.C1FlexGrid
                 var e = new OwnerDrawCellEventArgs(r, c, text, st);
                 OwnerDrawCell(this, e);
                 text = e.Text ?? ""; img = e.Image; st = e.Style ?? st;
+                if (!Fits(r, c)) return;
             }
             using (var b = new SolidBrush(st.BackColor)) g.FillRectangle(b, rc);
             Rectangle inner = Rectangle.FromLTRB(rc.Left + 2, rc.Top + 1, rc.Right - 2, rc.Bottom - 1);

@@ -449,5 +449,20 @@ namespace WaterCost.Tests
             Assert.Equal(3L, Convert.ToInt64(win.m_PrjModule.ExecuteScalar(System.Data.CommandType.Text, "SELECT COUNT(*) FROM ItemFetchFeeSort")));
             Assert.Equal(4, new Business.Static.FetchFeeSort(win.m_PrjModule).dic.Count); // with the blank "none" entry
         }
+
+        [Fact]
+        public void TheUnitPricePageIsPaintedInAWindowAsLargeAsTheScreen()
+        {
+            System.Drawing.Rectangle was = FormMain.theMainForm.Bounds;
+            FormMain.theMainForm.Bounds = Screen.PrimaryScreen.Bounds;
+            try
+            {
+                FormItem win = OpenPricePage("整屏单价");
+                win.Refresh();
+                Application.DoEvents();
+                win.Close();
+            }
+            finally { FormMain.theMainForm.Bounds = was; }
+        }
     }
 }
