@@ -109,36 +109,61 @@ namespace C1.Win.C1Command
                     item.Click += (s, e) => cmd.Invoke();
                 }
                 Apply(item, link, inMenu);
-                EventHandler update = (s, e) => Apply(item, link, inMenu);
+                EventHandler update = (s, e) => OnIdle.Later(item, () => Apply(item, link, inMenu));
                 cmd.StateChanged += update;
                 unsubscribe.Add(() => cmd.StateChanged -= update);
                 items.Add(item);
             }
         }
 
+        /// <summary>Shows the command's state on the item; only what differs is set, as each set redraws the item.</summary>
         static void Apply(ToolStripItem item, C1CommandLink link, bool inMenu)
         {
             C1Command cmd = link.Command;
             string text = link.Text ?? cmd.Text;
-            item.Text = text;
-            item.Image = cmd.Image;
-            item.Enabled = cmd.Enabled;
-            item.Available = cmd.Visible;
+            if (item.Text != text) item.Text = text;
+            if (item.Image != cmd.Image) item.Image = cmd.Image;
+            if (item.Enabled != cmd.Enabled) item.Enabled = cmd.Enabled;
+            if (item.Available != cmd.Visible) item.Available = cmd.Visible;
             item.AutoToolTip = false;
-            item.ToolTipText = string.IsNullOrEmpty(cmd.ToolTipText) ? text.Replace("&", "") : cmd.ToolTipText;
-            if (inMenu)
-                item.DisplayStyle = ToolStripItemDisplayStyle.ImageAndText;
-            else
+            string tip = string.IsNullOrEmpty(cmd.ToolTipText) ? text.Replace("&", "") : cmd.ToolTipText;
+            if (item.ToolTipText != tip) item.ToolTipText = tip;
+            ToolStripItemDisplayStyle style = ToolStripItemDisplayStyle.ImageAndText;
+            if (!inMenu)
             {
                 ButtonLookFlags look = link.ButtonLook == ButtonLookFlags.Default
                     ? (cmd.Image != null ? ButtonLookFlags.Image : ButtonLookFlags.Text) : link.ButtonLook;
                 bool showImage = (look & ButtonLookFlags.Image) != 0 && cmd.Image != null;
                 bool showText = (look & ButtonLookFlags.Text) != 0 || !showImage;
-                item.DisplayStyle = showImage && showText ? ToolStripItemDisplayStyle.ImageAndText
+                style = showImage && showText ? ToolStripItemDisplayStyle.ImageAndText
                     : showImage ? ToolStripItemDisplayStyle.Image : ToolStripItemDisplayStyle.Text;
             }
-            if (item is ToolStripMenuItem) ((ToolStripMenuItem)item).Checked = cmd.Checked;
-            else if (item is ToolStripButton) ((ToolStripButton)item).Checked = cmd.Checked;
+            if (item.DisplayStyle != style) item.DisplayStyle = style;
+            if (item is ToolStripMenuItem && ((ToolStripMenuItem)item).Checked != cmd.Checked) ((ToolStripMenuItem)item).Checked = cmd.Checked;
+            else if (item is ToolStripButton && ((ToolStripButton)item).Checked != cmd.Checked) ((ToolStripButton)item).Checked = cmd.Checked;
+        }
+    }
+
+    /// <summary>
+    /// Shows a command's changes on its items when the application idles, after the program's own Idle
+    /// handlers: a command switched off and on again in one pass then shows no change and redraws nothing.
+    /// </summary>
+    static class OnIdle
+    {
+        static readonly Dictionary<ToolStripItem, Action> pending = new Dictionary<ToolStripItem, Action>();
+
+        static OnIdle() { Application.Idle += Run; }
+
+        public static void Later(ToolStripItem item, Action apply) { pending[item] = apply; }
+
+        static void Run(object sender, EventArgs e)
+        {
+            var apply = new List<Action>(pending.Values);
+            pending.Clear();
+            foreach (Action a in apply) a();
+            // Handlers added since go before this one in the next pass.
+            Application.Idle -= Run;
+            Application.Idle += Run;
         }
     }
 

@@ -17,7 +17,7 @@ namespace C1.Win.C1Command
     [Flags]
     public enum ButtonLookFlags { Default = 0, Text = 1, Image = 2, TextAndImage = Text | Image }
 
-    /// <summary>An action shown by every link to it; a change of state shows at once in each.</summary>
+    /// <summary>An action shown by every link to it; a change of state shows in each when the application idles.</summary>
     public class C1Command : Component
     {
         string text = "", toolTipText = "";
@@ -122,7 +122,7 @@ namespace C1.Win.C1Command
         public CommandCollection Commands { get; } = new CommandCollection();
         /// <summary>The form or user control whose commands these are.</summary>
         public Control Owner { get; set; }
-        /// <summary>Kept only: commands here show their state at once, not on idle.</summary>
+        /// <summary>Kept only: every link shows its command's state when the application idles.</summary>
         public bool StateUpdateOnIdle { get; set; }
 
         /// <summary>Right-clicking the control opens the menu; null removes it.</summary>

@@ -310,5 +310,19 @@ namespace WaterCost.Tests
             }
             finally { win.Close(); }
         }
+
+        [Fact]
+        public void ACommandSwitchedOffAndOnInOneIdlePassRedrawsNoToolBar()
+        {
+            FormItem win = TheProgram.OpenWindow("空闲重画");
+            BaseTree grid = Fundation(win);
+            Pick(grid, grid.Rows.Fixed);
+            Application.RaiseIdle(System.EventArgs.Empty);   // the bars show the top row's commands
+            int redraws = 0;
+            ((ToolStrip)grid.UserData4).Invalidated += delegate { redraws++; };
+            Application.RaiseIdle(System.EventArgs.Empty);
+            Assert.Equal(0, redraws);
+            win.Close();
+        }
     }
 }
