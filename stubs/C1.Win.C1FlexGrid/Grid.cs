@@ -267,23 +267,28 @@ namespace C1.Win.C1FlexGrid
             {
                 FinishEditing(true);
                 if (view != null) view.ListChanged -= OnListChanged;
+                DataTable was = view?.Table;
                 dataSource = value;
                 view = value as DataView ?? (value as DataTable)?.DefaultView;
                 if (view != null) view.ListChanged += OnListChanged;
-                BindColumns();
+                BindColumns(was);
                 RebuildRows();
                 bool any = rows.Count > rows.Fixed;
                 Select(any ? rows.Fixed : -1, any ? Math.Min(Math.Max(col, cols.Fixed), cols.Count - 1) : col, any ? rows.Fixed : -1, any ? Math.Min(Math.Max(col, cols.Fixed), cols.Count - 1) : col, false);
             }
         }
 
-        void BindColumns()
+        /// <summary>Bound to the table it was bound to, a column keeps its settings.</summary>
+        void BindColumns(DataTable was)
         {
             if (view == null) { foreach (Column c in cols) c.field = null; return; }
+            var kept = new Dictionary<string, Column>();
+            for (int i = cols.Fixed; i < cols.Count && was == view.Table; i++) if (cols[i].field != null) kept[cols[i].field] = cols[i];
             if (cols.Count > cols.Fixed) cols.RemoveRange(cols.Fixed, cols.Count - cols.Fixed);
             var list = new List<RowCol>();
+            Column k;
             foreach (DataColumn dc in view.Table.Columns)
-                list.Add(new Column { Name = dc.ColumnName, field = dc.ColumnName, DataType = dc.DataType });
+                list.Add(kept.TryGetValue(dc.ColumnName, out k) ? k : new Column { Name = dc.ColumnName, field = dc.ColumnName, DataType = dc.DataType });
             cols.InsertItems(cols.Count, list);
             if (rows.Count == 0 && rows.Fixed > 0) rows.Count = rows.Fixed;
             if (rows.Fixed > 0)

@@ -270,6 +270,26 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void APickTakenBackFromTheChosenListIsNotAdded()
+        {
+            FormItem win = PriceWithNorm("移除组成", "00010001", "10001");
+            BaseGrid details = win.m_PrjModule.m_prjRationDetailFoundation.TheGrid;
+            Answering(() => Click(details.UIElement.COMM_ADD), f =>
+            {
+                if (!(f is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)) return false;
+                BaseGrid manual = TheProgram.Field<WaterCost.Ixtator.Dialog.DlgInsertDetail.ManualSelect>(f, "manualCtrl").GridManual;
+                BaseGrid picked = TheProgram.Field<BaseGrid>(f, "m_SelectedGrid");
+                manual.Row = RowOf(manual, (int)WaterCost.Ixtator.Dialog.DlgInsertDetail.PrjManualCols.GljCode, "A0003");
+                typeof(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(manual, new object[] { EventArgs.Empty });
+                picked.Row = picked.Rows.Fixed;
+                picked.Col = picked.Cols["代号"].Index;
+                TheProgram.Field<Button>(f, "ButtonUnSel").PerformClick();
+                return Choose(f, "manualCtrl", "GridManual");
+            });
+            Assert.Equal("A0001=1.6,A0004=78.2", Details(win));
+        }
+
+        [Fact]
         public void FactorsScaleOnlyTheTickedKindsOfResources()
         {
             FormItem win = PriceWithNorm("系数", "00010002", "10002");
