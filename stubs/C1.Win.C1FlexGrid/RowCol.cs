@@ -23,7 +23,9 @@ namespace C1.Win.C1FlexGrid
         public object UserData { get; set; }
         public bool AllowMerging { get; set; }
         public bool AllowResizing { get; set; } = true;
-        public Type DataType { get; set; }
+        Type dataType;
+        /// <summary>As in the grid, the data type is kept in the element's own style, which it then has.</summary>
+        public Type DataType { get { return dataType; } set { dataType = value; if (value != null && style == null) style = new CellStyle(null, grid); } }
         public bool Visible { get { return visible; } set { visible = value; grid?.LayoutChanged(); } }
         public bool AllowEditing { get { return allowEditing; } set { allowEditing = value; Invalidate(); } }
         public string ComboList { get { return combo; } set { combo = value; Invalidate(); } }

@@ -171,6 +171,26 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void AnItemLineOfTheMaterialFormulaGreysItsColumnOfTheMaterialPrices()
+        {
+            FormItem item = TheProgram.OpenWindow("项目公式");
+            TheProgram.Answer(f =>
+            {
+                TheProgram.Field<TextBox>(f, "txtItemName").Text = "采保费率";
+                TheProgram.Field<Button>(f, "btnAdd").PerformClick();
+                TheProgram.Field<TextBox>(f, "txtPrice").Text = "OrderPrice";
+                TheProgram.Field<TextBox>(f, "txtItems").Text = "采保费率=2";
+                TheProgram.Field<Button>(f, "btnOK").PerformClick();
+            }, () => TheProgram.Field<Button>(item.ctrlProperty, "BEditFormula").PerformClick());
+            item.tabControl.SelectedIndex = 1;
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 2;
+            Application.DoEvents();
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMaterialCalControl, "m_Grid_Material");
+            Assert.Equal(System.Drawing.Color.Gray, grid.Cols["采保费率"].Style.BackColor);
+            item.Close();
+        }
+
+        [Fact]
         public void CalculateAllRepricesMachinesAndMixesAndReloadsThePage()
         {
             FormItem item = Open("计算全部", 4);
