@@ -147,6 +147,7 @@ namespace WaterCost.Ixtator
 
 		void BaseForm_Load(object sender, EventArgs e)
 		{
+			DrawCutLabels(this);
 
 			FormAndSetting setting = getFormAndSetting();
 
@@ -156,6 +157,21 @@ namespace WaterCost.Ixtator
 				return;
 
 			AllForms.Add(setting);
+		}
+
+		/// <summary>
+		/// Mono's Label leaves out a line of text taller than the label (its StringFormat has LineLimit)
+		/// where Windows draws it cut; the labels are sized for Windows' fonts, so the flag is cleared.
+		/// </summary>
+		static void DrawCutLabels(Control parent)
+		{
+			System.Reflection.FieldInfo format = typeof(Label).GetField("string_format", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
+			foreach (Control c in parent.Controls)
+			{
+				if (c is Label && format != null)
+					((StringFormat)format.GetValue(c)).FormatFlags &= ~StringFormatFlags.LineLimit;
+				DrawCutLabels(c);
+			}
 		}
 
 		/// <summary>
