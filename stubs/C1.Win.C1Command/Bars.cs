@@ -109,7 +109,7 @@ namespace C1.Win.C1Command
                     item.Click += (s, e) => cmd.Invoke();
                 }
                 Apply(item, link, inMenu);
-                EventHandler update = (s, e) => OnIdle.Later(item, () => Apply(item, link, inMenu));
+                EventHandler update = (s, e) => OnIdle.Show(item, () => Apply(item, link, inMenu));
                 cmd.StateChanged += update;
                 unsubscribe.Add(() => cmd.StateChanged -= update);
                 items.Add(item);
@@ -145,19 +145,30 @@ namespace C1.Win.C1Command
     }
 
     /// <summary>
-    /// Shows a command's changes on its items when the application idles, after the program's own Idle
-    /// handlers: a command switched off and on again in one pass then shows no change and redraws nothing.
+    /// Shows a command's changes on its items at once, but those made while the application idles after
+    /// the program's own Idle handlers: a command switched off and on again in one pass then shows no
+    /// change and redraws nothing.
     /// </summary>
     static class OnIdle
     {
         static readonly Dictionary<ToolStripItem, Action> pending = new Dictionary<ToolStripItem, Action>();
+        static bool inPass;
 
-        static OnIdle() { Application.Idle += Run; }
+        /// <summary>Called with the first command, before the program's Idle handlers are added.</summary>
+        internal static void Start()
+        {
+            Application.Idle += (s, e) => inPass = true;
+            Application.Idle += Run;
+        }
 
-        public static void Later(ToolStripItem item, Action apply) { pending[item] = apply; }
+        public static void Show(ToolStripItem item, Action apply)
+        {
+            if (inPass) pending[item] = apply; else apply();
+        }
 
         static void Run(object sender, EventArgs e)
         {
+            inPass = false;
             var apply = new List<Action>(pending.Values);
             pending.Clear();
             foreach (Action a in apply) a();

@@ -17,12 +17,14 @@ namespace C1.Win.C1Command
     [Flags]
     public enum ButtonLookFlags { Default = 0, Text = 1, Image = 2, TextAndImage = Text | Image }
 
-    /// <summary>An action shown by every link to it; a change of state shows in each when the application idles.</summary>
+    /// <summary>An action shown by every link to it; a change of state shows at once in each, or at the end of an idle pass.</summary>
     public class C1Command : Component
     {
         string text = "", toolTipText = "";
         Image image;
         bool enabled = true, visible = true, isChecked;
+
+        static C1Command() { OnIdle.Start(); }
 
         public event ClickEventHandler Click;
         /// <summary>Raised when Text, Image, Enabled, Visible, Checked or ToolTipText change.</summary>
@@ -122,7 +124,7 @@ namespace C1.Win.C1Command
         public CommandCollection Commands { get; } = new CommandCollection();
         /// <summary>The form or user control whose commands these are.</summary>
         public Control Owner { get; set; }
-        /// <summary>Kept only: every link shows its command's state when the application idles.</summary>
+        /// <summary>Kept only: a change of state made while the application idles shows at the end of that pass.</summary>
         public bool StateUpdateOnIdle { get; set; }
 
         /// <summary>Right-clicking the control opens the menu; null removes it.</summary>
