@@ -1098,9 +1098,11 @@ namespace C1.Win.C1FlexGrid
 
         protected override void OnDoubleClick(EventArgs e)
         {
-            base.OnDoubleClick(e);
             int r, c;
-            HitTest(PointToClient(MousePosition), out r, out c);
+            Point p = PointToClient(MousePosition);
+            HitTest(p, out r, out c);
+            if (r < 0 && ClientRectangle.Contains(p)) return;   // on the empty area, off the cells
+            base.OnDoubleClick(e);
             if (r == row && c == col && editor == null && ContainsFocus && !IsBoolCell(r, c, r >= 0 && c >= 0 ? GetData(r, c) : null))
                 StartEditing(r, c, null, false);
         }

@@ -270,7 +270,7 @@ namespace WaterCost.Tests
         }
 
         [Fact]
-        public void APickTakenBackFromTheChosenListIsNotAdded()
+        public void APickTakenBackIsNotAddedNorPickedAgainByADoubleClickOffTheList()
         {
             FormItem win = PriceWithNorm("移除组成", "00010001", "10001");
             BaseGrid details = win.m_PrjModule.m_prjRationDetailFoundation.TheGrid;
@@ -284,6 +284,11 @@ namespace WaterCost.Tests
                 picked.Row = picked.Rows.Fixed;
                 picked.Col = picked.Cols["代号"].Index;
                 TheProgram.Field<Button>(f, "ButtonUnSel").PerformClick();
+                System.Drawing.Rectangle last = manual.GetCellRect(manual.Rows.Count - 1, manual.ColFixed);
+                System.Drawing.Point was = Cursor.Position;
+                Cursor.Position = manual.PointToScreen(new System.Drawing.Point(last.Left + 4, last.Bottom + 4));
+                typeof(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(manual, new object[] { EventArgs.Empty });
+                Cursor.Position = was;
                 return Choose(f, "manualCtrl", "GridManual");
             });
             Assert.Equal("A0001=1.6,A0004=78.2", Details(win));
