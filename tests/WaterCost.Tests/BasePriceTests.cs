@@ -22,7 +22,7 @@ namespace WaterCost.Tests
             return item;
         }
 
-        /// <summary>Runs action; when it opens DlgInsertDetail, double-clicks the rows of the page's grid
+        /// <summary>Runs action; when it opens DlgInsertDetail, double-clicks (the pointer on them) the rows of the page's grid
         /// (ctrl: manualCtrl/materialCtrl/machineCtrl, grid: its property) whose code is in codes, then 确定.</summary>
         static void Pick(string ctrl, string grid, Action action, params string[] codes)
         {
@@ -34,6 +34,8 @@ namespace WaterCost.Tests
                 foreach (string code in codes)
                 {
                     source.Row = FindRow(source, code);
+                    System.Drawing.Rectangle rc = source.GetCellRect(source.Row, source.ColFixed, true);
+                    Cursor.Position = source.PointToScreen(new System.Drawing.Point(rc.Left + 2, rc.Top + rc.Height / 2));
                     source.GetType().GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(source, new object[] { EventArgs.Empty });
                 }
                 dlg.GetType().GetMethod("ButtonOk_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(dlg, new object[] { null, EventArgs.Empty });

@@ -74,7 +74,7 @@ namespace WaterCost.Tests
             return win;
         }
 
-        /// <summary>Picks the rows showing the codes in 选择组成's page (ctrl: its field, grid: that page's grid) by double-clicks, then 确定.</summary>
+        /// <summary>Picks the rows showing the codes in 选择组成's page (ctrl: its field, grid: that page's grid) by double-clicks with the pointer on them, then 确定.</summary>
         static bool Choose(Form f, string ctrl, string grid, params string[] codes)
         {
             if (!(f is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)) return false;
@@ -88,6 +88,8 @@ namespace WaterCost.Tests
                     for (int c = 0; c < source.Cols.Count; c++)
                         if (code == Convert.ToString(source[r, c])) { source.Row = r; break; }
                 if (source.Row < 0) throw new InvalidOperationException(code + " is not offered");
+                System.Drawing.Rectangle rc = source.GetCellRect(source.Row, source.ColFixed, true);
+                Cursor.Position = source.PointToScreen(new System.Drawing.Point(rc.Left + 2, rc.Top + rc.Height / 2));
                 source.GetType().GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(source, new object[] { EventArgs.Empty });
             }
             ((Button)f.Controls.Find("ButtonOk", true)[0]).PerformClick();
@@ -280,15 +282,15 @@ namespace WaterCost.Tests
                 BaseGrid manual = TheProgram.Field<WaterCost.Ixtator.Dialog.DlgInsertDetail.ManualSelect>(f, "manualCtrl").GridManual;
                 BaseGrid picked = TheProgram.Field<BaseGrid>(f, "m_SelectedGrid");
                 manual.Row = RowOf(manual, (int)WaterCost.Ixtator.Dialog.DlgInsertDetail.PrjManualCols.GljCode, "A0003");
+                System.Drawing.Rectangle rc = manual.GetCellRect(manual.Row, manual.ColFixed, true);
+                Cursor.Position = manual.PointToScreen(new System.Drawing.Point(rc.Left + 2, rc.Top + rc.Height / 2));
                 typeof(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(manual, new object[] { EventArgs.Empty });
                 picked.Row = picked.Rows.Fixed;
                 picked.Col = picked.Cols["代号"].Index;
                 TheProgram.Field<Button>(f, "ButtonUnSel").PerformClick();
                 System.Drawing.Rectangle last = manual.GetCellRect(manual.Rows.Count - 1, manual.ColFixed);
-                System.Drawing.Point was = Cursor.Position;
                 Cursor.Position = manual.PointToScreen(new System.Drawing.Point(last.Left + 4, last.Bottom + 4));
                 typeof(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(manual, new object[] { EventArgs.Empty });
-                Cursor.Position = was;
                 return Choose(f, "manualCtrl", "GridManual");
             });
             Assert.Equal("A0001=1.6,A0004=78.2", Details(win));
