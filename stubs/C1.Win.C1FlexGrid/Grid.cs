@@ -267,23 +267,28 @@ namespace C1.Win.C1FlexGrid
             {
                 FinishEditing(true);
                 if (view != null) view.ListChanged -= OnListChanged;
+                DataTable was = view?.Table;
                 dataSource = value;
                 view = value as DataView ?? (value as DataTable)?.DefaultView;
                 if (view != null) view.ListChanged += OnListChanged;
-                BindColumns();
+                BindColumns(was);
                 RebuildRows();
                 bool any = rows.Count > rows.Fixed;
                 Select(any ? rows.Fixed : -1, any ? Math.Min(Math.Max(col, cols.Fixed), cols.Count - 1) : col, any ? rows.Fixed : -1, any ? Math.Min(Math.Max(col, cols.Fixed), cols.Count - 1) : col, false);
             }
         }
 
-        void BindColumns()
+        /// <summary>Bound to the table it was bound to, a column keeps its settings.</summary>
+        void BindColumns(DataTable was)
         {
             if (view == null) { foreach (Column c in cols) c.field = null; return; }
+            var kept = new Dictionary<string, Column>();
+            for (int i = cols.Fixed; i < cols.Count && was == view.Table; i++) if (cols[i].field != null) kept[cols[i].field] = cols[i];
             if (cols.Count > cols.Fixed) cols.RemoveRange(cols.Fixed, cols.Count - cols.Fixed);
             var list = new List<RowCol>();
+            Column k;
             foreach (DataColumn dc in view.Table.Columns)
-                list.Add(new Column { Name = dc.ColumnName, field = dc.ColumnName, DataType = dc.DataType });
+                list.Add(kept.TryGetValue(dc.ColumnName, out k) ? k : new Column { Name = dc.ColumnName, field = dc.ColumnName, DataType = dc.DataType });
             cols.InsertItems(cols.Count, list);
             if (rows.Count == 0 && rows.Fixed > 0) rows.Count = rows.Fixed;
             if (rows.Fixed > 0)
@@ -612,13 +617,13 @@ namespace C1.Win.C1FlexGrid
             if (clip.Width <= 0 || clip.Height <= 0) return;
             var state = g.Save();
             g.SetClip(clip);
-            for (int r = r0; r < r1; r++)
+            for (int r = r0; r < r1 && Fits(r, c0); r++)
             {
                 if (rowTop[r + 1] == rowTop[r]) continue;
                 Rectangle rr = CellRect(r, c0);
                 if (rr.Bottom <= clip.Top) continue;
                 if (rr.Top >= clip.Bottom) break;
-                for (int c = c0; c < c1; c++)
+                for (int c = c0; c < c1 && Fits(r, c); c++)
                 {
                     if (colLeft[c + 1] == colLeft[c]) continue;
                     Rectangle rc = CellRect(r, c);
@@ -638,6 +643,9 @@ namespace C1.Win.C1FlexGrid
             }
             g.Restore(state);
         }
+
+        /// <summary>False once an owner-draw handler has changed the rows or columns under the paint; the repaint that the change asked for follows.</summary>
+        bool Fits(int r, int c) { return r < rows.Count && c < cols.Count && rowTop.Length == rows.Count + 1 && colLeft.Length == cols.Count + 1; }
 
         /// <summary>Fixed cells with equal text merge across a row that allows merging, else down a column that does.</summary>
         void Merged(int r, int c, out int r1, out int c1, out int r2, out int c2)
@@ -698,6 +706,7 @@ namespace C1.Win.C1FlexGrid
                 var e = new OwnerDrawCellEventArgs(r, c, text, st);
                 OwnerDrawCell(this, e);
                 text = e.Text ?? ""; img = e.Image; st = e.Style ?? st;
+                if (!Fits(r, c)) return;
             }
             using (var b = new SolidBrush(st.BackColor)) g.FillRectangle(b, rc);
             Rectangle inner = Rectangle.FromLTRB(rc.Left + 2, rc.Top + 1, rc.Right - 2, rc.Bottom - 1);
@@ -1092,9 +1101,11 @@ namespace C1.Win.C1FlexGrid
 
         protected override void OnDoubleClick(EventArgs e)
         {
-            base.OnDoubleClick(e);
             int r, c;
-            HitTest(PointToClient(MousePosition), out r, out c);
+            Point p = PointToClient(MousePosition);
+            HitTest(p, out r, out c);
+            if (r < 0 && ClientRectangle.Contains(p)) return;   // on the empty area, off the cells
+            base.OnDoubleClick(e);
             if (r == row && c == col && editor == null && ContainsFocus && !IsBoolCell(r, c, r >= 0 && c >= 0 ? GetData(r, c) : null))
                 StartEditing(r, c, null, false);
         }

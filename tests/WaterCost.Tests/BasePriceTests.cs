@@ -24,7 +24,7 @@ namespace WaterCost.Tests
             return item;
         }
 
-        /// <summary>Runs action; when it opens DlgInsertDetail, double-clicks the rows of the page's grid
+        /// <summary>Runs action; when it opens DlgInsertDetail, double-clicks (the pointer on them) the rows of the page's grid
         /// (ctrl: manualCtrl/materialCtrl/machineCtrl, grid: its property) whose code is in codes, then 确定.</summary>
         static void Pick(string ctrl, string grid, Action action, params string[] codes)
         {
@@ -36,6 +36,8 @@ namespace WaterCost.Tests
                 foreach (string code in codes)
                 {
                     source.Row = FindRow(source, code);
+                    System.Drawing.Rectangle rc = source.GetCellRect(source.Row, source.ColFixed, true);
+                    Cursor.Position = source.PointToScreen(new System.Drawing.Point(rc.Left + 2, rc.Top + rc.Height / 2));
                     source.GetType().GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(source, new object[] { EventArgs.Empty });
                 }
                 dlg.GetType().GetMethod("ButtonOk_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(dlg, new object[] { null, EventArgs.Empty });
@@ -169,6 +171,26 @@ namespace WaterCost.Tests
             Add(b.SBDriveFeeControl, "m_Grid_SBDriveFee", 0);
             Assert.Equal("CV1004,JV0001,C06SSL001,CHNT0003,1", Query(item, "SELECT CONCAT_WS(',', (SELECT MAX(GljCode) FROM PriceMaterial WHERE GljCode LIKE 'CV%'), "
                 + "(SELECT MAX(GljCode) FROM PriceMachine), (SELECT MAX(GljCode) FROM PriceMaterial WHERE GljCode LIKE 'C06SSL%'), (SELECT MAX(AssortCode) FROM PriceAssort), (SELECT COUNT(*) FROM PriceFeeForSBDrive))"));
+            item.Close();
+        }
+
+        [Fact]
+        public void AnItemLineOfTheMaterialFormulaGreysItsColumnOfTheMaterialPrices()
+        {
+            FormItem item = TheProgram.OpenWindow("项目公式");
+            TheProgram.Answer(f =>
+            {
+                TheProgram.Field<TextBox>(f, "txtItemName").Text = "采保费率";
+                TheProgram.Field<Button>(f, "btnAdd").PerformClick();
+                TheProgram.Field<TextBox>(f, "txtPrice").Text = "OrderPrice";
+                TheProgram.Field<TextBox>(f, "txtItems").Text = "采保费率=2";
+                TheProgram.Field<Button>(f, "btnOK").PerformClick();
+            }, () => TheProgram.Field<Button>(item.ctrlProperty, "BEditFormula").PerformClick());
+            item.tabControl.SelectedIndex = 1;
+            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 2;
+            Application.DoEvents();
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMaterialCalControl, "m_Grid_Material");
+            Assert.Equal(System.Drawing.Color.Gray, grid.Cols["采保费率"].Style.BackColor);
             item.Close();
         }
 
