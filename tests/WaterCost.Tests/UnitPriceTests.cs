@@ -265,7 +265,7 @@ namespace WaterCost.Tests
         {
             FormItem win = PriceWithNorm("移除组成", "00010001", "10001");
             BaseGrid details = win.m_PrjModule.m_prjRationDetailFoundation.TheGrid;
-            Answering(() => Click(details.UIElement.COMM_ADD), f =>
+            TheProgram.Answer(() => Click(details.UIElement.COMM_ADD), f =>
             {
                 if (!(f is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)) return false;
                 BaseGrid manual = TheProgram.Field<WaterCost.Ixtator.Dialog.DlgInsertDetail.ManualSelect>(f, "manualCtrl").GridManual;
