@@ -31,26 +31,6 @@ namespace WaterCost.Tests
             TheProgram.Click(TheProgram.Field<C1Command>(item, "ITEM_Func_Current"));
         }
 
-        /// <summary>Runs action; when it opens DlgInsertDetail, double-clicks the rows of the page's grid
-        /// (ctrl: manualCtrl/materialCtrl/machineCtrl, grid: its property) whose code is in codes, then 确定;
-        /// message boxes are answered with answer.</summary>
-        static void Pick(string ctrl, string grid, Action action, DialogResult answer, params string[] codes)
-        {
-            TheProgram.Answer(action, dlg =>
-            {
-                if (!(dlg is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)) return false;
-                object page = TheProgram.Field<object>(dlg, ctrl);
-                BaseGrid source = (BaseGrid)page.GetType().GetProperty(grid).GetValue(page, null);
-                foreach (string code in codes)
-                {
-                    source.Row = Row(source, -1, code);
-                    source.GetType().GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(source, new object[] { EventArgs.Empty });
-                }
-                dlg.GetType().GetMethod("ButtonOk_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(dlg, new object[] { null, EventArgs.Empty });
-                return true;
-            }, answer, DialogResult.Cancel, false);
-        }
-
         /// <summary>The row whose column col (after the fixed columns; -1: any column) shows text.</summary>
         static int Row(BaseGrid grid, int col, string text)
         {
@@ -98,9 +78,9 @@ namespace WaterCost.Tests
             GridPages.Click(machines, machines.UIElement.COMM_ADD, machines.Rows.Count - 1);
             string code = Convert.ToString(machines[machines.Row, machines.ColFixed + PrjMachineMainCols.ColGLjCode]);
             // Parts picked from the dialog come one each, in the first class.
-            Pick("manualCtrl", "GridManual", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "A0002");
+            BasePriceTests.Pick("manualCtrl", "GridManual", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "A0002");
             Assert.Equal("6.6100,6.6100", Query(item, "SELECT CONCAT_WS(',', OneTotol, Price) FROM PriceMachine WHERE GljCode = '" + code + "'"));
-            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "C00006");
+            BasePriceTests.Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "C00006");
             Assert.Equal("11.1100,11.1100", Query(item, "SELECT CONCAT_WS(',', OneTotol, Price) FROM PriceMachine WHERE GljCode = '" + code + "'"));
             CalculateCurrent(item);
             Assert.Equal("11.1100,0.0000,11.1100", Query(item, "SELECT CONCAT_WS(',', OneTotol, TwoTotol, Price) FROM PriceMachine WHERE GljCode = '" + code + "'"));
@@ -131,7 +111,7 @@ namespace WaterCost.Tests
             BaseGrid machines = Machines(item, "动力机械");
             BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
             machines.Row = Row(machines, PrjMachineMainCols.ColGLjCode, "J4001");
-            Pick("machineCtrl", "MachineGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "J4002");
+            BasePriceTests.Pick("machineCtrl", "MachineGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "J4002");
             int row = Row(parts, PrjMachineDetailCols.ColDetailCode, "J4002");
             TheProgram.Edit(parts, row, parts.ColFixed + PrjMachineDetailCols.ColNewAmount, "2");
             parts.Row = Row(parts, PrjMachineDetailCols.ColDetailCode, "J4002");
@@ -148,7 +128,7 @@ namespace WaterCost.Tests
             BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
             machines.Row = Row(machines, PrjMachineMainCols.ColGLjCode, "J1001");
             parts.Row = Row(parts, PrjMachineDetailCols.ColDetailCode, "A0003");
-            Pick("manualCtrl", "GridManual", () => TheProgram.Press(Bar(parts), "替换"), DialogResult.No, "A0001");
+            BasePriceTests.Pick("manualCtrl", "GridManual", () => TheProgram.Press(Bar(parts), "替换"), DialogResult.No, "A0001");
             Assert.Equal("A0001,C00006,J9001", Query(item, "SELECT DetailCode FROM PriceMachineDetail WHERE GljCode = 'J1001' ORDER BY DetailCode"));
             CalculateCurrent(item);
             // The replacement comes in the first class: 35.6 + 2.7 × 7.11, second class 14.9 × 4.5.
@@ -162,12 +142,12 @@ namespace WaterCost.Tests
             BaseGrid mixes = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PAssortCtrl, "m_GridMain");
             BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PAssortCtrl, "m_GridDetail");
             parts.Row = Row(parts, Business.PrjAssort.PrjAssortDetailCols.DetailCode, "C00003");
-            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_REPLACE), DialogResult.No, "C00005");
+            BasePriceTests.Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_REPLACE), DialogResult.No, "C00005");
             CalculateCurrent(item);
             // CHNT0001: 0.5 m3 of 砂 at 60 becomes 块石 at 50.
             Assert.Equal("147.9550", Query(item, "SELECT Price FROM PriceAssort WHERE AssortCode = 'CHNT0001'"));
             GridPages.Click(mixes, mixes.UIElement.COMM_ADD, mixes.Rows.Count - 1);
-            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "C00001", "C00004");
+            BasePriceTests.Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "C00001", "C00004");
             TheProgram.Edit(parts, Row(parts, Business.PrjAssort.PrjAssortDetailCols.DetailCode, "C00001"), parts.ColFixed + Business.PrjAssort.PrjAssortDetailCols.NewAmount, "350");
             TheProgram.Edit(parts, Row(parts, Business.PrjAssort.PrjAssortDetailCols.DetailCode, "C00004"), parts.ColFixed + Business.PrjAssort.PrjAssortDetailCols.NewAmount, "0.9");
             // 350 kg of 水泥 at 300 per t, 0.9 m3 of 碎石 at 55.

@@ -25,8 +25,9 @@ namespace WaterCost.Tests
         }
 
         /// <summary>Runs action; when it opens DlgInsertDetail, double-clicks (the pointer on them) the rows of the page's grid
-        /// (ctrl: manualCtrl/materialCtrl/machineCtrl, grid: its property) whose code is in codes, then 确定.</summary>
-        static void Pick(string ctrl, string grid, Action action, params string[] codes)
+        /// (ctrl: manualCtrl/materialCtrl/machineCtrl, grid: its property) whose code is in codes, then 确定;
+        /// message boxes are answered with answer.</summary>
+        internal static void Pick(string ctrl, string grid, Action action, DialogResult answer, params string[] codes)
         {
             TheProgram.Answer(action, dlg =>
             {
@@ -42,7 +43,7 @@ namespace WaterCost.Tests
                 }
                 dlg.GetType().GetMethod("ButtonOk_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(dlg, new object[] { null, EventArgs.Empty });
                 return true;
-            }, DialogResult.OK, DialogResult.Cancel, false);
+            }, answer, DialogResult.Cancel, false);
         }
 
         static int FindRow(BaseGrid grid, string text)
@@ -124,7 +125,7 @@ namespace WaterCost.Tests
             tree.Row = tree.Rows.Fixed;
             SetParameter(TheProgram.Field<BaseGrid>(page, "m_SPar_grid"), "_MachineRepareFee", "0.05");
             BaseGrid pumps = TheProgram.Field<BaseGrid>(page, "m_SMachine_grid");
-            Pick("machineCtrl", "MachineGrid", () => TheProgram.Click(pumps.UIElement.COMM_ADD), "J4002");
+            Pick("machineCtrl", "MachineGrid", () => TheProgram.Click(pumps.UIElement.COMM_ADD), DialogResult.OK, "J4002");
             TheProgram.Edit(pumps, pumps.Rows.Fixed, pumps.ColFixed + Business.PrjDfShui.PrjDMachineCalCols.ColNumberGG, "22");
             Assert.Equal("18.7360,22.0000,1.2071", Query(item, "SELECT GROUP_CONCAT(FldEle_Num ORDER BY FldEle_ID) FROM PriceMaterialDFSParMain WHERE FldEle_SPell IN ('_BengMachineFee', '_BengNum', '_WaterFee')"));
             Assert.Equal("1.2071", Query(item, "SELECT Price FROM PriceMaterialDFS WHERE GljCode = 'C110030'"));
@@ -385,7 +386,7 @@ namespace WaterCost.Tests
             BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
             machines.Row = machines.Rows.Fixed + 1;
             Assert.Equal("A0003,C00006,J9001", Shown(parts, Business.PrjMachine.PrjMachineDetailCols.ColDetailCode));
-            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), "C00003");
+            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "C00003");
             int row = GridPages.RowOf(parts, Business.PrjMachine.PrjMachineDetailCols.ColDetailCode, "C00003");
             TheProgram.Edit(parts, row, parts.ColFixed + Business.PrjMachine.PrjMachineDetailCols.ColNewAmount, "2");
             // Each fee class is summed from the parts: first class 19 + 2 × 60 (a picked part comes in the first), second class 61.188.
@@ -401,7 +402,7 @@ namespace WaterCost.Tests
             BaseGrid machines = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
             BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
             machines.Row = machines.Rows.Fixed + 1;
-            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), "C00001");
+            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "C00001");
             // 水泥 is 300 / 300 per t
             Assert.Equal("kg 0.3000 0.3000", Query(item, "SELECT CONCAT_WS(' ', Unit, Price, LimitPrice) FROM PriceMachineDetail WHERE GljCode = 'J1002' AND DetailCode = 'C00001'"));
             item.Close();
