@@ -110,28 +110,11 @@ Public Class ReportTests
     End Function
 
 #Region "reports 1.1–2.8, on a project holding one unit price of each kind, used in the estimate lists, the annual investment and the money flow"
-    Const Seed As String = "INSERT INTO ProjRation (RationID, RationCode, Name, Unit) VALUES (1, '10001', '人工挖土方', '100m3');
-INSERT INTO ProjRationDetail (RationID, GljCode, Unit, Price, NewAmount, GljSort) VALUES (1, 'A0003', '工时', 5.62, 200, 1), (1, 'C00001', 't', 300, 2, 2), (1, 'J1001', '台时', 117.824, 3, 4);
-INSERT INTO ProjPrice (PriceID, PriceCode, Name, Unit, Price, FeeSortID, PriceSort) VALUES (1, 'J001', '土方开挖', '100m3', 2582.8, 1, 1), (2, 'I001', '水轮机安装', '台', 2582.8, 2, 2);
-INSERT INTO ProjPriceAndRation (PriceID, RationID, Amount) VALUES (1, 1, 1), (2, 1, 1);
-DELETE FROM ProjTable WHERE TreeCode = '00010001';
-INSERT INTO ProjTable (SortID, TreeCode, Code, Name, Unit, Amount, PriceID, PriceCode, Price, Total, TypeName, FixturePrice, FixtureTotal) VALUES
-  (1, '00010001', '1', '坝基开挖', 'm3', 1000, 1, 'J001', 25.83, 25830, 1, 0, 0), (2, '00010001', '1', '水轮机', '台', 2, 2, 'I001', 2582.8, 5165.6, 0, 80000, 160000),
-  (3, '00010001', '1', '弧形闸门', 't', 50, 2, 'I001', 2582.8, 129140, 0, 12000, 600000), (4, '00010001', '1', '导流洞', 'm', 300, 1, 'J001', 25.83, 7749, 1, 0, 0),
-  (5, '00010001', '1', '工程建设监理费', '元', 1, -1, NULL, 0, 88000, 0, 0, 0);
-UPDATE ProjTableSort SET SortTotal = CASE SortID WHEN 1 THEN 25830 WHEN 2 THEN 5165.6 WHEN 3 THEN 129140 WHEN 4 THEN 7749 ELSE 88000 END,
-  SortFixtureTotal = CASE SortID WHEN 2 THEN 160000 WHEN 3 THEN 600000 ELSE 0 END;
-INSERT INTO ProjTableYear (SortID, TreeID, TreeCode, Code, Name, TotalMoney, YP1) VALUES (1, 1, '0001', '一', '主体建筑工程', 25830, 25830);
-UPDATE PrjMoneyFinal SET Total = 1015884.6, YP1 = 1015884.6 WHERE TreeID = 1;
-INSERT INTO ProjMoneyFlowdetail (SortID, TreeID, TreeCode, MoneySort, Code, Name, TotalMoney, YP1) VALUES (1, 1, '0001', 1, '一', '建筑工程', 25830, 25830);
-UPDATE PriceMaterial SET OrderPrice = 280, driveSortFee = 20 WHERE GljCode = 'C00001';
-UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'"
-
     Private Shared filled As PrjModule
 
     Private Shared ReadOnly Property Estimate As PrjModule
         Get
-            If filled Is Nothing Then filled = Project("报表工程", Seed.Split(";"c))
+            If filled Is Nothing Then filled = Project("报表工程", ReportPageTests.Seed.Split(";"c))
             Return filled
         End Get
     End Property

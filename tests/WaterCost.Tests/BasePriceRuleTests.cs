@@ -1,31 +1,17 @@
 using System;
 using System.Data;
-using System.Reflection;
 using System.Windows.Forms;
 using Business.PrjMachine;
 using C1.Win.C1Command;
 using WaterCost.Ixtator;
 using Xunit;
+using static WaterCost.Tests.BasePriceTests;
 
 namespace WaterCost.Tests
 {
     /// <summary>基础价格's machines, sand and gravel and mixes: what the pages compute and what 计算当前 computes agree.</summary>
     public class BasePriceRuleTests
     {
-        /// <summary>A new project's window on 基础价格 with the sub-tab at index shown.</summary>
-        static FormItem Open(string name, int index)
-        {
-            FormItem item = TheProgram.OpenWindow(name);
-            item.tabControl.SelectedIndex = 1;
-            item.ctrlBasePrice.CrownBasePrice.SelectedIndex = index;
-            return item;
-        }
-
-        static string Query(FormItem item, string sql)
-        {
-            return GridPages.Column(item.m_PrjModule, sql);
-        }
-
         static void CalculateCurrent(FormItem item)
         {
             TheProgram.Click(TheProgram.Field<C1Command>(item, "ITEM_Func_Current"));
@@ -78,9 +64,9 @@ namespace WaterCost.Tests
             GridPages.Click(machines, machines.UIElement.COMM_ADD, machines.Rows.Count - 1);
             string code = Convert.ToString(machines[machines.Row, machines.ColFixed + PrjMachineMainCols.ColGLjCode]);
             // Parts picked from the dialog come one each, in the first class.
-            BasePriceTests.Pick("manualCtrl", "GridManual", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "A0002");
+            Pick("manualCtrl", "GridManual", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "A0002");
             Assert.Equal("6.6100,6.6100", Query(item, "SELECT CONCAT_WS(',', OneTotol, Price) FROM PriceMachine WHERE GljCode = '" + code + "'"));
-            BasePriceTests.Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "C00006");
+            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "C00006");
             Assert.Equal("11.1100,11.1100", Query(item, "SELECT CONCAT_WS(',', OneTotol, Price) FROM PriceMachine WHERE GljCode = '" + code + "'"));
             CalculateCurrent(item);
             Assert.Equal("11.1100,0.0000,11.1100", Query(item, "SELECT CONCAT_WS(',', OneTotol, TwoTotol, Price) FROM PriceMachine WHERE GljCode = '" + code + "'"));
@@ -111,7 +97,7 @@ namespace WaterCost.Tests
             BaseGrid machines = Machines(item, "动力机械");
             BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
             machines.Row = Row(machines, PrjMachineMainCols.ColGLjCode, "J4001");
-            BasePriceTests.Pick("machineCtrl", "MachineGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "J4002");
+            Pick("machineCtrl", "MachineGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "J4002");
             int row = Row(parts, PrjMachineDetailCols.ColDetailCode, "J4002");
             TheProgram.Edit(parts, row, parts.ColFixed + PrjMachineDetailCols.ColNewAmount, "2");
             parts.Row = Row(parts, PrjMachineDetailCols.ColDetailCode, "J4002");
@@ -128,7 +114,7 @@ namespace WaterCost.Tests
             BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
             machines.Row = Row(machines, PrjMachineMainCols.ColGLjCode, "J1001");
             parts.Row = Row(parts, PrjMachineDetailCols.ColDetailCode, "A0003");
-            BasePriceTests.Pick("manualCtrl", "GridManual", () => TheProgram.Press(Bar(parts), "替换"), DialogResult.No, "A0001");
+            Pick("manualCtrl", "GridManual", () => TheProgram.Press(Bar(parts), "替换"), DialogResult.No, "A0001");
             Assert.Equal("A0001,C00006,J9001", Query(item, "SELECT DetailCode FROM PriceMachineDetail WHERE GljCode = 'J1001' ORDER BY DetailCode"));
             CalculateCurrent(item);
             // The replacement comes in the first class: 35.6 + 2.7 × 7.11, second class 14.9 × 4.5.
@@ -142,12 +128,12 @@ namespace WaterCost.Tests
             BaseGrid mixes = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PAssortCtrl, "m_GridMain");
             BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PAssortCtrl, "m_GridDetail");
             parts.Row = Row(parts, Business.PrjAssort.PrjAssortDetailCols.DetailCode, "C00003");
-            BasePriceTests.Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_REPLACE), DialogResult.No, "C00005");
+            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_REPLACE), DialogResult.No, "C00005");
             CalculateCurrent(item);
             // CHNT0001: 0.5 m3 of 砂 at 60 becomes 块石 at 50.
             Assert.Equal("147.9550", Query(item, "SELECT Price FROM PriceAssort WHERE AssortCode = 'CHNT0001'"));
             GridPages.Click(mixes, mixes.UIElement.COMM_ADD, mixes.Rows.Count - 1);
-            BasePriceTests.Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "C00001", "C00004");
+            Pick("materialCtrl", "MaterialGrid", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, "C00001", "C00004");
             TheProgram.Edit(parts, Row(parts, Business.PrjAssort.PrjAssortDetailCols.DetailCode, "C00001"), parts.ColFixed + Business.PrjAssort.PrjAssortDetailCols.NewAmount, "350");
             TheProgram.Edit(parts, Row(parts, Business.PrjAssort.PrjAssortDetailCols.DetailCode, "C00004"), parts.ColFixed + Business.PrjAssort.PrjAssortDetailCols.NewAmount, "0.9");
             // 350 kg of 水泥 at 300 per t, 0.9 m3 of 碎石 at 55.

@@ -16,7 +16,7 @@ namespace WaterCost.Tests
     public class BasePriceTests
     {
         /// <summary>A new project's window on 基础价格 with the sub-tab at index shown.</summary>
-        static FormItem Open(string name, int index)
+        internal static FormItem Open(string name, int index)
         {
             FormItem item = TheProgram.OpenWindow(name);
             item.tabControl.SelectedIndex = 1;
@@ -54,7 +54,7 @@ namespace WaterCost.Tests
             throw new InvalidOperationException(text + " is not offered");
         }
 
-        static string Query(FormItem item, string sql)
+        internal static string Query(FormItem item, string sql)
         {
             return GridPages.Column(item.m_PrjModule, sql);
         }

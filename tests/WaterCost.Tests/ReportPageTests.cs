@@ -21,7 +21,8 @@ namespace WaterCost.Tests
     /// </summary>
     public class ReportPageTests
     {
-        const string Seed = @"INSERT INTO ProjRation (RationID, RationCode, Name, Unit) VALUES (1, '10001', '人工挖土方', '100m3');
+        /// <summary>The project's data, statements apart by ';' (the report tests of ReportPlugin fill their project with it too).</summary>
+        public const string Seed = @"INSERT INTO ProjRation (RationID, RationCode, Name, Unit) VALUES (1, '10001', '人工挖土方', '100m3');
 INSERT INTO ProjRationDetail (RationID, GljCode, Unit, Price, NewAmount, GljSort) VALUES (1, 'A0003', '工时', 5.62, 200, 1), (1, 'C00001', 't', 300, 2, 2), (1, 'J1001', '台时', 117.824, 3, 4);
 INSERT INTO ProjPrice (PriceID, PriceCode, Name, Unit, Price, FeeSortID, PriceSort) VALUES (1, 'J001', '土方开挖', '100m3', 2582.8, 1, 1), (2, 'I001', '水轮机安装', '台', 2582.8, 2, 2);
 INSERT INTO ProjPriceAndRation (PriceID, RationID, Amount) VALUES (1, 1, 1), (2, 1, 1);
