@@ -317,6 +317,20 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void TheTopRowOfAListIsGivenNoSibling()
+        {
+            FormItem win = TheProgram.OpenWindow("首行同级");
+            try
+            {
+                BaseTree grid = Fundation(win);
+                Pick(grid, grid.Rows.Fixed);
+                TheProgram.Answer(DialogResult.OK, () => TheProgram.Press((ToolStrip)grid.UserData4, "同级插入"));
+                Assert.Equal(0L, System.Convert.ToInt64(Scalar(win, "SELECT COUNT(*) FROM ProjTable WHERE SortID = 1 AND TreeCode = '0002'")));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
         public void ACommandSwitchedOffAndOnInOneIdlePassRedrawsNoToolBar()
         {
             FormItem win = TheProgram.OpenWindow("空闲重画");

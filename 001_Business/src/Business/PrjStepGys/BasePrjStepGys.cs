@@ -1431,11 +1431,6 @@ namespace Business.PrjStepGys
 				}
 				else
 				{
-					TheGrid.UIElement.COMM_DELETE.Enabled=true;
-					TheGrid.UIElement.COMM_TREE_INSERTBROTHER.Enabled=true;
-					TheGrid.UIElement.COMM_SUM.Enabled=true;
-					TheGrid.UIElement.COMM_DRIVE_FEE.Enabled=true;
-					TheGrid.UIElement.COMM_INSTFEE.Enabled=true;
 					TheGrid.UIElement.COMM_TREE_UPGRADE.Enabled=true;
 					TheGrid.UIElement.COMM_TREE_INSERTSUBST.Enabled=true;
 					TheGrid.UIElement.COMM_TREE_DEGRADE.Enabled=true;
