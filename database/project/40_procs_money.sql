@@ -50,6 +50,12 @@ BEGIN
   YP11 = ROUND(TotalMoney * Y11 / 100, 4), YP12 = ROUND(TotalMoney * Y12 / 100, 4), YP13 = ROUND(TotalMoney * Y13 / 100, 4), YP14 = ROUND(TotalMoney * Y14 / 100, 4), YP15 = ROUND(TotalMoney * Y15 / 100, 4),
   YP16 = ROUND(TotalMoney * Y16 / 100, 4), YP17 = ROUND(TotalMoney * Y17 / 100, 4), YP18 = ROUND(TotalMoney * Y18 / 100, 4), YP19 = ROUND(TotalMoney * Y19 / 100, 4), YP20 = ROUND(TotalMoney * Y20 / 100, 4),
   YP21 = ROUND(TotalMoney * Y21 / 100, 4), YP22 = ROUND(TotalMoney * Y22 / 100, 4), YP23 = ROUND(TotalMoney * Y23 / 100, 4), YP24 = ROUND(TotalMoney * Y24 / 100, 4), YP25 = ROUND(TotalMoney * Y25 / 100, 4);
+  UPDATE ProjTableYear p JOIN (
+    SELECT a.TreeID, SUM(c.YP1) AS YP1, SUM(c.YP2) AS YP2, SUM(c.YP3) AS YP3, SUM(c.YP4) AS YP4, SUM(c.YP5) AS YP5, SUM(c.YP6) AS YP6, SUM(c.YP7) AS YP7, SUM(c.YP8) AS YP8, SUM(c.YP9) AS YP9, SUM(c.YP10) AS YP10, SUM(c.YP11) AS YP11, SUM(c.YP12) AS YP12, SUM(c.YP13) AS YP13, SUM(c.YP14) AS YP14, SUM(c.YP15) AS YP15, SUM(c.YP16) AS YP16, SUM(c.YP17) AS YP17, SUM(c.YP18) AS YP18, SUM(c.YP19) AS YP19, SUM(c.YP20) AS YP20, SUM(c.YP21) AS YP21, SUM(c.YP22) AS YP22, SUM(c.YP23) AS YP23, SUM(c.YP24) AS YP24, SUM(c.YP25) AS YP25
+    FROM ProjTableYear a JOIN ProjTableYear c ON c.SortID = a.SortID AND CHAR_LENGTH(c.TreeCode) > CHAR_LENGTH(a.TreeCode) AND LEFT(c.TreeCode, CHAR_LENGTH(a.TreeCode)) = a.TreeCode
+      AND NOT EXISTS (SELECT 1 FROM ProjTableYear g WHERE g.SortID = c.SortID AND CHAR_LENGTH(g.TreeCode) > CHAR_LENGTH(c.TreeCode) AND LEFT(g.TreeCode, CHAR_LENGTH(c.TreeCode)) = c.TreeCode)
+    GROUP BY a.TreeID) s ON s.TreeID = p.TreeID
+  SET p.YP1 = s.YP1, p.YP2 = s.YP2, p.YP3 = s.YP3, p.YP4 = s.YP4, p.YP5 = s.YP5, p.YP6 = s.YP6, p.YP7 = s.YP7, p.YP8 = s.YP8, p.YP9 = s.YP9, p.YP10 = s.YP10, p.YP11 = s.YP11, p.YP12 = s.YP12, p.YP13 = s.YP13, p.YP14 = s.YP14, p.YP15 = s.YP15, p.YP16 = s.YP16, p.YP17 = s.YP17, p.YP18 = s.YP18, p.YP19 = s.YP19, p.YP20 = s.YP20, p.YP21 = s.YP21, p.YP22 = s.YP22, p.YP23 = s.YP23, p.YP24 = s.YP24, p.YP25 = s.YP25;
 END
 GO
 CREATE PROCEDURE GS_MoneyFLow_detail_Select(p_sortid int, p_treeid int)

@@ -103,6 +103,31 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void APartSumsTheYearsOfItsItemsAndABuildBackToOneLevelPutsAllInYearOne()
+        {
+            FormItem win = Open("二级分年", 0);
+            try
+            {
+                Sql(win, "UPDATE ProjTable SET Total = CASE TreeCode WHEN '0001' THEN 201600 WHEN '00010001' THEN 186000 WHEN '00010002' THEN 15600 ELSE 0 END WHERE SortID = 1");
+                BaseGrid grid = win.m_PrjModule.m_PrjMoneyYyear.TheGrid;
+                ((NumericUpDown)grid.UserData2).Value = 2;
+                Build(win, 3, DialogResult.OK);
+                int main = GridPages.RowOf(grid, PrjMoneyYyearCols.colname, "主体建筑工程");
+                string[] percents = { "40", "40", "20" };
+                for (int i = 0; i < 3; i++)
+                    TheProgram.Edit(grid, main, grid.ColFixed + PrjMoneyYyearCols.colY1 + 2 * i, percents[i]);
+                TheProgram.Edit(grid, GridPages.RowOf(grid, PrjMoneyYyearCols.colname, "交通工程"), grid.ColFixed + PrjMoneyYyearCols.colY1, "100");
+                Press("计算当前(&C)");
+                Assert.Equal("90000.0000,74400.0000,37200.0000", Years(win, "ProjTableYear", "YP1, ',', YP2, ',', YP3", ""));
+                ((NumericUpDown)grid.UserData2).Value = 1;
+                Build(win, 1, DialogResult.OK);
+                Assert.Equal(0m, Scalar(win, "SELECT COUNT(*) FROM ProjTableYear WHERE Y1 <> 100 OR YP1 <> TotalMoney"));
+                Assert.Equal(201600m, Convert.ToDecimal(grid[grid.Rows.Fixed, grid.ColFixed + PrjMoneyYyearCols.colYP1]));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
         public void TheMoneyFlowTakesItsYearsFromTheAnnualPlan()
         {
             FormItem win = Open("资金流量", 0);

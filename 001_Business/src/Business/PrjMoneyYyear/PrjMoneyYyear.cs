@@ -258,11 +258,11 @@ namespace Business.PrjMoneyYyear
                         if (Years == 1) TheModule.ExecuteNonQuery(CommandType.Text, "GS_MoneyYear_oneYear100");
                         TheModule.ExecuteNonQuery(CommandType.Text, "[DBO].[GS_MoneyFLow_detail_delete]");
 
-                        // Rolls totals up from leaves to roots, then into the SortID 90 summary
-                        // row, before saving.
+                        // Reads the new rows, then rolls totals up from leaves to roots and into the
+                        // SortID 90 summary row.
+                        TheGrid.UpdateData(true, null, null);
                         computeALLTOTALFee(TheGrid, TheGrid.ColFixed + PrjMoneyYyearCols.coltotalMoney);
                         SumToOneYear(TheGrid, TheGrid.ColFixed + PrjMoneyYyearCols.coltotalMoney);
-                        TheGrid.UpdateData(true, null, null);
                     }
                     else
                     {
