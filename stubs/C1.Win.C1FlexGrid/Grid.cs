@@ -1127,6 +1127,9 @@ namespace C1.Win.C1FlexGrid
             return base.IsInputKey(keyData);
         }
 
+        /// <summary>A typed character is the grid's (it edits or searches), not a mnemonic of the form's menus and bars; Alt+letter still is.</summary>
+        protected override bool IsInputChar(char charCode) { return true; }
+
         protected override void OnKeyDown(KeyEventArgs e)
         {
             base.OnKeyDown(e);

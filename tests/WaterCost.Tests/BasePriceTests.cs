@@ -211,6 +211,22 @@ namespace WaterCost.Tests
             item.Close();
         }
 
+        [Fact]
+        public void ALetterTypedInAReadOnlyMaterialCellRunsNoCommand()
+        {
+            FormItem item = Open("键入字母", 2);
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMaterialCalControl, "m_Grid_Material");
+            grid.Row = grid.Rows.Fixed;
+            grid.Col = grid.ColFixed + Business.PrjMaterialCal.PrjMaterialDetailCols.ColGLjCode;
+            foreach (char key in "cat")
+            {
+                // WM_CHAR, as the message loop hands a typed letter to the focused grid before it dispatches it
+                Message m = Message.Create(grid.Handle, 0x0102, (IntPtr)key, IntPtr.Zero);
+                Assert.False(grid.PreProcessMessage(ref m), "'" + key + "' was taken as a mnemonic");
+            }
+            item.Close();
+        }
+
         /// <summary>Gives the first labour row a breakdown line priced by formula.</summary>
         static void Breakdown(FormItem item, string formula)
         {
