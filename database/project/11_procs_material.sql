@@ -78,13 +78,19 @@ BEGIN
   DELETE FROM PriceMaterial WHERE GljCode = p_GljCode;
 END
 GO
+-- As the page's calcluteItemFormula does: the formula prices only the materials given items (a price typed by hand clears
+-- them), and the item lines (name=expression after the first comma) are set on those rows ahead of the price.
 CREATE PROCEDURE GS_Material_Compute()
 BEGIN
   DECLARE v_formula varchar(250);
+  DECLARE v_given varchar(4000);
   UPDATE PriceMaterial m JOIN priceMaterialDriveSort s ON s.driveSortID = m.driveSortID SET m.driveSortFee = s.Price, m.driveSortFeename = s.driveSortName;
-  SELECT TRIM(SUBSTRING_INDEX(REPLACE(REPLACE(IFNULL(MaterialCalFormula, ''), '[运杂费]', 'driveSortFee'), '运杂费', 'driveSortFee'), ',', 1)) INTO v_formula FROM ItemSetup LIMIT 1;
-  IF IFNULL(v_formula, '') <> '' THEN
-    SET @matc_sql = CONCAT('UPDATE PriceMaterial SET Price = IFNULL(', v_formula, ', Price) WHERE IFNULL(Memo, '''') NOT IN (''电'', ''风'', ''水'') AND LEFT(GljCode, 6) <> ''C06SSL''');
+  SELECT REPLACE(REPLACE(IFNULL(MaterialCalFormula, ''), '[运杂费]', 'driveSortFee'), '运杂费', 'driveSortFee') INTO v_formula FROM ItemSetup LIMIT 1;
+  SELECT GROUP_CONCAT('`', ItemName, '` <> 0' SEPARATOR ' OR ') INTO v_given FROM PriceMaterialCalFormula;
+  IF TRIM(SUBSTRING_INDEX(IFNULL(v_formula, ''), ',', 1)) <> '' AND v_given IS NOT NULL THEN
+    SET @matc_sql = CONCAT('UPDATE PriceMaterial SET ', IF(LOCATE(',', v_formula) > 0, CONCAT(SUBSTRING(v_formula, LOCATE(',', v_formula) + 1), ', '), ''),
+      'Price = IFNULL(', SUBSTRING_INDEX(v_formula, ',', 1), ', Price) WHERE (', v_given,
+      ') AND IFNULL(Memo, '''') NOT IN (''电'', ''风'', ''水'') AND LEFT(GljCode, 6) <> ''C06SSL''');
     PREPARE matc_stmt FROM @matc_sql;
     EXECUTE matc_stmt;
     DEALLOCATE PREPARE matc_stmt;

@@ -467,6 +467,20 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void CalculateAllPricesByTheFormulaOnlyTheMaterialsGivenItems()
+        {
+            FormItem item = Open("材料公式计算", 2);
+            foreach (string name in new[] { "原价", "采保费率" })
+                item.m_PrjModule.ExecuteNonQuery("GS_PriceMaterialCalFormula_Insert", 0, name, "");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE PriceMaterial SET 原价 = Price WHERE GljCode = 'C00001'");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE ItemSetup SET MaterialCalFormula = '原价*(1+采保费率/100),采保费率=2'");
+            TheProgram.Click(TheProgram.Field<C1Command>(item, "ITEM_Func_All"));
+            // 水泥 300 × 1.02; 砂, never given items, keeps its price.
+            Assert.Equal("306.0000 2.0000,60.0000 0.0000", Query(item, "SELECT CONCAT(Price, ' ', 采保费率) FROM PriceMaterial WHERE GljCode IN ('C00001', 'C00003') ORDER BY GljCode"));
+            item.Close();
+        }
+
+        [Fact]
         public void CalculateAllPricesElectricityWaterAndAirFromTheirParametersAndMachines()
         {
             FormItem item = Open("电风水计算", 3);
