@@ -36,7 +36,8 @@ CREATE TRIGGER insertPriceMaterialDFS AFTER INSERT ON PriceMaterialDFS FOR EACH 
 UPDATE PriceMaterial SET Price = NEW.Price WHERE GljCode = NEW.GljCode AND CHAR_LENGTH(NEW.TreeCode) = 4
 GO
 CREATE TRIGGER update_PriceMaterialDFS AFTER UPDATE ON PriceMaterialDFS FOR EACH ROW
-UPDATE PriceMaterial SET Price = NEW.Price WHERE GljCode = NEW.GljCode AND CHAR_LENGTH(NEW.TreeCode) = 4
+UPDATE PriceMaterial SET Price = IF(EXISTS (SELECT 1 FROM PriceMaterialDFS c WHERE c.Sort = NEW.Sort AND c.TreeCode LIKE CONCAT(NEW.TreeCode, '_%')),
+  NEW.baseAndPrice, NEW.Price + NEW.BasePrice) WHERE GljCode = NEW.GljCode AND CHAR_LENGTH(NEW.TreeCode) = 4
 GO
 CREATE TRIGGER DelPriceMaterialDFS AFTER DELETE ON PriceMaterialDFS FOR EACH ROW
 DELETE FROM PriceMaterialDFSMachine WHERE GljCode = OLD.GljCode AND Sort = OLD.Sort AND OLD.GljCode NOT IN ('C110010', 'C110020', 'C110030')

@@ -184,6 +184,8 @@ CREATE PROCEDURE GS_WaterFee_SelectTOBasePrice(p_gljcode varchar(20), p_treeid i
 SELECT d.TreeID AS 标示, d.Name AS 价区名称, d.baseAndPrice AS 基价, d.TreeCode FROM PriceMaterialDFS d
 WHERE d.Sort = 2 AND d.TreeID <> IFNULL(p_treeid, 0) AND CHAR_LENGTH(d.TreeCode) > 4 ORDER BY d.TreeCode
 GO
+-- As PrjSTreeCal.computeEndFee: a row without rows under it totals its price and base price, the others the sum of their
+-- rows' totals by share; the material takes the top row's total.
 CREATE PROCEDURE GS_ComputeDFS_Sort(p_Sort int)
 BEGIN
   UPDATE PriceMaterialDFSParMain p SET p.FldEle_Num = (SELECT IFNULL(SUM(IF(p.FldEle_SPell IN ('_EngineSelfNumber', '_BengNum', '_WindMachineNum'), m.NumberGG * m.Number, m.PriceTotol)), 0)
@@ -219,14 +221,12 @@ BEGIN
   UPDATE PriceMaterialDFS r JOIN PriceMaterialDFSParMain p ON p.GljCode = r.GljCode AND p.sort = p_Sort
     AND p.FldEle_SPell = CASE p_Sort WHEN 0 THEN '_DFeeAll' WHEN 2 THEN '_WaterFee' ELSE '_WindFee' END
   SET r.Price = p.FldEle_Num WHERE r.Sort = p_Sort AND r.IsByHand = 0;
-  UPDATE PriceMaterialDFS SET baseAndPrice = Price + BasePrice WHERE Sort = p_Sort AND CHAR_LENGTH(TreeCode) = 12;
+  UPDATE PriceMaterialDFS SET baseAndPrice = Price + BasePrice WHERE Sort = p_Sort;
   UPDATE PriceMaterialDFS r SET r.baseAndPrice = IFNULL((SELECT SUM(c.baseAndPrice * c.SJPercent / 100) FROM (SELECT * FROM PriceMaterialDFS) c
-    WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) = 12 AND LEFT(c.TreeCode, 8) = r.TreeCode), 0) WHERE r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 8;
-  UPDATE PriceMaterialDFS r SET r.Price = (SELECT SUM(c.baseAndPrice * c.SJPercent / 100) FROM (SELECT * FROM PriceMaterialDFS) c
-    WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) = 8 AND LEFT(c.TreeCode, 4) = r.TreeCode)
-  WHERE r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 4 AND r.IsByHand = 0
-    AND EXISTS (SELECT 1 FROM (SELECT * FROM PriceMaterialDFS) c WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) = 8 AND LEFT(c.TreeCode, 4) = r.TreeCode);
-  UPDATE PriceMaterial m JOIN PriceMaterialDFS r ON r.GljCode = m.GljCode AND r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 4 SET m.Price = r.Price;
+    WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) = 12 AND LEFT(c.TreeCode, 8) = r.TreeCode), r.baseAndPrice) WHERE r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 8;
+  UPDATE PriceMaterialDFS r SET r.baseAndPrice = IFNULL((SELECT SUM(c.baseAndPrice * c.SJPercent / 100) FROM (SELECT * FROM PriceMaterialDFS) c
+    WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) = 8 AND LEFT(c.TreeCode, 4) = r.TreeCode), r.baseAndPrice) WHERE r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 4;
+  UPDATE PriceMaterial m JOIN PriceMaterialDFS r ON r.GljCode = m.GljCode AND r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 4 SET m.Price = r.baseAndPrice;
   CALL GS_Detail_RefreshPrice();
 END
 GO

@@ -467,6 +467,29 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void WaterZonesWithTheirOwnPumpsPriceTheWaterMaterialOnThePageAndInCalculateAll()
+        {
+            FormItem item = Open("水价两区", 3);
+            BaseTree tree = item.ctrlBasePrice.PDFSCalCtrl.m_SCal_tree;
+            BaseGrid pumps = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PDFSCalCtrl, "m_SMachine_grid");
+            foreach (string[] zone in new[] { new[] { "22", "60" }, new[] { "44", "40" } })
+            {
+                GridPages.Click(tree, tree.UIElement.COMM_TREE_INSERTSUBST, tree.Rows.Fixed);
+                tree.Row = tree.Rows.Count - 1;
+                Pick("machineCtrl", "MachineGrid", () => TheProgram.Click(pumps.UIElement.COMM_ADD), DialogResult.OK, "J4002");
+                TheProgram.Edit(pumps, pumps.Rows.Fixed, pumps.ColFixed + Business.PrjDfShui.PrjDMachineCalCols.ColNumberGG, zone[0]);
+                TheProgram.Edit(tree, tree.Row, tree.ColFixed + Business.PrjDfShui.PrjSTreeCalCols.ColSJPercent, zone[1]);
+            }
+            // The zones 1.1871 and 0.6085 (18.736 ÷ (22 or 44 × 0.8) ÷ 0.92 + 0.03, cut to four places) at 60 % and 40 %.
+            string water = "SELECT CONCAT_WS(',', d.baseAndPrice, m.Price) FROM PriceMaterialDFS d JOIN PriceMaterial m ON m.GljCode = d.GljCode WHERE d.GljCode = 'C110030'";
+            Assert.Equal("0.9556,0.9556", Query(item, water));
+            TheProgram.Click(TheProgram.Field<C1Command>(item, "ITEM_Func_All"));
+            // The computed electricity prices the pump at 19.2921: zones 1.2215 and 0.6257.
+            Assert.Equal("0.9832,0.9832", Query(item, water));
+            item.Close();
+        }
+
+        [Fact]
         public void CalculateAllPricesByTheFormulaOnlyTheMaterialsGivenItems()
         {
             FormItem item = Open("材料公式计算", 2);
