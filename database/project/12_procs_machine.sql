@@ -185,7 +185,7 @@ SELECT d.TreeID AS 标示, d.Name AS 价区名称, d.baseAndPrice AS 基价, d.T
 WHERE d.Sort = 2 AND d.TreeID <> IFNULL(p_treeid, 0) AND CHAR_LENGTH(d.TreeCode) > 4 ORDER BY d.TreeCode
 GO
 -- As PrjSTreeCal.computeEndFee: a row without rows under it totals its price and base price, the others the sum of their
--- rows' totals by share; the material takes the top row's total.
+-- rows' totals by share; the material takes the top row's total, and the mixes, which take 水, are priced again.
 CREATE PROCEDURE GS_ComputeDFS_Sort(p_Sort int)
 BEGIN
   UPDATE PriceMaterialDFSParMain p SET p.FldEle_Num = (SELECT IFNULL(SUM(IF(p.FldEle_SPell IN ('_EngineSelfNumber', '_BengNum', '_WindMachineNum'), m.NumberGG * m.Number, m.PriceTotol)), 0)
@@ -227,7 +227,7 @@ BEGIN
   UPDATE PriceMaterialDFS r SET r.baseAndPrice = IFNULL((SELECT SUM(c.baseAndPrice * c.SJPercent / 100) FROM (SELECT * FROM PriceMaterialDFS) c
     WHERE c.Sort = p_Sort AND CHAR_LENGTH(c.TreeCode) = 8 AND LEFT(c.TreeCode, 4) = r.TreeCode), r.baseAndPrice) WHERE r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 4;
   UPDATE PriceMaterial m JOIN PriceMaterialDFS r ON r.GljCode = m.GljCode AND r.Sort = p_Sort AND CHAR_LENGTH(r.TreeCode) = 4 SET m.Price = r.baseAndPrice;
-  CALL GS_Detail_RefreshPrice();
+  CALL Gs_Assort_ComputeAllPrice();
 END
 GO
 CREATE PROCEDURE GS_ComputeDFS_D()

@@ -508,6 +508,18 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void OneCalculateAllPricesAUnitPriceWithTheMixOfTheNewMaterialPrices()
+        {
+            FormItem win = PriceWithNorm("配合比一次计算", "00040001", "40001");
+            BaseGrid prices = win.m_PrjModule.m_prjPriceFoundation.TheGrid;
+            Edit(prices, 1, prices.ColFixed + PrjPriceCols.FeeSortID, 1);
+            win.m_PrjModule.ExecuteNonQuery(System.Data.CommandType.Text, "UPDATE PriceMaterial SET Price = 320 WHERE GljCode = 'C00001'");
+            Click(TheProgram.Field<C1.Win.C1Command.C1Command>(win, "ITEM_Func_All"));
+            // The C20 mix at 水泥 320 is in the unit price after one pass: what a second pass gave before.
+            Assert.Equal("23344.6817", Query(win, "SELECT Price FROM ProjPrice"));
+        }
+
+        [Fact]
         public void CalculatingThePageRepricesAfterAFeeRateChange()
         {
             FormItem win = PriceWithNorm("单价计算", "00010001", "10001");
