@@ -54,17 +54,19 @@ END
 GO
 CREATE PROCEDURE GS_PriceAssort_ImportsRation(p_RationId int, p_AssortCode varchar(20))
 BEGIN
-  INSERT INTO PriceAssort (AssortCode, Name, Spell, Unit)
-  SELECT a.GljCode, a.Name, a.Spell, a.Unit FROM gsfoundation.GljAssort a
-  WHERE a.RationSort = p_RationId AND a.GljCode = p_AssortCode AND NOT EXISTS (SELECT 1 FROM PriceAssort WHERE AssortCode = p_AssortCode);
-  INSERT INTO PriceAssortDetail (AssortCode, DetailCode, Name, Unit, Price, LimitPrice, OldAmount, NewAmount)
-  SELECT d.AssortCode, d.DetailCode, m.Name, m.Unit, IFNULL(m.Price, 0), IFNULL(m.LimitPrice, 0), d.Amount, d.Amount
-  FROM gsfoundation.GljAssortDetail d LEFT JOIN PriceMaterial m ON m.GljCode = d.DetailCode
-  WHERE d.RationSort = p_RationId AND d.AssortCode = p_AssortCode
-    AND NOT EXISTS (SELECT 1 FROM PriceAssortDetail x WHERE x.AssortCode = d.AssortCode AND x.DetailCode = d.DetailCode);
-  UPDATE PriceAssort a SET a.Price = (SELECT IFNULL(SUM(NewAmount * Price), 0) FROM PriceAssortDetail WHERE AssortCode = a.AssortCode),
-    a.LimitPrice = (SELECT IFNULL(SUM(NewAmount * LimitPrice), 0) FROM PriceAssortDetail WHERE AssortCode = a.AssortCode)
-  WHERE a.AssortCode = p_AssortCode;
+  IF NOT EXISTS (SELECT 1 FROM PriceAssort WHERE AssortCode = p_AssortCode) THEN
+    INSERT INTO PriceAssort (AssortCode, Name, Spell, Unit)
+    SELECT a.GljCode, a.Name, a.Spell, a.Unit FROM gsfoundation.GljAssort a
+    WHERE a.RationSort = p_RationId AND a.GljCode = p_AssortCode AND NOT EXISTS (SELECT 1 FROM PriceAssort WHERE AssortCode = p_AssortCode);
+    INSERT INTO PriceAssortDetail (AssortCode, DetailCode, Name, Unit, Price, LimitPrice, OldAmount, NewAmount)
+    SELECT d.AssortCode, d.DetailCode, m.Name, m.Unit, IFNULL(m.Price, 0), IFNULL(m.LimitPrice, 0), d.Amount, d.Amount
+    FROM gsfoundation.GljAssortDetail d LEFT JOIN PriceMaterial m ON m.GljCode = d.DetailCode
+    WHERE d.RationSort = p_RationId AND d.AssortCode = p_AssortCode
+      AND NOT EXISTS (SELECT 1 FROM PriceAssortDetail x WHERE x.AssortCode = d.AssortCode AND x.DetailCode = d.DetailCode);
+    UPDATE PriceAssort a SET a.Price = (SELECT IFNULL(SUM(NewAmount * Price), 0) FROM PriceAssortDetail WHERE AssortCode = a.AssortCode),
+      a.LimitPrice = (SELECT IFNULL(SUM(NewAmount * LimitPrice), 0) FROM PriceAssortDetail WHERE AssortCode = a.AssortCode)
+    WHERE a.AssortCode = p_AssortCode;
+  END IF;
 END
 GO
 CREATE PROCEDURE GS_SSLPriceMain_select()
@@ -125,7 +127,7 @@ BEGIN
 END
 GO
 CREATE PROCEDURE GS_Get_StonePriceInEgineerPrice()
-SELECT PriceID, PriceCode, Name, Unit, Price FROM ProjPrice WHERE PriceSort & 8 <> 0 ORDER BY PriceCode
+SELECT PriceID AS 代号, PriceCode AS 单价编号, Name AS 名称, Unit AS 单位, Price / FUN_GetUnitPreNum(Unit) AS 单价 FROM ProjPrice WHERE PriceSort & 8 <> 0 ORDER BY PriceCode
 GO
 CREATE PROCEDURE GS_SSL_Compute()
 BEGIN

@@ -198,5 +198,39 @@ namespace WaterCost.Tests
             Assert.Equal("45.2000", Query(item, "SELECT Price FROM PriceMaterial WHERE GljCode = '" + code + "'"));
             item.Close();
         }
+        [Fact]
+        public void ProcessPricesPickedForASandAndGravelRowPriceItPerUnitAsCalculateCurrentDoes()
+        {
+            FormItem item = Open("砂石料套价", 6);
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "INSERT INTO ProjPrice (PriceCode, Name, Unit, Price, PriceSort, UserName) "
+                + "VALUES ('SS001', '碎石加工', '100m3', 2500, 8, 'admin'), ('SS002', '弃料运输', '100m3', 800, 8, 'admin')");
+            BaseGrid stones = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.StoneCalControl, "m_Stone_maingrid");
+            BaseGrid tree = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.StoneCalControl, "m_Stone_tree");
+            GridPages.Click(stones, stones.UIElement.COMM_ADD, Math.Max(stones.Rows.Fixed, stones.Rows.Count - 1));
+            string code = Convert.ToString(stones[stones.Row, stones.ColFixed + Business.PrjStone.PrjStoneMainCols.ColGljCode]);
+            GridPages.Click(tree, tree.UIElement.COMM_ADD, Math.Max(tree.Rows.Fixed, tree.Rows.Count - 1));
+            int row = tree.Rows.Count - 1;
+            TheProgram.Edit(tree, row, tree.ColFixed + Business.PrjStone.PrjStoneTreeCols.ColpriceQLNum, "10");
+            foreach (var pick in new[] { Tuple.Create(Business.PrjStone.PrjStoneTreeCols.ColPriceCode, "SS001"), Tuple.Create(Business.PrjStone.PrjStoneTreeCols.ColPriceQlcode, "SS002") })
+            {
+                TheProgram.Click(tree, row, tree.ColFixed + pick.Item1, false);
+                TheProgram.Key(tree, Keys.F2);   // the cell shows its "..." button once its edit has begun
+                TheProgram.Click(tree, row, tree.ColFixed + pick.Item1, true);
+                foreach (Form f in Application.OpenForms)
+                    if (f is FlexMultiColumnDropDown.MultiColumnDropDown)
+                    {
+                        BaseGrid prices = TheProgram.Field<BaseGrid>(f, "_flex");
+                        prices.Row = Row(prices, -1, pick.Item2);
+                        typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(prices, new object[] { EventArgs.Empty });
+                        break;
+                    }
+            }
+            // Per m3: 2500 / 100 over 100 % + 10 %, and 10 % of 800 / 100 of waste.
+            string sql = "SELECT CONCAT_WS(',', s.Price, s.PriceQl, s.Total, m.Price) FROM PriceSslTable s JOIN PriceMaterial m ON m.GljCode = s.GljCode WHERE s.GljCode = '" + code + "'";
+            Assert.Equal("25.0000,8.0000,28.3000,28.3000", Query(item, sql));
+            CalculateCurrent(item);
+            Assert.Equal("25.0000,8.0000,28.3000,28.3000", Query(item, sql));
+            item.Close();
+        }
     }
 }
