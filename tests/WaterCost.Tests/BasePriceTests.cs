@@ -396,6 +396,39 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void DeletingTheLastPartOfAMachinePricesItByThePartsLeft()
+        {
+            FormItem item = Open("删除机械组成", 4);
+            BaseGrid machines = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+            BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
+            machines.Row = machines.Rows.Fixed + 1;
+            TheProgram.Answer(DialogResult.Yes, () => GridPages.Click(parts, parts.UIElement.COMM_DELETE, parts.Rows.Count - 1));
+            // J9001 (first class 19) goes; the second class stays 2.4 × 5.62 + 10.6 × 4.5.
+            Assert.Equal("0.0000,61.1880,61.1880", Query(item, "SELECT CONCAT_WS(',', OneTotol, TwoTotol, Price) FROM PriceMachine WHERE GljCode = 'J1002'"));
+            Assert.Equal(61.188m, Convert.ToDecimal(machines[machines.Row, machines.ColFixed + Business.PrjMachine.PrjMachineMainCols.ColPrice]));
+            item.Close();
+        }
+
+        [Fact]
+        public void MixesImportedFromTheNormsLeaveOneThatIsThereAndBringBackADeletedOneWhole()
+        {
+            FormItem item = Open("从定额导入", 7);
+            BaseGrid mixes = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PAssortCtrl, "m_GridMain");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "DELETE FROM PriceAssortDetail WHERE AssortCode = 'CHNT0002' OR (AssortCode = 'CHNT0001' AND DetailCode = 'C00003')");
+            item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "DELETE FROM PriceAssort WHERE AssortCode = 'CHNT0002'");
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                BaseGrid norms = ((Business.Dialog.Assort.DlgBaseRationAssort)dlg).m_GridAssortMain;
+                foreach (string code in new[] { "CHNT0001", "CHNT0002" })
+                    norms[GridPages.RowOf(norms, Business.Dialog.Assort.PrjPrjAssortMainCols.GljCode, code), norms.ColFixed + Business.Dialog.Assort.PrjPrjAssortMainCols.IsImport] = true;
+                TheProgram.Field<Button>(dlg, "btnOK").PerformClick();
+            }, () => GridPages.Click(mixes, mixes.UIElement.COMM_IMPORT_FROMBASERATION, mixes.Rows.Fixed));
+            Assert.Equal("CHNT0001 C00001 C00004 C110030,CHNT0002 C00001 C00003 C00004 C110030", Query(item, "SELECT CONCAT(AssortCode, ' ', "
+                + "GROUP_CONCAT(DetailCode ORDER BY DetailCode SEPARATOR ' ')) FROM PriceAssortDetail GROUP BY AssortCode ORDER BY AssortCode"));
+            item.Close();
+        }
+
+        [Fact]
         public void AMaterialPricedPerTonnePickedAsKilogramsHasBothPricesConverted()
         {
             FormItem item = Open("吨换千克", 4);
