@@ -504,7 +504,7 @@ namespace C1.Win.C1FlexGrid
         #endregion
 
         #region selection
-        public int Row { get { if (pendingRebuild) RebuildRows(); return row; } set { int r = Clamp(value, Rows.Count); int c = r < 0 ? col : col < 0 ? Math.Min(cols.Fixed, cols.Count - 1) : col; Select(r, c, r, c, true); } }
+        public int Row { get { if (pendingRebuild) RebuildRows(); return row; } set { int r = Clamp(Math.Min(value, Rows.Count - 1), Rows.Count); int c = r < 0 ? col : col < 0 ? Math.Min(cols.Fixed, cols.Count - 1) : col; Select(r, c, r, c, true); } }
         public int Col { get { return col; } set { int c = Clamp(value, cols.Count); Select(row, c, row, c, true); } }
         public int RowSel => rowSel;
 
