@@ -187,10 +187,10 @@ INSERT INTO AppendRation (AppendRationCode, Name, Spell, Unit) VALUES (p_AppendR
 GO
 CREATE PROCEDURE GS_AppendRation_Update(p_AppendRationCode varchar(20), p_Name varchar(100), p_Unit varchar(20), p_AppendRationCodeOld varchar(20))
 BEGIN
+  UPDATE AppendRation SET AppendRationCode = p_AppendRationCode, Name = p_Name, Spell = FUN_GETSPELL(p_Name), Unit = p_Unit WHERE AppendRationCode = p_AppendRationCodeOld;
   IF p_AppendRationCode <> p_AppendRationCodeOld THEN
     UPDATE AppendRationDetail SET AppendRationCode = p_AppendRationCode WHERE AppendRationCode = p_AppendRationCodeOld;
   END IF;
-  UPDATE AppendRation SET AppendRationCode = p_AppendRationCode, Name = p_Name, Spell = FUN_GETSPELL(p_Name), Unit = p_Unit WHERE AppendRationCode = p_AppendRationCodeOld;
 END
 GO
 CREATE PROCEDURE GS_AppendRation_Delete(p_AppendRationCode varchar(20))

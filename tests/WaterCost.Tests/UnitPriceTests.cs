@@ -174,6 +174,25 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void ASupplementaryNormTakesANewCodeWithItsLinesAndACodeInUseIsRefused()
+        {
+            FormItem win = OpenPricePage("补充定额编号");
+            ShowTab(win, 4);
+            var page = TheProgram.Field<WaterCost.Ixtator.PageControls.AppendRation.PappendRationCtrl>(win.ctrlPrjEngineerMain, "PappendRationCtrl");
+            BaseGrid norms = page.m_AppendRationMain, details = page.m_AppendRationDetail;
+            int code = norms.ColFixed + Business.AppendRation.PrjAppendrationCols.ColAppendRationCode;
+            Click(norms.UIElement.COMM_ADD);
+            TheProgram.Edit(norms, norms.Rows.Fixed, norms.ColFixed + Business.AppendRation.PrjAppendrationCols.ColName, "人工清理");
+            Click(norms.UIElement.COMM_ADD);
+            TheProgram.Answer(() => Click(details.UIElement.COMM_ADD), f => Choose(f, "manualCtrl", "GridManual", "A0001"), DialogResult.Yes);
+            TheProgram.Edit(norms, norms.Rows.Fixed + 1, code, "BC0007");
+            TheProgram.Edit(norms, norms.Rows.Fixed + 1, code, "BC0001");
+            Assert.Equal("BC0001 人工清理,BC0007 ", Query(win, "SELECT GROUP_CONCAT(CONCAT(AppendRationCode, ' ', IFNULL(Name, '')) ORDER BY AppendRationCode) FROM AppendRation"));
+            Assert.Equal("BC0007A0001", Query(win, "SELECT GROUP_CONCAT(CONCAT(AppendRationCode, DetailCode)) FROM AppendRationDetail"));
+            Assert.Equal("BC0007", norms[norms.Rows.Fixed + 1, code]);
+        }
+
+        [Fact]
         public void ANormFromAnotherLibraryTakesTheStoredAndThePickedReplacements()
         {
             List<string> offered = new List<string>();

@@ -42,8 +42,17 @@ namespace Business.AppendRation
 			SqlParameter[] paramlist = ParameterDefine.get_UPDATE_AppenRationMain(row);		
 			for (int i=0;i<paramlist.Length;i++)
 				command.Parameters.Add(paramlist[i]);
+			// A row saved from the grid is found by the code it had before the edit.
+			if (((DataRow)row).Table == TheDataTable)
+				command.Parameters["@AppendRationCodeOld"].Value = codeBeforeEdit;
 		
 			return command;
+		}
+
+		private object codeBeforeEdit;
+		public override void OnBeforeEdit(WaterCost.Ixtator.BaseGrid grid, C1.Win.C1FlexGrid.RowColEventArgs e)
+		{
+			codeBeforeEdit = grid[e.Row, grid.ColFixed + (int)PrjAppendrationCols.ColAppendRationCode];
 		}
 
 		public override SqlCommand Get_DeleteCommand(object row)

@@ -338,8 +338,8 @@ namespace Business.Static
         //AppenRation  Update
         public static SqlParameter[] get_UPDATE_AppenRationMain(object row)
         {
-            // @AppendRationCodeOld is filled from the same column as @AppendRationCode. Built this
-            // way, the old and new codes always carry the same value.
+            // @AppendRationCodeOld is filled from the same column as @AppendRationCode; a grid edit
+            // gets the code from before the edit from PrjAppendration.Get_UpdateCommand.
             DataRow r1 = (DataRow)row;
 
             SqlParameter[] ret = new SqlParameter[] {
