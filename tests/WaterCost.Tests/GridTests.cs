@@ -146,6 +146,23 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void MaterialsImportedUnderNewCodesComeWithAllTheirValues()
+        {
+            const string Values = "SELECT CONCAT_WS(',', TreeID, Name, Unit, Price, LimitPrice, driveSortFee) FROM PriceMaterial ";
+            FormItem fromWin = BasePriceTests.Open("材料导入来源", 2);
+            fromWin.m_PrjModule.ExecuteNonQuery(CommandType.Text, "INSERT INTO PriceMaterial (TreeID, GljCode, Name, Unit, Price, LimitPrice, driveSortFee) VALUES (1, 'CV2001', '钢板', 't', 5000, 4800, 12)");
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".Material");
+            TheProgram.Answer(() => TheProgram.Click(TheProgram.Field<BaseGrid>(fromWin.ctrlBasePrice.PMaterialCalControl, "m_Grid_Material").UIElement.COMM_EXPORT), FileName(file));
+
+            FormItem win = BasePriceTests.Open("材料导入", 2);
+            BaseGrid grid = TheProgram.Field<BaseGrid>(win.ctrlBasePrice.PMaterialCalControl, "m_Grid_Material");
+            TheProgram.Answer(() => TheProgram.Click(grid.UIElement.COMM_IMPORT), f => FileName(file)(f)
+                || f is ImportActionOption && (((ImportActionOption)f).comboAction.SelectedIndex = 2) > 0 && Press("ImportActionOption", "确定")(f), DialogResult.No);
+            File.Delete(file);
+            Assert.Equal(GridPages.Column(fromWin.m_PrjModule, Values + "ORDER BY GljCode"), GridPages.Column(win.m_PrjModule, Values + "WHERE GljCode LIKE 'CV%' ORDER BY GljCode"));
+        }
+
+        [Fact]
         public void FeeClassesImportedFromAnotherProjectComeWithTheirItems()
         {
             PrjModule from = GridPages.Open("项目来源");

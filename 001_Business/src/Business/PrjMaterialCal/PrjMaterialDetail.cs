@@ -690,7 +690,10 @@ namespace Business.PrjMaterialCal
                 cmInsert = Get_UpdateCommand(drSource);
                 drSource[PrjMaterialDetailCols.ColGLjCode] = getAutoGljCode();
                 SqlCommand cmMaterialGysRowUpdate = Get_UpdateCommand(drSource);
-                ImportExportFunction.ImportRecord(cmInsert2, cmInsert, cmMaterialGysRowUpdate, ref ImportOption, ref lastInsertedId);
+                // The insert sends only the code and tree: an inserted material then takes its values.
+                int action = ImportExportFunction.ImportRecord(cmInsert2, cmInsert, Get_InsertCommand(drSource), ref ImportOption, ref lastInsertedId);
+                if (action == ImportAction.Insert) cmInsert.ExecuteNonQuery();
+                if (action == ImportAction.New) cmMaterialGysRowUpdate.ExecuteNonQuery();
             }
             win1.Close();
             Cursor.Current = Cursors.Default;
