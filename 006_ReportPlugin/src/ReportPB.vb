@@ -281,7 +281,7 @@ Public Class ReportFFee
                         .SetCellString(1, 3, j, str0)
                         .SetCellString(3, 3, j, dt.Rows(j).Item("name") & "")
 
-                        Dim pric As Double = (dt.Rows(j).Item("price"))
+                        Dim pric As Double = (dt.Rows(j).Item("baseAndprice"))
                         ' GetRows and GetCols are read after the block insertion, so the total
                         ' still lands in the last row and last column after they grow.
                         .SetCellString(.GetCols(j) - 1, .GetRows(j) - 1, j, Math.Round(pric, 3))

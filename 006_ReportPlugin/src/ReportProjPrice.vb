@@ -213,11 +213,11 @@ Public Class ReportProjPrice
 
                                 Next
 
-                                ' Rows that are not shown are written after all shown groups, one
-                                ' sheet row each.
+                                ' The shown fee rows are written after all shown groups, one sheet
+                                ' row each.
                                 For Each row As DataRow In dtrsType.Rows
                                     '子目
-                                    If row("ISSHOW") = False Then
+                                    If row("ISSHOW") = True Then
                                         InsertCopy(cell, CurSheet, intDj, rowcounts, rowbegin, rowend, colheaderbegin, CodeColIndex, False)
                                         ReportCommon.FillCellData(cell, CurSheet, row, rowcounts, CodeColIndex, strField, IntNumDigital)
                                         rowcounts = rowcounts + 1

@@ -125,7 +125,7 @@ BEGIN
     MAX(d.Price) AS Price, MAX(CASE WHEN d.LimitPrice > 0 AND d.LimitPrice < d.Price AND d.GljSort NOT IN (1, 4) THEN d.LimitPrice ELSE d.Price END) AS FeePrice
   FROM ProjPriceAndRation pr JOIN ProjRation r ON r.RationID = pr.RationID JOIN ProjPrice p ON p.PriceID = pr.PriceID
   JOIN ProjRationDetail d ON d.RationID = pr.RationID LEFT JOIN GS_Glj g ON g.GljCode = d.GljCode
-  WHERE pr.PriceID = p_PriceId AND IFNULL(d.Unit, '') <> '%'
+  WHERE pr.PriceID = p_PriceId AND IFNULL(d.Unit, '') <> '%' AND (IFNULL(d.Team, '') = '' OR d.CalState = 1)
   GROUP BY 1, d.GljCode;
   SELECT IFNULL(SUM(CASE WHEN GljSort = 1 THEN Amount * FeePrice END), 0),
     IFNULL(SUM(CASE WHEN GljSort IN (2, 16, 256, 512, 1024) THEN Amount * FeePrice END), 0),

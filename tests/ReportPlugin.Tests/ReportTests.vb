@@ -138,14 +138,15 @@ Public Class ReportTests
 
     <Fact>
     Public Sub MechanicalAndElectrical14()
-        Assert.Contains("1|水轮机|台|2.00|2582.80|80000.00|5165.60|160000.00", Text(Generate(Estimate, "ReportProjTableFixture")))
+        ' 设备 (FixturePrice/FixtureTotal) before 安装 (Price/Total), as the page holds them.
+        Assert.Contains("1|水轮机|台|2.00|80000.00|2582.80|160000.00|5165.60", Text(Generate(Estimate, "ReportProjTableFixture")))
     End Sub
 
     <Fact>
     Public Sub MetalStructures15()
         Dim t As String = Text(Generate(Estimate, "ReportProjTableMMFixture"))
         Assert.StartsWith("金属结构设备及安装工程概算表", t)
-        Assert.Contains("三|金属结构设备及安装工程||||||" & ChrW(10) & "1|弧形闸门|t|50.00|2582.80|12000.00|129140.00|600000.00", t)
+        Assert.Contains("三|金属结构设备及安装工程||||||" & ChrW(10) & "1|弧形闸门|t|50.00|12000.00|2582.80|600000.00|129140.00", t)
     End Sub
 
     <Fact>
@@ -354,7 +355,7 @@ Public Class ReportTests
     <Fact>
     Public Sub AirPriceFillsItsSubsystemFromTheParameters()
         Dim m As PrjModule = Project("施工用风表", "INSERT INTO PriceMaterialDFS (TreeCode, GljCode, Sort, Name, SJPercent, Price, baseAndPrice) VALUES " &
-            "('00010001', 'FW1', 3, '固定式空压站', 100, 0.12, 0.12), ('000100010001', 'FW11', 3, '一号空压站', 100, 0.12, 0.12)",
+            "('00010001', 'FW1', 3, '固定式空压站', 100, 0, 0.145), ('000100010001', 'FW11', 3, '一号空压站', 100, 0.145, 0.145)",
             "INSERT INTO PriceMaterialDFSParMain (GljCode, FldEle_ID, FldEle_Num, FldEle_SPell, sort) VALUES ('FW11', 1, 300, '_WindMachinefee', 3), " &
             "('FW11', 2, 20, '_WindWaterMachineFee', 3), ('FW11', 3, 40, '_WindMachineNum', 3), ('FW11', 4, 0.75, '_K', 3), ('FW11', 5, 10, '_WindLost', 3), " &
             "('FW11', 6, 0.005, '_WindForCoolfee', 3), ('FW11', 7, 0.003, '_WindmachineRepare', 3), ('FW11', 8, 0.2, '_WindFee', 3)")
@@ -362,6 +363,8 @@ Public Class ReportTests
         Assert.Equal("FW1 ", cell.GetCellString(1, 3, 0))
         Assert.Equal("((300+20)÷(40×60×0.75))÷(1-10%)+0.005+0.003", cell.GetCellString(2, 9, 0))
         Assert.Equal("0.2×100.0000% ", cell.GetCellString(2, cell.GetRows(0) - 1, 0))
+        ' The system's price is its baseAndPrice, as for water; its Price is left 0 by the computation.
+        Assert.Equal("0.145", cell.GetCellString(cell.GetCols(0) - 1, cell.GetRows(0) - 1, 0))
     End Sub
 
     <Fact>
@@ -477,6 +480,8 @@ Public Class ReportTests
         Assert.False(cancel)
         Assert.Equal("单价编号||||AZ001||AZ002|", Row(cell, 0, 2))
         Assert.Equal("A0002|高级工|工时|6.61|100.00|661.00|200.00|1322.00", Row(cell, 0, 7))
+        ' The fee rows that the options show follow the lines.
+        Assert.Equal("1|人工费||||661.00||1322.00", Row(cell, 0, 9))
     End Sub
 
     <Fact>
@@ -488,6 +493,21 @@ Public Class ReportTests
         Assert.Equal("JZ001", cell.GetCellString(5, 2, 0))
         Assert.Equal("C00006|柴油|kg|6.50|3.00|19.50||", Row(cell, 0, 8))
         Assert.Equal("4|基本直接费||||131.90||", Row(cell, 0, 12))
+    End Sub
+
+    <Fact>
+    Public Sub ZhejiangBuildingAnalysisShowsTheTeamMemberPickedAndNotTheOther()
+        Dim m As PrjModule = Project("建筑单价分析表班组", Prices, Rations, PriceRations, Details,
+            "INSERT INTO ProjPrice (PriceID, PriceCode, Name, Unit, FeeSortID, PriceSort, UserName) VALUES (3, 'JZ002', '土方运输', '100m3', 1, 1, 'admin')",
+            "INSERT INTO ProjRation (RationID, RationCode, Name, Unit) VALUES (3, '10003', '土方运输', '100m3')",
+            "INSERT INTO ProjPriceAndRation (PriceID, RationID, Amount) VALUES (3, 3, 1)",
+            "INSERT INTO ProjRationDetail (RationID, GljCode, Unit, Price, OldAmount, NewAmount, GljSort, Team, CalState) VALUES " &
+            "(3, 'J3001', '台时', 79.7, 9.5, 9.5, 4, '自卸汽车', 1), (3, 'J3002', '台时', 102.01, 6.5, 0, 4, '自卸汽车', 0)")
+        Dim r As ReportBase = Nothing
+        Dim cancel As Boolean? = Nothing
+        Dim t As String = Text(GenerateWithOptions(m, "ReportProjPrice_Fundation", r, cancel))
+        ' J3001 was picked from the 自卸汽车 team; J3002, unused, is no line (merged by name, it would blank J3001's).
+        Assert.Contains("J3001|自卸汽车|台时|79.70|||9.50|757.15", t)
     End Sub
 
     <Fact>

@@ -210,7 +210,7 @@ UPDATE PriceMaterial SET Memo = '当地采购' WHERE GljCode = 'C00005'";
             {
                 NPOI.SS.UserModel.ISheet sheet = new NPOI.HSSF.UserModel.HSSFWorkbook(s).GetSheetAt(0);
                 Assert.Equal("水轮机", sheet.GetRow(4).GetCell(1).StringCellValue);
-                Assert.Equal(160000, sheet.GetRow(4).GetCell(7).NumericCellValue);
+                Assert.Equal(160000, sheet.GetRow(4).GetCell(6).NumericCellValue);
             }
             File.Delete(file);
         }
