@@ -555,6 +555,8 @@ namespace C1.Win.C1FlexGrid
             {
                 AfterRowColChange?.Invoke(this, new RangeEventArgs(oldR, newR));
                 RowColChange?.Invoke(this, EventArgs.Empty);
+                // An editable cell that takes the cursor asks BeforeEdit first, which may give it its drop-down button.
+                if (CanEdit(r, c)) BeforeEdit?.Invoke(this, new RowColEventArgs(r, c));
             }
             SelChange?.Invoke(this, EventArgs.Empty);
             return true;

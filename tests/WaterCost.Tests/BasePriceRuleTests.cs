@@ -214,7 +214,6 @@ namespace WaterCost.Tests
             foreach (var pick in new[] { Tuple.Create(Business.PrjStone.PrjStoneTreeCols.ColPriceCode, "SS001"), Tuple.Create(Business.PrjStone.PrjStoneTreeCols.ColPriceQlcode, "SS002") })
             {
                 TheProgram.Click(tree, row, tree.ColFixed + pick.Item1, false);
-                TheProgram.Key(tree, Keys.F2);   // the cell shows its "..." button once its edit has begun
                 TheProgram.Click(tree, row, tree.ColFixed + pick.Item1, true);
                 foreach (Form f in Application.OpenForms)
                     if (f is FlexMultiColumnDropDown.MultiColumnDropDown)
