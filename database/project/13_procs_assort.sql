@@ -57,7 +57,7 @@ BEGIN
   IF NOT EXISTS (SELECT 1 FROM PriceAssort WHERE AssortCode = p_AssortCode) THEN
     INSERT INTO PriceAssort (AssortCode, Name, Spell, Unit)
     SELECT a.GljCode, a.Name, a.Spell, a.Unit FROM gsfoundation.GljAssort a
-    WHERE a.RationSort = p_RationId AND a.GljCode = p_AssortCode AND NOT EXISTS (SELECT 1 FROM PriceAssort WHERE AssortCode = p_AssortCode);
+    WHERE a.RationSort = p_RationId AND a.GljCode = p_AssortCode;
     INSERT INTO PriceAssortDetail (AssortCode, DetailCode, Name, Unit, Price, LimitPrice, OldAmount, NewAmount)
     SELECT d.AssortCode, d.DetailCode, m.Name, m.Unit, IFNULL(m.Price, 0), IFNULL(m.LimitPrice, 0), d.Amount, d.Amount
     FROM gsfoundation.GljAssortDetail d LEFT JOIN PriceMaterial m ON m.GljCode = d.DetailCode
