@@ -40,7 +40,10 @@ UPDATE PriceMaterial SET Price = IF(EXISTS (SELECT 1 FROM PriceMaterialDFS c WHE
   NEW.baseAndPrice, NEW.Price + NEW.BasePrice) WHERE GljCode = NEW.GljCode AND CHAR_LENGTH(NEW.TreeCode) = 4
 GO
 CREATE TRIGGER DelPriceMaterialDFS AFTER DELETE ON PriceMaterialDFS FOR EACH ROW
-DELETE FROM PriceMaterialDFSMachine WHERE GljCode = OLD.GljCode AND Sort = OLD.Sort AND OLD.GljCode NOT IN ('C110010', 'C110020', 'C110030')
+BEGIN
+  DELETE FROM PriceMaterialDFSMachine WHERE GljCode = OLD.GljCode AND OLD.GljCode NOT IN ('C110010', 'C110020', 'C110030');
+  DELETE FROM PriceMaterialDFSParMain WHERE GljCode = OLD.GljCode AND OLD.GljCode NOT IN ('C110010', 'C110020', 'C110030');
+END
 GO
 CREATE TRIGGER item AFTER DELETE ON ProjPrice FOR EACH ROW
 DELETE FROM ProjPriceAndRation WHERE PriceID = OLD.PriceID

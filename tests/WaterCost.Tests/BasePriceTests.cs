@@ -539,6 +539,29 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void ADeletedWaterZoneTakesItsPumpsAndParametersAndTheNextZoneStartsFresh()
+        {
+            FormItem item = Open("水价删区", 3);
+            BaseTree tree = item.ctrlBasePrice.PDFSCalCtrl.m_SCal_tree;
+            BaseGrid pumps = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PDFSCalCtrl, "m_SMachine_grid");
+            int code = tree.ColFixed + Business.PrjDfShui.PrjSTreeCalCols.ColMaterialCode;
+            GridPages.Click(tree, tree.UIElement.COMM_TREE_INSERTSUBST, tree.Rows.Fixed);
+            tree.Row = tree.Rows.Count - 1;
+            string zone = Convert.ToString(tree[tree.Row, code]);
+            Pick("machineCtrl", "MachineGrid", () => TheProgram.Click(pumps.UIElement.COMM_ADD), DialogResult.OK, "J4002");
+            TheProgram.Edit(pumps, pumps.Rows.Fixed, pumps.ColFixed + Business.PrjDfShui.PrjDMachineCalCols.ColNumberGG, "40");
+            string parameters = "SELECT GROUP_CONCAT(FldEle_Num ORDER BY FldEle_ID) FROM PriceMaterialDFSParMain WHERE GljCode = '{0}'";
+            TheProgram.Answer(DialogResult.Yes, () => GridPages.Click(tree, tree.UIElement.COMM_DELETE, tree.Row));
+            Assert.Equal("", Query(item, "SELECT GljCode FROM PriceMaterialDFSMachine WHERE GljCode = '" + zone + "' UNION SELECT GljCode FROM PriceMaterialDFSParMain WHERE GljCode = '" + zone + "'"));
+            GridPages.Click(tree, tree.UIElement.COMM_TREE_INSERTSUBST, tree.Rows.Fixed);
+            tree.Row = tree.Rows.Count - 1;
+            Assert.Equal(zone, Convert.ToString(tree[tree.Row, code]));
+            Assert.Equal(pumps.Rows.Fixed, pumps.Rows.Count);
+            Assert.Equal(Query(item, string.Format(parameters, "C110030")), Query(item, string.Format(parameters, zone)));
+            item.Close();
+        }
+
+        [Fact]
         public void CalculateAllPricesByTheFormulaOnlyTheMaterialsGivenItems()
         {
             FormItem item = Open("材料公式计算", 2);
