@@ -15,13 +15,17 @@ GO
 CREATE PROCEDURE GS_ProjPrice_Update(p_UpdatorName varchar(50), p_UserName varchar(50), p_PriceCode varchar(20), p_Name varchar(200), p_Unit varchar(50),
   p_Price decimal(19,4), p_FeeSortID int, p_ConstructPlan varchar(500), p_PriceID int, p_PriceSort int)
 BEGIN
+  DECLARE v_old varchar(20);
   IF EXISTS (SELECT 1 FROM ProjPrice WHERE PriceID = p_PriceID AND TRIM(UserName) <> '' AND TRIM(UserName) <> IFNULL(p_UpdatorName, '')) THEN
     SIGNAL SQLSTATE '45000' SET MESSAGE_TEXT = 'used';
   END IF;
-  UPDATE ProjRationDetail d JOIN ProjPrice p ON p.PriceCode = d.GljCode AND d.GljSort = 16 SET d.GljCode = p_PriceCode WHERE p.PriceID = p_PriceID;
+  SELECT PriceCode INTO v_old FROM ProjPrice WHERE PriceID = p_PriceID;
   UPDATE ProjPrice SET UserName = IFNULL(p_UserName, ''), PriceCode = p_PriceCode, Name = p_Name, Unit = IFNULL(p_Unit, ''), Price = IFNULL(p_Price, 0),
     FeeSortID = IFNULL(p_FeeSortID, -1), ConstructPlan = p_ConstructPlan, PriceSort = IFNULL(p_PriceSort, PriceSort)
   WHERE PriceID = p_PriceID;
+  IF v_old <> p_PriceCode THEN
+    UPDATE ProjRationDetail SET GljCode = p_PriceCode WHERE GljCode = v_old AND GljSort = 16;
+  END IF;
 END
 GO
 CREATE PROCEDURE GS_ProjPrice_Delete(p_UserName varchar(50), p_PriceID int)

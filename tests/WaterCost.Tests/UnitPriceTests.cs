@@ -248,6 +248,27 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void ARefusedIntermediatePriceCodeMovesNoLinesAndAFreeOneTakesThemAlong()
+        {
+            FormItem win = OpenPricePage("中间单价改号");
+            ShowTab(win, 2);
+            BaseGrid semi = win.m_PrjModule.m_prjPriceSemi.TheGrid;
+            Click(semi.UIElement.COMM_ADD);
+            Click(semi.UIElement.COMM_ADD);
+            ShowTab(win, 1);
+            Click(win.m_PrjModule.m_prjPriceSetup.TheGrid.UIElement.COMM_ADD);
+            TheProgram.Answer(() => Click(win.m_PrjModule.m_prjPriceRationSetup.TheGrid.UIElement.COMM_ADD), f => PickNorm(f, "00010002", "10002"), DialogResult.Yes);
+            TheProgram.Answer(() => Click(win.m_PrjModule.m_prjRationDetailSetup.TheGrid.UIElement.COMM_ADD), f => Choose(f, "semiPriceSelect", "m_GridSemiPrice", "R0001"), DialogResult.Yes);
+            ShowTab(win, 2);
+            string lines = "SELECT GROUP_CONCAT(GljCode) FROM ProjRationDetail WHERE GljSort = 16";
+            TheProgram.Edit(semi, RowOf(semi, PrjPriceCols.PriceCode, "R0001"), semi.ColFixed + PrjPriceCols.PriceCode, "R0002");
+            Assert.Equal("R0001,R0002", Query(win, "SELECT GROUP_CONCAT(PriceCode ORDER BY PriceCode) FROM ProjPrice WHERE PriceCode LIKE 'R%'"));
+            Assert.Equal("R0001", Query(win, lines));
+            TheProgram.Edit(semi, RowOf(semi, PrjPriceCols.PriceCode, "R0001"), semi.ColFixed + PrjPriceCols.PriceCode, "R0009");
+            Assert.Equal("R0009", Query(win, lines));
+        }
+
+        [Fact]
         public void ASubPriceIsCopiedOrLinkedIntoAnotherPrice()
         {
             FormItem win = PriceWithNorm("子单价", "00040001", "40001");
