@@ -432,11 +432,12 @@ namespace C1.Win.C1FlexGrid
         internal int ColWidth(Column c) { EnsureLayout(); return c.index < 0 ? 0 : colLeft[c.index + 1] - colLeft[c.index]; }
         internal int ColLeft(int c) { EnsureLayout(); return c < 0 ? 0 : colLeft[c]; }
 
+        /// <summary>Row -1 gives the column's bounds over all rows, column -1 the row's over all columns.</summary>
         Rectangle CellRect(int r, int c)
         {
-            int x = ViewRect.X + colLeft[c] - (c >= FixedCols ? ScrollX : 0);
-            int y = ViewRect.Y + rowTop[r] - (r >= FixedRows ? ScrollY : 0);
-            return new Rectangle(x, y, colLeft[c + 1] - colLeft[c], rowTop[r + 1] - rowTop[r]);
+            int x = c < 0 ? ViewRect.X : ViewRect.X + colLeft[c] - (c >= FixedCols ? ScrollX : 0);
+            int y = r < 0 ? ViewRect.Y : ViewRect.Y + rowTop[r] - (r >= FixedRows ? ScrollY : 0);
+            return new Rectangle(x, y, c < 0 ? colLeft[colLeft.Length - 1] : colLeft[c + 1] - colLeft[c], r < 0 ? rowTop[rowTop.Length - 1] : rowTop[r + 1] - rowTop[r]);
         }
 
         public Rectangle GetCellRect(int row, int col) { return GetCellRect(row, col, false); }
@@ -555,8 +556,10 @@ namespace C1.Win.C1FlexGrid
             {
                 AfterRowColChange?.Invoke(this, new RangeEventArgs(oldR, newR));
                 RowColChange?.Invoke(this, EventArgs.Empty);
-                // An editable cell that takes the cursor asks BeforeEdit first, which may give it its drop-down button.
-                if (CanEdit(r, c)) BeforeEdit?.Invoke(this, new RowColEventArgs(r, c));
+                // An editable cell that takes the cursor asks BeforeEdit before it is painted, which may give it its
+                // drop-down button: once what moved the cursor is done, and only while the cursor stays there.
+                if (CanEdit(r, c) && IsHandleCreated)
+                    BeginInvoke((MethodInvoker)delegate { if (row == r && col == c && CanEdit(r, c)) BeforeEdit?.Invoke(this, new RowColEventArgs(r, c)); });
             }
             SelChange?.Invoke(this, EventArgs.Empty);
             return true;

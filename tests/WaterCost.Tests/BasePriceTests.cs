@@ -145,11 +145,13 @@ namespace WaterCost.Tests
         }
 
 
-        /// <summary>Clicks 添加 on the page's grid field; returns the code column of the row it selects.</summary>
+        /// <summary>Clicks 添加 on the page's grid field, on its last row (an empty list has none to select);
+        /// returns the code column of the row it selects.</summary>
         static string Add(object page, string field, int codeCol)
         {
             BaseGrid grid = TheProgram.Field<BaseGrid>(page, field);
-            GridPages.Click(grid, grid.UIElement.COMM_ADD, Math.Max(grid.Rows.Fixed, grid.Rows.Count - 1));
+            if (grid.Rows.Count > grid.Rows.Fixed) GridPages.Click(grid, grid.UIElement.COMM_ADD, grid.Rows.Count - 1);
+            else TheProgram.Click(grid.UIElement.COMM_ADD);
             return Convert.ToString(grid[grid.Row, grid.ColFixed + codeCol]);
         }
 

@@ -51,6 +51,39 @@ namespace WaterCost.Tests
             item.Close();
         }
 
+        /// <summary>The main window's tip tells a refusal; showing the pages, a tree without a selected row
+        /// left idle, adding an equipment row and a water zone refuse nothing.</summary>
+        [Fact]
+        public void PagesShownLeftIdleAndAddedToShowNoWarning()
+        {
+            FormItem item = TheProgram.OpenWindow("无警告");
+            Control tip = BaseForm.TheMainStatusBar;
+            int shown = 0;
+            EventHandler count = delegate { if (tip.Visible) shown++; };
+            tip.VisibleChanged += count;
+            try
+            {
+                Action idle = () => { for (int i = 0; i < 20; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(10); } };
+                BaseTree fees;
+                GridPages.FetchFee(item, out fees);
+                idle();
+                fees.Row = -1;
+                fees.PrjDataAccess.UpdateCommandsStatus();  // what the program's idle runs for each grid
+                item.tabControl.SelectedIndex = 5;
+                idle();
+                item.tabControl.SelectedIndex = 1;
+                item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 8;
+                TheProgram.Click(TheProgram.Field<BaseGrid>(item.ctrlBasePrice.SBDriveFeeControl, "m_Grid_SBDriveFee").UIElement.COMM_ADD);
+                item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 3;
+                BaseTree zones = item.ctrlBasePrice.PDFSCalCtrl.m_SCal_tree;
+                GridPages.Click(zones, zones.UIElement.COMM_TREE_INSERTSUBST, zones.Rows.Fixed);
+                Application.DoEvents();
+            }
+            finally { tip.VisibleChanged -= count; }
+            Assert.Equal(0, shown);
+            item.Close();
+        }
+
         [Fact]
         public void ProjectPropertiesAreSavedWhenTheFieldIsLeft()
         {

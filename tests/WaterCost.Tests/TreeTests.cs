@@ -80,6 +80,17 @@ namespace WaterCost.Tests
             Click(tree.UIElement.COMM_TREE_INSERTSUBST, "利润");
             GridPages.Click(tree, tree.UIElement.COMM_TREE_INSERTSUBST, GridPages.RowOf(tree, Name, "利润") + 1);
             Assert.Equal("0008 利润,00080001 未命名,0009 材料补差", GridPages.Column(module, Saved + " LIMIT 7, 3"));
+            // The refusal is told in the main window's tip, which flashes for a while and goes away.
+            Control tip = BaseForm.TheMainStatusBar;
+            Assert.True(Until(() => tip.Visible && tip.Text == "超过最大层次！", 2));
+            Assert.True(Until(() => !tip.Visible, 5));
+        }
+
+        static bool Until(System.Func<bool> done, int seconds)
+        {
+            for (System.DateTime end = System.DateTime.Now.AddSeconds(seconds); !done() && System.DateTime.Now < end; System.Threading.Thread.Sleep(50))
+                Application.DoEvents();
+            return done();
         }
 
         [Fact]

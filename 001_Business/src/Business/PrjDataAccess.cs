@@ -570,7 +570,7 @@ namespace Business
                 TheGrid.UIElement.COMM_DELETE.Enabled = bbHasRow;
                 TheGrid.UIElement.COMM_SUM.Enabled = bbHasRow;
 
-                if (TheGrid.GridType != EnumGridType.TREE)
+                if (TheGrid.GridType != EnumGridType.TREE || !bbHasRow)
                     return;
 
                 // Tree buttons follow the current node: move down needs a next sibling, move up a

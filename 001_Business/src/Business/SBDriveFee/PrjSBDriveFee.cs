@@ -165,6 +165,8 @@ namespace Business.SBDriveFee
             dRow[PrjSBDriveFeeCols.colSBUserCode] = "";
             #endregion
 
+            // A plain grid inserts without a grid row, so only the data row takes the defaults.
+            if (_gridRow == null) return;
             #region gridrow
             _gridRow[colFixed + PrjSBDriveFeeCols.coldSBCarAndTrain] = 0;
             _gridRow[colFixed + PrjSBDriveFeeCols.colSBAllFee] = 0;

@@ -127,6 +127,7 @@ namespace WaterCost.Ixtator
 
 		private static void ShowWarringStatusBarText(BaseGrid grid, string message)
 		{
+			ShowNormalStatusBarText(grid, message);
 		}
 
 		public BaseForm()

@@ -267,7 +267,9 @@ namespace Business.PageControls.Report
 		{
 			Cursor.Current=Cursors.WaitCursor;
 
-			m_ReportSort.UpdateData(true,null,null);
+			// The report tree is filled in LoadInitial and has no data access to reload from.
+			if (m_ReportSort.PrjDataAccess != null)
+				m_ReportSort.UpdateData(true,null,null);
 
 			Cursor.Current=Cursors.Default;
 		}

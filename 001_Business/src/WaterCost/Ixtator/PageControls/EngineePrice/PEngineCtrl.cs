@@ -530,9 +530,10 @@ namespace WaterCost.Ixtator.PageControls.EngineePrice
 		protected override void FuncRefreshDataForSelected()
 		{
 			// Only the price grid is reloaded here, with no parameters, followed by the add-ration
-			// panel.
+			// panel once it has been loaded (its grids get their data access in its Load).
 			Price.TheGrid.UpdateData(true,null,null) ; 
-            addRation.RefreshDataForSelected();
+            if (addRation.Created)
+                addRation.RefreshDataForSelected();
 		}
 		//施工方法改变时,编辑工程预算表格
 		private void TextSghf_TextChanged(object sender, System.EventArgs e)
