@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using Business;
@@ -186,6 +187,25 @@ namespace WaterCost.Tests
                 Assert.Equal(500m, Scalar(win, "SELECT Total FROM ProjTable WHERE Name = '交通工程'"));
                 Assert.Equal(1500m, Scalar(win, "SELECT Total FROM ProjTable WHERE SortID = 1 AND TreeCode = '0001'"));
                 Assert.Equal(1500m, Scalar(win, "SELECT SortTotal FROM ProjTableSort WHERE SortID = 1"));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
+        public void ComputingAllTotalsTheOtherFeesWhoseTabWasNeverShown()
+        {
+            FormItem win = TheProgram.OpenWindow("独立费用");
+            try
+            {
+                Sql(win, "UPDATE ProjTable SET CalBase = '2', Price = 1500 WHERE SortID = 5 AND TreeCode = '00010001'");
+                Control tip = BaseForm.TheMainStatusBar;
+                int shown = 0;
+                EventHandler count = delegate { if (tip.Visible) shown++; };
+                tip.VisibleChanged += count;
+                try { TheProgram.Click(TheProgram.Field<C1.Win.C1Command.C1Command>(win, "ITEM_Func_All")); }
+                finally { tip.VisibleChanged -= count; }
+                Assert.Equal(0, shown);
+                Assert.Equal(3000m, Scalar(win, "SELECT SortTotal FROM ProjTableSort WHERE SortID = 5"));
             }
             finally { win.Close(); }
         }

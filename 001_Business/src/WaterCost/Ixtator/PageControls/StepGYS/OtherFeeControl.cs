@@ -200,6 +200,7 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
                 basetree.InitialBaseGrid(null, ee);
                 basetree.UpdateData(true, Business.Static.EngineeListType.OtherFee, null);
                 basetree.BindData(null);
+                basetree.Row = basetree.Rows.Fixed;
                 ee.AggreteAllTotalNode();
             }
             else
