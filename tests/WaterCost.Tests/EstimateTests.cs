@@ -1,4 +1,3 @@
-using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using Business;
@@ -198,13 +197,7 @@ namespace WaterCost.Tests
             try
             {
                 Sql(win, "UPDATE ProjTable SET CalBase = '2', Price = 1500 WHERE SortID = 5 AND TreeCode = '00010001'");
-                Control tip = BaseForm.TheMainStatusBar;
-                int shown = 0;
-                EventHandler count = delegate { if (tip.Visible) shown++; };
-                tip.VisibleChanged += count;
-                try { TheProgram.Click(TheProgram.Field<C1.Win.C1Command.C1Command>(win, "ITEM_Func_All")); }
-                finally { tip.VisibleChanged -= count; }
-                Assert.Equal(0, shown);
+                Assert.Equal(0, TheProgram.TipsShown(() => TheProgram.Click(TheProgram.Field<C1.Win.C1Command.C1Command>(win, "ITEM_Func_All"))));
                 Assert.Equal(3000m, Scalar(win, "SELECT SortTotal FROM ProjTableSort WHERE SortID = 5"));
             }
             finally { win.Close(); }

@@ -57,11 +57,7 @@ namespace WaterCost.Tests
         public void PagesShownLeftIdleAndAddedToShowNoWarning()
         {
             FormItem item = TheProgram.OpenWindow("无警告");
-            Control tip = BaseForm.TheMainStatusBar;
-            int shown = 0;
-            EventHandler count = delegate { if (tip.Visible) shown++; };
-            tip.VisibleChanged += count;
-            try
+            Assert.Equal(0, TheProgram.TipsShown(() =>
             {
                 Action idle = () => { for (int i = 0; i < 20; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(10); } };
                 BaseTree fees;
@@ -78,9 +74,7 @@ namespace WaterCost.Tests
                 BaseTree zones = item.ctrlBasePrice.PDFSCalCtrl.m_SCal_tree;
                 GridPages.Click(zones, zones.UIElement.COMM_TREE_INSERTSUBST, zones.Rows.Fixed);
                 Application.DoEvents();
-            }
-            finally { tip.VisibleChanged -= count; }
-            Assert.Equal(0, shown);
+            }));
             item.Close();
         }
 

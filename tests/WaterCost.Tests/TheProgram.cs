@@ -208,6 +208,18 @@ namespace WaterCost.Tests
             typeof(C1.Win.C1Command.C1Command).GetMethod("Invoke", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(command, null);
         }
 
+        /// <summary>How often the main window's tip (BaseForm.TheMainStatusBar) is shown while <paramref name="act"/> runs.</summary>
+        public static int TipsShown(Action act)
+        {
+            Control tip = BaseForm.TheMainStatusBar;
+            int shown = 0;
+            EventHandler count = delegate { if (tip.Visible) shown++; };
+            tip.VisibleChanged += count;
+            try { act(); }
+            finally { tip.VisibleChanged -= count; }
+            return shown;
+        }
+
         /// <summary>Types text into a grid cell as the user would: the grid's editor opens, takes the text and closes.</summary>
         public static void Edit(C1.Win.C1FlexGrid.C1FlexGridBase grid, int row, int col, string text)
         {
