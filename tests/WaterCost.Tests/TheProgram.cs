@@ -277,6 +277,9 @@ namespace WaterCost.Tests
                     if (Waiting(f) && (f.DialogResult == DialogResult.None || !answered.Contains(f) || MessageText(f) != null)) top = f;
                 if (top == null || busy.Contains(top)) return;
                 answered.Add(top);
+                // Mono's MessageBox leaves its form undisposed, and a form's finalizer lays out its owner, whose
+                // fonts may be finalized first: a GDI+ error that ends the test process, even at its exit.
+                GC.SuppressFinalize(top);
                 FormClosedEventHandler closed = null;
                 closed = delegate { answered.Remove(top); top.FormClosed -= closed; };
                 top.FormClosed += closed;
