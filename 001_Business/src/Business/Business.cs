@@ -392,7 +392,7 @@ namespace Business
 				// In multi-user mode the user name hash is appended, so each user gets a separate
 				// flag. For example database P1, cando X and hash 123 give ##P1X123.
 				if(multiUser)
-					txtSQL="SELECT 1 AS CANDO INTO ##"+Connection.Database+cando.ToString()+DataLayer.FoundationConnstr.UserName.GetHashCode().ToString( );
+					txtSQL="SELECT 1 AS CANDO INTO [##"+Connection.Database+cando.ToString()+DataLayer.FoundationConnstr.UserName.GetHashCode().ToString( )+"]";
 				else
 					txtSQL="SELECT 1 AS CANDO INTO ##"+Connection.Database+cando.ToString();
 				DataLayer.SqlHelper.ExecuteNonQuery(Connection,CommandType.Text,txtSQL);
@@ -419,7 +419,7 @@ namespace Business
 				this.LockConnection();
 				string txtSQL=null;
 				if(multiUser)
-					txtSQL="DROP TABLE ##"+Connection.Database+cando.ToString()+DataLayer.FoundationConnstr.UserName.GetHashCode().ToString();
+					txtSQL="DROP TABLE [##"+Connection.Database+cando.ToString()+DataLayer.FoundationConnstr.UserName.GetHashCode().ToString()+"]";
 				else
 					txtSQL="DROP TABLE ##"+Connection.Database+cando.ToString();
 				DataLayer.SqlHelper.ExecuteNonQuery(Connection,CommandType.Text,txtSQL);
