@@ -110,6 +110,7 @@ namespace Business.DataAccess.PrjReport.ReportClass
 			}
 			catch(Exception)
 			{
+				throw;
 			}
 		}
 
