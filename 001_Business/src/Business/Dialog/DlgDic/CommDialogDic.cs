@@ -341,7 +341,7 @@ namespace Business.Dialog.DlgDic
 		{
 			string sql = "update {0} set {1}='{2}' where {3}={4}";
 			string temp = (c1FlexGrid[e.Row,3] == null ? "" : c1FlexGrid[e.Row,3].ToString().Trim());
-			temp=temp.Replace("m2","㎡").Replace("M2","㎡").Replace("m3","㎡").Replace("M3","㎡");
+			temp=temp.Replace("m2","㎡").Replace("M2","㎡").Replace("m3","㎥").Replace("M3","㎥");
 			// Doubling single quotes keeps the name inside the quoted SQL literal.
 			temp = temp.Replace("'", "''");
 			sql = string.Format(sql, dicTableName,keyName, temp, IdName, c1FlexGrid[e.Row,1]);		
