@@ -131,6 +131,10 @@ namespace Business.Dialog.DlgInsertDetail
 			double diffRight = double.MaxValue;
 			for (int i = 0; i < rows.Count ;i++)
 			{
+				if (rows[i]["NumberSort"].ToString().StartsWith("增"))
+				{
+					continue;
+				}//跳过插值元素文本中所有含"增"的行
 				//获取插值元素的值
 				double t1 = double.Parse(rows[i]["Number"].ToString());
 				double diff = model - t1;
