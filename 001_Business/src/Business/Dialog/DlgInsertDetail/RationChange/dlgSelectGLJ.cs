@@ -516,6 +516,7 @@ namespace Business.Dialog.DlgInsertDetail.RationChange
 				// Removing "%" and "'" keeps the typed text from closing the quoted LIKE literal
 				// or adding wildcards of its own.
 				key = key.Replace ("%","").Replace ("'","");
+				key = System.Text.RegularExpressions.Regex.Replace(key, @"[\*\[\]]", "[$0]");
 				// Surrounding "%" gives a contains match, so "ab" becomes " Spell LIKE '%ab%' OR
 				// GljCode LIKE '%ab%' OR Name LIKE '%ab%'".
 				key = "%" + key + "%";
