@@ -499,8 +499,9 @@ namespace Business.Dialog {
             if (e.Row < m_GridAnalyseGrid.Rows.Fixed || e.Row >= m_GridAnalyseGrid.Rows.Count || e.Col < m_GridAnalyseGrid.Cols.Fixed || e.Col >= m_GridAnalyseGrid.Cols.Count) return;
             if (e.Col == m_GridAnalyseGrid.Cols.Fixed + AnalyseTableCols.Amount) {
                 // An amount within 1e-7 of exactly 100 is drawn blank. The tolerance absorbs
-                // floating-point error. An empty cell would throw in the parse.
-                double amount = double.Parse(m_GridAnalyseGrid[e.Row, e.Col].ToString());
+                // floating-point error. An empty cell is left as it is.
+                double amount;
+                if (!double.TryParse(Convert.ToString(m_GridAnalyseGrid[e.Row, e.Col]), out amount)) return;
                 if (Math.Abs(amount - 100) < 0.0000001) e.Text = "";
             }
         }
