@@ -724,17 +724,16 @@ namespace Business.EngineePrice
             double[] values = new double[tokens.Length];
             Debug.Write(feeName + "(" + formular + ")");
 
+            // The percent comes from this row's own Fee column and scales the combined result
+            // once. For example, with Fee 50 and a formula A+B where A is 200 and B is 100, the
+            // result is 0.5 × 300 = 150.
+            double percent = double.Parse(row["fee"].ToString()) / 100.00;
             for (int i = 0; i < tokens.Length; i++)
             {
-                // The percent comes from this row's own Fee column and is applied to every operand
-                // before the formula combines them. For example, with Fee 50 and a formula A+B
-                // where A is 200 and B is 100, the result is 100+50 = 150. For a product of two
-                // tokens the percent would therefore be applied twice.
-                double percent = double.Parse(row["fee"].ToString()) / 100.00;
                 Debug.WriteLine("    百分比：" + row["fee"].ToString());
-                values[i] = calcluteFee(tokens[i], fee) * percent;
+                values[i] = calcluteFee(tokens[i], fee);
             }
-            fee[feeName] = par.GetResult(values);
+            fee[feeName] = par.GetResult(values) * percent;
             return (double)fee[feeName];
         }
 

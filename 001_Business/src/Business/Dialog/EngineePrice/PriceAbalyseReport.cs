@@ -125,16 +125,16 @@ namespace Business.Dialog.EngineePrice
 
                 double[] value = new double[keys.Length];
                 System.Diagnostics.Debug.Write(feeName + "(" + calBase + ")");
+                // The row's percentage scales the combined result once, after the parser combines
+                // the operands. So (A+B) at 10% becomes 0.1(A+B).
+                double p = double.Parse(row["fee"].ToString()) / 100;
                 for (int i = 0; i < keys.Length; i++)
                 {
-                    // The row's percentage scales every operand before the parser combines them.
-                    // So (A+B) at 10% becomes 0.1A + 0.1B, which equals 0.1(A+B) only for linear
-                    // formulas.
-                    double p = double.Parse(row["fee"].ToString()) / 100;
                     System.Diagnostics.Debug.WriteLine("    百分比：" + row["fee"].ToString());
-                    value[i] = calcluteFee(keys[i], fee) * p;
+                    value[i] = calcluteFee(keys[i], fee);
                 }
                 fee[feeName] = parser.GetResult(value);
+                fee[feeName] = (double)fee[feeName] * p;
                 return (double)fee[feeName];
             }
         }
