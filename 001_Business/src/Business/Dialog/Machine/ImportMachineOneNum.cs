@@ -126,5 +126,11 @@ namespace Business.Dialog.Machine
 			// selected.
 			ButtonImport.Enabled = (listMachineOneNumSort.SelectedIndex >= 0);
 		}
+
+		protected override void OnClosed(EventArgs e)
+		{
+			Application.Idle -= new EventHandler(Application_Idle);
+			base.OnClosed(e);
+		}
 	}
 }
