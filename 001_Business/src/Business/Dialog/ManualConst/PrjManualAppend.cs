@@ -95,8 +95,10 @@ namespace Business.Dialog.ManualConst
             // unchanged.
             if(e.Col == grid.ColFixed + PrjManualAppendCols.GzAndAdvance || e.Col == grid.ColFixed + PrjManualAppendCols.Cj)
             {                                
-                // An empty or non-numeric cell makes double.Parse throw during painting.
-                double  x = double.Parse( grid[e.Row, e.Col].ToString());
+                // An empty or non-numeric cell is painted as it is.
+                double  x;
+                if (!double.TryParse(Convert.ToString(grid[e.Row, e.Col]), out x))
+                    return;
                 // For example, 0.125 becomes "12.5%"; binary rounding can give long text such as
                 // "7.000000000000001%".
                 string tx = (x*100).ToString()+"%";
