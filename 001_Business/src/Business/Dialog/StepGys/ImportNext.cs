@@ -195,10 +195,10 @@ namespace Business.Dialog.StepGys
             int sheetIndex = cellImport.GetCurSheet();
 			cellImport.GetSelectRange(ref left,ref top,ref right,ref bottom);
             if (right - left < 0 || bottom - top < 0) return;
-            // Data columns are rebuilt. The column count is the larger of right - left and the
+            // Data columns are rebuilt. The column count is the larger of right - left + 1 and the
             // number of mappable fields, and row 1 is preset to the field indices in order.
             this.m_StepGYSTree.Cols.RemoveRange(this.m_StepGYSTree.Cols.Fixed, this.m_StepGYSTree.Cols.Count - 1);
-            int colCount = right - left;
+            int colCount = right - left + 1;
             colCount = colCount > dict.Count ? colCount : dict.Count;
             for (int i = 0; i < colCount; i++)
             {
@@ -355,7 +355,7 @@ namespace Business.Dialog.StepGys
         /// </summary>
         private string genCurTreeCode()
 		{
-			string sqlMC = @"SELECT '0001'+ case len(MAX(substring(TreeCode, 5, 8))) "+
+			string sqlMC = @"SELECT '0001'+ case isnull(len(MAX(substring(TreeCode, 5, 8))), 0) "+
 				"when 0 then '0001' else MAX(substring(TreeCode, 5, 4)) end AS MaxTreeCode "+
 				"FROM ProjTable WHERE (SortID = {0})";
 			sqlMC =string.Format(sqlMC, TheStepGys.SortID);
