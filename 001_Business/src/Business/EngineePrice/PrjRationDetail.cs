@@ -288,10 +288,9 @@ namespace Business.EngineePrice
             if (dr[PrjRationFetailCols.Team].ToString().Trim().Length > 0)//选班组
             {
 
-                // grid.Row is used to index the parent grid here, so this reads the parent's
-                // AllowEdit from the detail grid's current row number.
+                // The parent's AllowEdit is read from the parent grid's current row.
                 if (!(bool)grid.ParentGrid.ParentGrid[grid.ParentGrid.ParentGrid.Row, grid.ParentGrid.ParentGrid.Cols.Fixed + PrjPriceCols.allowEdit] &&
-                    !(bool)grid.ParentGrid[grid.Row, grid.Cols.Fixed + PrjPriceRationCols.AllowEdit])
+                    !(bool)grid.ParentGrid[grid.ParentGrid.Row, grid.ParentGrid.Cols.Fixed + PrjPriceRationCols.AllowEdit])
                     return;
                 int code_c = grid.Cols.Fixed + PrjRationFetailCols.GljCode;
                 int id_c = grid.ColFixed + PrjRationFetailCols.GljId;
@@ -310,7 +309,7 @@ namespace Business.EngineePrice
                     if ("混凝土".Equals(dr[PrjRationFetailCols.Name].ToString().Trim()) || dr[PrjRationFetailCols.Name].ToString().Trim().EndsWith("砂浆") || dr[PrjRationFetailCols.GljCode].ToString().Trim().StartsWith("CHNT"))
                     {
                         if (!(bool)grid.ParentGrid.ParentGrid[grid.ParentGrid.ParentGrid.Row, grid.ParentGrid.ParentGrid.Cols.Fixed + PrjPriceCols.allowEdit] &&
-                            !(bool)grid.ParentGrid[grid.Row, grid.Cols.Fixed + PrjPriceRationCols.AllowEdit])
+                            !(bool)grid.ParentGrid[grid.ParentGrid.Row, grid.ParentGrid.Cols.Fixed + PrjPriceRationCols.AllowEdit])
                             return;
                         int code_c = grid.Cols.Fixed + PrjRationFetailCols.GljCode;
                         int id_c = grid.ColFixed + PrjRationFetailCols.GljId;
@@ -326,7 +325,7 @@ namespace Business.EngineePrice
                 if (dr[PrjRationFetailCols.GljCode].ToString().Trim().StartsWith("Q") || GljType.Semi == int.Parse( dr[PrjRationFetailCols.GljSort].ToString()))
                 {
                     if (!(bool)grid.ParentGrid.ParentGrid[grid.ParentGrid.ParentGrid.Row, grid.ParentGrid.ParentGrid.Cols.Fixed + PrjPriceCols.allowEdit] &&
-                        !(bool)grid.ParentGrid[grid.Row, grid.Cols.Fixed + PrjPriceRationCols.AllowEdit])
+                        !(bool)grid.ParentGrid[grid.ParentGrid.Row, grid.ParentGrid.Cols.Fixed + PrjPriceRationCols.AllowEdit])
                         return;
                     int code_c = grid.Cols.Fixed + PrjRationFetailCols.GljCode;
                     int id_c = grid.ColFixed + PrjRationFetailCols.GljId;
