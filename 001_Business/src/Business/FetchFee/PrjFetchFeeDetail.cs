@@ -155,7 +155,7 @@ namespace Business.FetchFee
             // The rate can only be edited for items whose unit is %; other units keep their stored
             // rate.
             if(col == PrjFetchFeedetailCols.ColFee)
-                e.Cancel = !grid[e.Row,grid.Cols.Fixed+PrjFetchFeedetailCols.ColUnit].Equals("%");
+                e.Cancel = !"%".Equals(grid[e.Row,grid.Cols.Fixed+PrjFetchFeedetailCols.ColUnit]);
 
         }
 		        
@@ -189,7 +189,7 @@ namespace Business.FetchFee
                     if(e.Row >= grid.Rows.Fixed)
                     {
                         //非费率费率不显示0.00;
-                        if(!grid[e.Row,grid.Cols.Fixed + PrjFetchFeedetailCols.ColUnit].Equals("%"))
+                        if(!"%".Equals(grid[e.Row,grid.Cols.Fixed + PrjFetchFeedetailCols.ColUnit]))
                         {
                             e.Text = "";
                         }
