@@ -100,9 +100,8 @@ namespace Business.Function
                     }
                     else if ((RealOption == ImportAction.New) && (NewCmd != null))
                     {
-                        // Unlike the other commands, this stores the affected row count, not a
-                        // scalar.
-                        outParameters = NewCmd.ExecuteNonQuery();
+                        // Like the other commands, this stores the scalar the command returns.
+                        outParameters = NewCmd.ExecuteScalar();
                         IsAction = ImportAction.New;
                     }
 
