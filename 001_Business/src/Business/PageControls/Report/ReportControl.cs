@@ -749,6 +749,8 @@ namespace Business.PageControls.Report
 		private void COMM_REPORTSAVE_Click(object sender, C1.Win.C1Command.ClickEventArgs e)
 		{
 			object rptObj=null;
+			if (m_NowReport == null)
+				return;
 			// SaveToBuffer reports failure with 0 or less. In that case nothing is passed to
 			// SaveReport.
 			int iret=cell_Report.SaveToBuffer(ref rptObj);
@@ -833,8 +835,8 @@ namespace Business.PageControls.Report
 			}
 
 			#region 如果文件中的描述不能读取
-			// funcresult starts true. If OpenFile or a later step throws before funcresult is
-			// reassigned, the method can still return true.
+			// funcresult starts true. If OpenFile or a later step throws, it is set to false and
+			// the method returns false.
 			bool funcresult = true;
 			int startSheetNo = 0;
 			// With -1 as the end sheet, nothing is written until GetTotalSheets has run. For a
@@ -862,11 +864,12 @@ namespace Business.PageControls.Report
 			}
 			catch
 			{
+				funcresult = false;
 			}
 			finally
 			{
 				// This runs in finally so the control is enabled again and the cursor restored,
-				// even after an exception swallowed by the empty catch above.
+				// even after an exception caught above.
 				this.Enabled=true;
 				Cursor.Current = Cursors.Default;
 			}
