@@ -416,8 +416,8 @@ namespace Business.PrjAssort
                         strSql = string.Format(strSql, SqlText(dlg.TheSelectedTable.Rows[0]["代号"]),
                            SqlText(dlg.TheSelectedTable.Rows[0]["名称"]),
                            SqlText("t".Equals(dlg.TheSelectedTable.Rows[0]["单位"]) ? "kg" : dlg.TheSelectedTable.Rows[0]["单位"]),
-                                                 SqlNumber(dlg.TheSelectedTable.Rows[0]["预算单价"]),
-                           SqlNumber(dlg.TheSelectedTable.Rows[0]["基价"]),
+                                                 SqlNumber("t".Equals(dlg.TheSelectedTable.Rows[0]["单位"]) ? Convert.ToDecimal(dlg.TheSelectedTable.Rows[0]["预算单价"]) / 1000m : Convert.ToDecimal(dlg.TheSelectedTable.Rows[0]["预算单价"])),
+                           SqlNumber("t".Equals(dlg.TheSelectedTable.Rows[0]["单位"]) ? Convert.ToDecimal(dlg.TheSelectedTable.Rows[0]["基价"]) / 1000m : Convert.ToDecimal(dlg.TheSelectedTable.Rows[0]["基价"])),
                            SqlText(TheGrid[TheGrid.Row, TheGrid.ColFixed + PrjAssortDetailCols.GljCode]),
                            SqlText(TheGrid[TheGrid.Row, TheGrid.ColFixed + PrjAssortDetailCols.DetailCode]));
                     }
@@ -427,8 +427,8 @@ namespace Business.PrjAssort
                         strSql = string.Format(strSql, SqlText(dlg.TheSelectedTable.Rows[0]["代号"]),
                            SqlText(dlg.TheSelectedTable.Rows[0]["名称"]),
                            SqlText("t".Equals(dlg.TheSelectedTable.Rows[0]["单位"]) ? "kg" : dlg.TheSelectedTable.Rows[0]["单位"]),
-                           SqlNumber(dlg.TheSelectedTable.Rows[0]["预算单价"]),
-                           SqlNumber(dlg.TheSelectedTable.Rows[0]["基价"]),
+                           SqlNumber("t".Equals(dlg.TheSelectedTable.Rows[0]["单位"]) ? Convert.ToDecimal(dlg.TheSelectedTable.Rows[0]["预算单价"]) / 1000m : Convert.ToDecimal(dlg.TheSelectedTable.Rows[0]["预算单价"])),
+                           SqlNumber("t".Equals(dlg.TheSelectedTable.Rows[0]["单位"]) ? Convert.ToDecimal(dlg.TheSelectedTable.Rows[0]["基价"]) / 1000m : Convert.ToDecimal(dlg.TheSelectedTable.Rows[0]["基价"])),
                            SqlText(TheGrid[TheGrid.Row, TheGrid.ColFixed + PrjAssortDetailCols.DetailCode]));
                     }
 
@@ -579,11 +579,11 @@ namespace Business.PrjAssort
                     TheModule.ExecuteNonQuery(CommandType.Text, Sqls[n]);
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
-                // Any failure while building or running the updates is discarded silently, and the
+                // Any failure while building or running the updates is reported, and the
                 // caller still recomputes prices and refreshes afterwards.
-                ;
+                ExceptionFinction.HandleOtherExption(ex, this);
             }
         }
 
