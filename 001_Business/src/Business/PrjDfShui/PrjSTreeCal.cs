@@ -425,7 +425,7 @@ namespace Business.PrjDfShui
 			{
 				// A TreeId of -1 would match every unlinked row, which also holds -1 in
 				// BasepriceNumber.
-				treeid= -1;
+				return;
 			}
 
 			
