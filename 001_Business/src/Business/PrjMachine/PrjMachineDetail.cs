@@ -146,6 +146,7 @@ namespace Business.PrjMachine
                     {
                         _row["单位"] = "kg";
                         _row["预算单价"] = CommonCSharp.Function.Div(_row["预算单价"], 1000);
+                        _row["基价"] = CommonCSharp.Function.Div(_row["基价"], 1000);
                         _row["数量"] = CommonCSharp.Function.Multi(_row["数量"], 1000);
                     }
 
