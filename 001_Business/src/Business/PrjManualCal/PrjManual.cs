@@ -479,7 +479,7 @@ namespace Business.PrjManualCal
             if (modifiedTable.Rows.Count <= 0)
                 return;
             StringBuilder builder = new StringBuilder();
-            builder.Append("SELECT TreeID, TreeCode, GLjCode, UserCode, Name, Unit, Formula,Price,IsPrice,Memo FROM PriceManualCAL ");
+            builder.Append("SELECT TreeID, TreeCode, GLjCode, UserCode, Name, Unit, Formula,CalBase,Price,IsPrice,Memo FROM PriceManualCAL ");
             // The leading 'Unknown' entry keeps the IN list valid so every selected code can be
             // added with a comma before it.
             builder.Append("where GLjCode in('Unknown'");
@@ -518,9 +518,18 @@ namespace Business.PrjManualCal
             {
                 // The suffix keeps a pasted row from taking the code of the row it was copied
                 // from.
+                object oldCode = row[PrjManualCols.GljCode];
                 row[PrjManualCols.GljCode] = row[PrjManualCols.GljCode] + "_复制";
                 row[PrjManualCols.AllowDelete] = true;
                 UpdateData(true, row, DataRowState.Added);
+                // The copied calculation details are written under the pasted row's new code.
+                DataRow[] mcdrs = dt.Tables[1].Select("GLjCode='" + QuoteSql(oldCode) + "'");
+                foreach (DataRow rx in mcdrs)
+                {
+                    rx[PrjManualCalCols.ColGLjCode] = row[PrjManualCols.GljCode];
+                    SqlCommand insertCmd = TheModule.m_PrjManualCal.Get_InsertCommand(rx);
+                    insertCmd.ExecuteNonQuery();
+                }
             }
         }
         #endregion
