@@ -175,14 +175,17 @@ namespace Business.PrjManualCal
 		{
 			if (dRow == null)
 				return;
-			// New rows always get the unit 工时, are not priced (IsPrice 0) and are tied to the
-			// parent's GljCode.
-			gridRow[colFixed + PrjManualCols.Unit] = "工时";
+			// New rows are tied to the parent's GljCode. Rows typed into the grid also get the
+			// unit 工时 and are not priced (IsPrice 0).
 			if (gridRow != null)	//直接输入
+			{
+				gridRow[colFixed + PrjManualCols.Unit] = "工时";
 				MapC1Row2DataRow(gridRow, dRow, colFixed);
+			}
 			dRow[PrjManualCalCols.ColGLjCode] = parentGridRow[parentColFixed + PrjManualCols.GljCode];
 
-			gridRow[PrjManualCalCols.ColIsPrice + colFixed] = 0;
+			if (gridRow != null)
+				gridRow[PrjManualCalCols.ColIsPrice + colFixed] = 0;
 		}
 
 
@@ -242,7 +245,7 @@ namespace Business.PrjManualCal
 				grid[row, colPrice] = 0;
 
 				//目前只对单价进行编辑
-				if (varFormula.ToString().Trim().Length <= 0)
+				if (varFormula == null || varFormula.ToString().Trim().Length <= 0)
 					return;
 
 				ReplaceConstAfterFormulaChanged(ref varFormula, row);
@@ -304,8 +307,8 @@ namespace Business.PrjManualCal
 
 
 		/// <summary>
-		/// A5000 aggregation: level-1 nodes add 0, and every other node adds its own value. If any
-		/// value fails to parse, the running sum restarts at 0 and later rows keep adding. A null
+		/// A5000 aggregation: level-1 nodes add 0, and every other node adds its own value. A
+		/// value that fails to parse adds 0. A null
 		/// list gives 0.
 		/// </summary>
 		static double AggreteA5000Sum(System.Collections.ArrayList _rows, int col, int colPercent)
@@ -330,7 +333,7 @@ namespace Business.PrjManualCal
 					}
 					catch (System.Exception)
 					{
-						dblResult = 0;
+						dblResult += 0;
 					}
 				}
 				return dblResult;
@@ -354,11 +357,11 @@ namespace Business.PrjManualCal
 			int colFormula = grid.ColFixed + PrjManualCalCols.ColFormula;
 			int colIsPrice = grid.ColFixed + PrjManualCalCols.ColIsPrice;
 			int colPrice = grid.ColFixed + PrjManualCalCols.ColPrice;
-			// At most one row is priced: the row under the mouse gets 1, and all others get 0. The
+			// At most one row is priced: the edited row gets 1, and all others get 0. The
 			// parent price is then taken from the edited row.
 			for (int i = grid.Rows.Fixed; i < grid.Rows.Count; i++)
 			{
-				if (i != grid.MouseRow)
+				if (i != e.Row)
 					grid[i, colIsPrice,true] = 0;
 				else
 					grid[i, colIsPrice, true] = 1;
