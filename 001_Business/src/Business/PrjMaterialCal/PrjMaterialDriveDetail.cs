@@ -171,9 +171,9 @@ namespace Business.PrjMaterialCal
                 else
                     v2 = CustomFormula.CalcluteNormalExpress.Calclute(exp2.ToString());
 
-                // On success the stored amount is the main formula's value alone; the other-fee
-                // result is computed but not added.
-                v3 = v1;
+                // On success the stored amount is the main formula's value plus the other-fee
+                // result.
+                v3 = v1 + v2;
             }
             catch (Exception ex)
             {
