@@ -151,7 +151,7 @@ BEGIN
 END
 GO
 CREATE PROCEDURE GS_MaterialDriveFee_Select()
-SELECT driveSortID, driveSortName, driveunit, TranGoodGride, BoatGoodGrid, CarGoodGrid, OtherGoodGride, TranGoodNum, CarGoodNum, BoatGoodNum, OtherGoodNum,
+SELECT driveSortID, driveSortName, driveunit, TranGoodGride, CarGoodGrid, BoatGoodGrid, OtherGoodGride, TranGoodNum, CarGoodNum, BoatGoodNum, OtherGoodNum,
   TranAllPercent, TranPartPercent, Price
 FROM priceMaterialDriveSort ORDER BY driveSortID
 GO

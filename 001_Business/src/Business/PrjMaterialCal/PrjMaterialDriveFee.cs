@@ -22,8 +22,8 @@ namespace Business.PrjMaterialCal
         public static int ColdriveSortName = 1;
         public static int Coldriveunit = 2;
         public static int ColTranGoodGride = 3;
-        public static int ColBoatGoodGrid = 4;
-        public static int ColCarGoodGrid=5;
+        public static int ColBoatGoodGrid = 5;
+        public static int ColCarGoodGrid=4;
         public static int ColOtherGoodGride = 6;
         public static int ColTranGoodNum = 7;
         public static int ColCarGoodNum = 8;
