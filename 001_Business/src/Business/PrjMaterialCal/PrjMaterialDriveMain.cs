@@ -134,7 +134,7 @@ namespace Business.PrjMaterialCal
 			base.OnBeforeShowGrid (grid);
 			if(grid==null)
 				return;
-			if(grid.Rows.Count<=0)
+			if(grid.Rows.Count<=1)
 				return;
 			grid.Row =1;
 		}
