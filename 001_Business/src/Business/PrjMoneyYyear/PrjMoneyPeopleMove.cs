@@ -317,12 +317,15 @@ namespace Business.PrjMoneyYyear
 			dRow[PrjMoneyPeopleMoveCols.Colformula]="";	
 			dRow[PrjMoneyPeopleMoveCols.Colcode]="";
 			dRow[PrjMoneyPeopleMoveCols.Colcodesort]=-1;
-			_gridRow[colFixed+PrjMoneyPeopleMoveCols.Coltotol]=0;
-			_gridRow[colFixed+PrjMoneyPeopleMoveCols.Colname]="";
-			_gridRow[colFixed+PrjMoneyPeopleMoveCols.Colmemo]="";
-			_gridRow[colFixed+PrjMoneyPeopleMoveCols.Colformula]="";
-			_gridRow[colFixed+PrjMoneyPeopleMoveCols.Colcode]="";
-			_gridRow[colFixed+PrjMoneyPeopleMoveCols.Colcodesort]=-1;
+			if(_gridRow!=null)
+			{
+				_gridRow[colFixed+PrjMoneyPeopleMoveCols.Coltotol]=0;
+				_gridRow[colFixed+PrjMoneyPeopleMoveCols.Colname]="";
+				_gridRow[colFixed+PrjMoneyPeopleMoveCols.Colmemo]="";
+				_gridRow[colFixed+PrjMoneyPeopleMoveCols.Colformula]="";
+				_gridRow[colFixed+PrjMoneyPeopleMoveCols.Colcode]="";
+				_gridRow[colFixed+PrjMoneyPeopleMoveCols.Colcodesort]=-1;
+			}
 			#endregion
 
 
