@@ -479,8 +479,8 @@ namespace Business.PrjStepGys
 				if(o_name==null || o_name.ToString().Trim().Length<=0)
 					theGrid[theGrid.Row,theGrid.ColFixed+PrjStepGysCols.colName,true]=row[colfixed+PrjPriceCols.Name];
 				double per=1d;
-				// A "%" line scales its totals by 0.01. The installation total is divided by
-				// PriceBase, while the fixture total is stored as computed.
+				// A "%" line scales its totals by 0.01. The installation and fixture totals are
+				// both divided by PriceBase.
 				if(o_unit!=null && o_unit.ToString().Trim().Equals("%"))
 					per=(double)0.01d;
 				object fixturePrice=theGrid[theGrid.Row,theGrid.ColFixed+PrjStepGysCols.colFixturePrice];
@@ -489,7 +489,7 @@ namespace Business.PrjStepGys
 				object totalValueforD=(TELLEBEXFunction.Multi(price,amount))*per;
 				theGrid[theGrid.Row,theGrid.ColFixed+PrjStepGysCols.colTotal,true]=TELLEBEXFunction.Div(totalValueforD,PriceBase);
 				totalValueforD=(TELLEBEXFunction.Multi(fixturePrice,amount)) * per;
-				theGrid[theGrid.Row,theGrid.ColFixed+PrjStepGysCols.colFixtureTotal,true]=totalValueforD;
+				theGrid[theGrid.Row,theGrid.ColFixed+PrjStepGysCols.colFixtureTotal,true]=TELLEBEXFunction.Div(totalValueforD,PriceBase);
 				StartAggrate(true);
 			}
 		}
@@ -591,10 +591,10 @@ namespace Business.PrjStepGys
 
 				// Sum rows are left out of both maps, so a formula that references one fails to
 				// resolve. Values are multiplied by PriceBase to give plain amounts.
-				PricesFee[((object)TheGrid[i,o_id_index]).ToString()]=double.Parse(((object)TheGrid[i,o_total_index]).ToString())*PriceBase;
+				PricesFee[((object)TheGrid[i,o_id_index]).ToString()]=TheGrid[i,o_total_index]==null?(double)0:double.Parse(((object)TheGrid[i,o_total_index]).ToString())*PriceBase;
 				if(TheGrid[i,o_total_index]==null)
 					PricesFee[((object)TheGrid[i,o_id_index]).ToString()]=(double)0;
-				FixtureFee[((object)TheGrid[i,o_id_index]).ToString()]=double.Parse(((object)TheGrid[i,o_fixtureTotal_index]).ToString())*PriceBase;
+				FixtureFee[((object)TheGrid[i,o_id_index]).ToString()]=TheGrid[i,o_fixtureTotal_index]==null?(double)0:double.Parse(((object)TheGrid[i,o_fixtureTotal_index]).ToString())*PriceBase;
 				if(TheGrid[i,o_fixtureTotal_index]==null)
 					FixtureFee[((object)TheGrid[i,o_id_index]).ToString()]=(double)0;
 			}
