@@ -174,7 +174,7 @@ namespace Business.PrjStepGys
                     object listValue = TheGrid[i, TheGrid.ColFixed + 2];
                     // Equals compares boxed values, so an int argument does not match a cell
                     // holding a long or a string of the same number.
-                    if (listValue.Equals(PriceID))
+                    if (listValue != null && listValue.Equals(PriceID))
                     {
                         TheGrid.Row = i;
                         bFinded = true;
