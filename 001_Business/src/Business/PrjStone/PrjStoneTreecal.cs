@@ -138,6 +138,8 @@ namespace Business.PrjStone
 
             // The same defaults are mirrored into the grid row, because the draw and edit handlers
             // read the grid cells and not the DataRow.
+            if (gridRow == null)
+                return;
             gridRow[colFixed + PrjStoneTreeCols.ColPriceID] = -1;
             gridRow[colFixed + PrjStoneTreeCols.ColPriceQlID] = -1;
             gridRow[colFixed + PrjStoneTreeCols.ColPrice] = 0;
@@ -542,6 +544,8 @@ namespace Business.PrjStone
 
             // Aggregation starts from the top-most ancestor of the current row, so only that
             // branch is rolled up, using PercentSum over total and percentage.
+            if (grid.Row < grid.Rows.Fixed || grid.Row >= grid.Rows.Count)
+                return;
             Node nParent = TreeFunction.GetTopMostParent(grid.Rows[grid.Row].Node);
 
             System.Collections.ArrayList nod = new System.Collections.ArrayList();
