@@ -107,7 +107,7 @@ namespace Business.Static
                 _map.Add ( int.MaxValue, PriceType.AllPrice);
                 _map.Add ( 1, PriceType.ConstructPrice );
                 _map.Add ( 2, PriceType.InstallPrice );
-                _map.Add ( 4, PriceType.SslPrice );
+                _map.Add ( 4, PriceType.SemiPrice );
                 _map.Add ( 8, PriceType.SslPrice );
                 return _map;
             }
