@@ -208,8 +208,8 @@ namespace Business.Static
                                         new SqlParameter("@EngineeType", SqlDbType.Int , 10, ParameterDirection.Input, true, 0, 0, "", DataRowVersion.Proposed, _row[PrjManualCal.PrjManualCols.EngineeType]),
                                         new SqlParameter("@Grade", SqlDbType.Int , 10, ParameterDirection.Input, true, 0, 0, "", DataRowVersion.Proposed, _row[PrjManualCal.PrjManualCols.Grade]),
                                         new SqlParameter("@Unit", SqlDbType.VarChar , 20, ParameterDirection.Input, true, 0, 0, "", DataRowVersion.Proposed, _row[PrjManualCal.PrjManualCols.Unit]),
-                                        new SqlParameter("@Price", SqlDbType.Decimal , 18, ParameterDirection.Input, true, 0, 0, "", DataRowVersion.Proposed, _row[PrjManualCal.PrjManualCols.Price]),
-                                        new SqlParameter("@LimitPrice", SqlDbType.Decimal , 18, ParameterDirection.Input, true, 0, 0, "", DataRowVersion.Proposed, _row[PrjManualCal.PrjManualCols.LimitPrice]),
+                                        new SqlParameter("@Price", SqlDbType.Decimal , 18, ParameterDirection.Input, true, 0, 4, "", DataRowVersion.Proposed, _row[PrjManualCal.PrjManualCols.Price]),
+                                        new SqlParameter("@LimitPrice", SqlDbType.Decimal , 18, ParameterDirection.Input, true, 0, 4, "", DataRowVersion.Proposed, _row[PrjManualCal.PrjManualCols.LimitPrice]),
                                         new SqlParameter("@Memo", SqlDbType.VarChar , 200, ParameterDirection.Input, true, 0, 0, "", DataRowVersion.Proposed, _row[PrjManualCal.PrjManualCols.Memo])
                                         };
             return parameters;
