@@ -153,6 +153,7 @@ namespace FlexMultiColumnDropDown
                     this.TheWhenClosed(ReservePar,this );
 			}
 			// Closes whether or not a row was chosen.
+			this.Deactivate -= new System.EventHandler(_flex_Click);
 			this.Close();
 		}
 
