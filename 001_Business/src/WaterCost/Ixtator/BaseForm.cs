@@ -58,6 +58,7 @@ namespace WaterCost.Ixtator
 			Control pnl;
 			EnumStatusMode mode;
 			string message;
+			Point location;
 
 			public StatusThread(BaseGrid grid, Mutex _mtx, Control _pnl, EnumStatusMode _mode, string _msg)
 			{
@@ -87,7 +88,7 @@ namespace WaterCost.Ixtator
 					top = Screen.PrimaryScreen.Bounds.Height - pnl.Height;
 				}
 
-				Point location = new Point(left, top);
+				location = new Point(left, top);
 
 				pnl.Location = location;
 				pnl.Visible = true;
@@ -95,32 +96,46 @@ namespace WaterCost.Ixtator
 
 			public void ThreadProc()
 			{
+				bool owned = false;
 				try
 				{
 					System.Diagnostics.Debug.WriteLine("Thread from StatusThread of BaseForm");
-					pnl.Visible = true;
 					mtx.WaitOne();
-					pnl.Text = message;
-					System.Drawing.Color orginalColor = pnl.BackColor;
+					owned = true;
+					System.Drawing.Color orginalColor = System.Drawing.Color.Empty;
+					pnl.BeginInvoke((MethodInvoker)delegate
+					{
+						pnl.Location = location;
+						pnl.Visible = true;
+						pnl.Text = message;
+						orginalColor = pnl.BackColor;
+					});
 					bool b = true;
 					// 24 steps of 100 ms alternate red and green text for about 2.4 seconds.
 					for (int i = 0; i < 24; i++)
 					{
-						pnl.ForeColor = (b) ? System.Drawing.Color.Red : System.Drawing.Color.Green;
+						System.Drawing.Color color = (b) ? System.Drawing.Color.Red : System.Drawing.Color.Green;
+						pnl.BeginInvoke((MethodInvoker)delegate { pnl.ForeColor = color; });
 						b = !b;
 						System.Threading.Thread.Sleep(100);
 					}
 
-					pnl.BackColor = orginalColor;
+					pnl.BeginInvoke((MethodInvoker)delegate { pnl.BackColor = orginalColor; });
 				}
 				catch (Exception)
 				{ }
 				finally
 				{
 					// Runs even after an exception, so the bar is always hidden and the mutex
-					// released.
-					pnl.Visible = false;
-					mtx.ReleaseMutex();
+					// released if it was acquired.
+					try
+					{
+						pnl.BeginInvoke((MethodInvoker)delegate { pnl.Visible = false; });
+					}
+					catch (Exception)
+					{ }
+					if (owned)
+						mtx.ReleaseMutex();
 				}
 			}
 		}
