@@ -722,7 +722,12 @@ namespace WaterCost.Ixtator
 
         protected override void Dispose(bool disposing)
         {
-
+            if (disposing)
+            {
+                Application.Idle -= new EventHandler(Application_Idle);
+                mtx.Close();
+            }
+            base.Dispose(disposing);
         }
 
         private void BaseGrid_Disposed(object sender, EventArgs e)
