@@ -29,6 +29,7 @@ namespace  WaterCost.Ixtator.Dialog.DlgInsertDetail
                 // Percent signs and single quotes are removed so the keyword cannot break the
                 // quoted LIKE text; without SoSoFind the match is an exact one.
                 KeyWord2 = KeyWord2.Replace("%", "").Replace("'", "");
+                KeyWord2 = System.Text.RegularExpressions.Regex.Replace(KeyWord2, @"[\*\[\]]", "[$0]");
                 if (SoSoFind)
                     KeyWord2 = "%" + KeyWord2 + "%";
                 m_Filter.Append(
