@@ -30,6 +30,7 @@ namespace  WaterCost.Ixtator.Dialog.DlgInsertDetail
                 // Percent signs and single quotes are removed so the keyword stays inside its
                 // quotes; "ab" with SoSoFind becomes "%ab%".
                 KeyWord2 = KeyWord2.Replace("%", "").Replace("'", "");
+                KeyWord2 = System.Text.RegularExpressions.Regex.Replace(KeyWord2, @"[\*\[\]]", "[$0]");
                 if (SoSoFind)
                     KeyWord2 = "%" + KeyWord2 + "%";
                 m_Filter.Append(
