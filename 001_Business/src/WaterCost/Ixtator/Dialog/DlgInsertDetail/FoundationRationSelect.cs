@@ -374,7 +374,7 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
 			{
 				// Before the detail rows are cleared, the grid's data set gets a table if it has
 				// none.
-				if(m_GridDetail.PrjDataAccess.m_DataSet.Tables[0]==null)
+				if(m_GridDetail.PrjDataAccess.m_DataSet.Tables.Count==0)
 					this.m_GridDetail.UpdateData(true,null,null);
 				this.m_GridDetail.PrjDataAccess.m_DataSet.Tables[0].Rows.Clear();
 				// The tree columns are offset by the fixed columns, so the PrjRationChapterCols
