@@ -116,6 +116,7 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
 				// Stripping "%" and "'" keeps user input from ending the quoted literal or adding
 				// wildcards.
 				key = key.Replace("%","").Replace("'","");
+				key = System.Text.RegularExpressions.Regex.Replace(key, @"[\*\[\]]", "[$0]");
 				if (SoSoFind)
 				{
 					// Fuzzy search matches the keyword anywhere; without it LIKE needs a
