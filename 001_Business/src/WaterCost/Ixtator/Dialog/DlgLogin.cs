@@ -59,7 +59,7 @@ namespace WaterCost.Ixtator.Dialog
             this.Height = this.loginCfg.MIN_HEIGHT;
 
             m_bIsItemLogin = isItemLogin;
-            ComboBox_SqlServer.Enabled = false;
+            ComboBox_SqlServer.Enabled = true;
 
             Load += new EventHandler(DlgLogin_Load);
             Closed += new EventHandler(DlgLogin_Closed);
