@@ -160,8 +160,10 @@ namespace WaterCost.Ixtator.Dialog
 				// Attached only after the list loads, so a failed load leaves Idle unhooked.
 				Application.Idle += (IdleHandle);
 			}
-			catch(Exception)
+			catch(Exception ex)
 			{
+				this.ButtonOk.Enabled = false;
+				MessageBox.Show(ex.Message, Resource.Items["KEY_CAPTION_WARNING"], MessageBoxButtons.OK, MessageBoxIcon.Warning);
 			}
 			finally
 			{
