@@ -96,9 +96,10 @@ namespace WaterCost.Ixtator
 				}
 			}
 			base.Dispose(disposing);
-			// The project connection is closed after the base dispose; this needs m_PrjModule to
-			// be set, and the parameterless constructor leaves it null.
-			this.m_PrjModule.Connection.Close();
+			// The project connection is closed after the base dispose, only on an explicit dispose
+			// and only when m_PrjModule is set; the parameterless constructor leaves it null.
+			if (disposing && this.m_PrjModule != null)
+				this.m_PrjModule.Connection.Close();
 		}
 
 		#region Windows 窗体设计器生成的代码
