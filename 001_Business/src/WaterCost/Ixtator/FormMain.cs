@@ -243,6 +243,7 @@ namespace WaterCost.Ixtator
 			this.MAIN_PRJ_Exit.ImageIndex = 17;
 			this.MAIN_PRJ_Exit.Name = "MAIN_PRJ_Exit";
 			this.MAIN_PRJ_Exit.Text = "退出(&E)";
+			this.MAIN_PRJ_Exit.Click += new C1.Win.C1Command.ClickEventHandler(this.MAIN_PRJ_Exit_Click);
 			// 
 			// MAIN_VIEW
 			// 
@@ -637,6 +638,11 @@ namespace WaterCost.Ixtator
 			}
 			ItemManager dlg = new ItemManager();
 			dlg.ShowDialog();
+		}
+
+		private void MAIN_PRJ_Exit_Click(object sender, C1.Win.C1Command.ClickEventArgs e)
+		{
+			this.Close();
 		}
 
 		private void MAIN_HELP_About_Click(object sender, C1.Win.C1Command.ClickEventArgs e)
