@@ -45,7 +45,7 @@ namespace WaterCost.Ixtator
 
 		public override int GetHashCode()
 		{
-			return base.GetHashCode ();
+			return this.form == null ? 0 : this.form.GetHashCode ();
 		}
 
 		public BaseForm form ;
