@@ -279,10 +279,10 @@ namespace WaterCost.Ixtator.PageControls.FetchFee
         {
             try
             {
-                // A null cell value makes ToString throw here, and the catch hands that case to
-                // the shared handler instead of clearing the box.
+                // Convert.ToString turns a null cell value into an empty string, so the box is
+                // cleared for a row without a formula.
                 object xx = m_GridFetchFee[m_GridFetchFee.Row, m_GridFetchFee.ColFixed + PrjFetchFeeCols.ColCalFormula];
-                this.txtFormual.Text = xx.ToString();
+                this.txtFormual.Text = Convert.ToString(xx);
             }
             catch (Exception ex)
             { ExceptionFinction.HandleOtherExption(ex, this); }
