@@ -10,9 +10,9 @@ namespace CustomFormula
         #region UnitReg 成员
         /// <summary>
         /// Alternatives are tried left to right, so "12.5" matches whole before the bare-integer
-        /// branch; ".5" only takes one digit after the dot.
+        /// branch; ".5" takes every digit after the dot.
         /// </summary>
-        public static string regExpress = @"[0-9]+\.[0-9]+|\.[0-9]|[0-9]+\.|[0-9]+";
+        public static string regExpress = @"[0-9]+\.[0-9]+|\.[0-9]+|[0-9]+\.|[0-9]+";
         static Regex reg = null;
 
         /// <summary>
