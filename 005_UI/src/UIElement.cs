@@ -451,6 +451,7 @@ namespace UI
 				// Twice the single-bar width, since it holds the buttons of both bars.
 				COMM_GRIDTREETOOLBAR.Size			= new System.Drawing.Size(400,20);
 				COMM_GRIDTREETOOLBAR.Dock			= DockStyle.Top;
+				COMM_GRIDTREETOOLBAR.CommandHolder	= m_Holder;
 			}
 		}
 
