@@ -484,6 +484,7 @@ namespace Business.PrjMachine
                 // Percent signs and quotes are removed so the user text cannot change the LIKE
                 // pattern or close the string.
                 Item = Item.Replace("%", "").Replace("'", "");
+                Item = System.Text.RegularExpressions.Regex.Replace(Item, @"[\*\[\]]", "[$0]");
                 // Without the fuzzy box, the text must match spell, code or name exactly. With it,
                 // any substring matches.
                 if (CheckBoxSoSo.Checked) Item = "%" + Item + "%";

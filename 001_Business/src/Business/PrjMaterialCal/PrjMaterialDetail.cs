@@ -537,6 +537,7 @@ namespace Business.PrjMaterialCal
             {
                 string temp = txtResult.Text.Trim();
                 temp = temp.Replace("%", "").Replace("'","");
+                temp = System.Text.RegularExpressions.Regex.Replace(temp, @"[\*\[\]]", "[$0]");
                 if (cbSoSo.Checked) temp = "%" + temp + "%";
 
                 m_Filter.Append(" AND ( Spell LIKE '" + temp + "' OR GljCode LIKE '" + temp + "' OR Name LIKE '" + temp + "' )");

@@ -411,6 +411,7 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
 				// Percent signs and single quotes are removed because the term is pasted inside
 				// quoted LIKE patterns; a quote would end the literal early.
 				strWhere = strWhere.Replace("%","").Replace("'","");
+				strWhere = System.Text.RegularExpressions.Regex.Replace(strWhere, @"[\*\[\]]", "[$0]");
 				// With SoSoFind the term may sit anywhere in the value; without it LIKE needs a
 				// whole-value match, e.g. "A1" finds only "A1".
 				if(SoSoFind)

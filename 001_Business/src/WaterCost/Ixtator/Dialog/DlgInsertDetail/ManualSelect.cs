@@ -117,6 +117,7 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
 				// Removing "%" and "'" stops the keyword from closing the quoted literal or acting
 				// as a wildcard.
 				key = key.Replace("%","").Replace("'","");
+				key = System.Text.RegularExpressions.Regex.Replace(key, @"[\*\[\]]", "[$0]");
 				if (SoSoFind)
 				{
 					// Fuzzy search wraps the keyword in wildcards; otherwise LIKE needs an exact

@@ -116,6 +116,7 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
 				// Quote and percent characters are dropped so they cannot break the filter literal
 				// or act as wildcards.
 				key = key.Replace("%","").Replace("'","");
+				key = System.Text.RegularExpressions.Regex.Replace(key, @"[\*\[\]]", "[$0]");
 				if (SoSoFind)
 				{
 					// Fuzzy mode matches anywhere in code, name or spelling.
