@@ -180,7 +180,7 @@ Public Class SysUserDlg
         Try
             ' Creating the global temp table works as a per-user lock: SELECT INTO fails if the
             ' table already exists, and the function then returns False by default.
-            DataLayer.SqlHelper.ExecuteNonQuery(DataLayer.FoundationConnstr.ConnStr, CommandType.Text, "SELECT 1 AS CANDO INTO ##USER_" & username.GetHashCode.ToString)
+            DataLayer.SqlHelper.ExecuteNonQuery(DataLayer.FoundationConnstr.ConnStr, CommandType.Text, "SELECT 1 AS CANDO INTO [##USER_" & username.GetHashCode.ToString & "]")
 			Return True
 		Catch ex As Exception
 			Debug.WriteLine(ex.Message)
@@ -190,7 +190,7 @@ Public Class SysUserDlg
     '解锁用户信息
     Public Sub UserLoginOut(ByVal username As String)
         Try
-            DataLayer.SqlHelper.ExecuteNonQuery(DataLayer.FoundationConnstr.ConnStr, CommandType.Text, "DROP TABLE ##USER_" & username.GetHashCode.ToString)
+            DataLayer.SqlHelper.ExecuteNonQuery(DataLayer.FoundationConnstr.ConnStr, CommandType.Text, "DROP TABLE [##USER_" & username.GetHashCode.ToString & "]")
         Catch ex As Exception
             Debug.WriteLine(ex.Message)
         End Try
