@@ -340,6 +340,8 @@ namespace Business.PrjDfShui
 			}
 			// The aggregation starts from the current row's tree only, so other top-level trees in
 			// the grid are not recalculated by this call.
+			if (grid.Row < grid.Rows.Fixed || grid.Row >= grid.Rows.Count)
+				return;
 			C1.Win.C1FlexGrid.Node top = Business.Function.TreeFunction.GetTopMostParent(grid.Rows[grid.Row].Node);
 			System.Collections.ArrayList array = new System.Collections.ArrayList();
 			Business.Function.TreeFunction.AggreteNode(grid,top,col1,col3,true, Business.Function.AggreteFunctionDefine.PercentSum,ref array);
