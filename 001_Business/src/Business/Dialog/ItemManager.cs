@@ -211,6 +211,12 @@ namespace Business.Dialog
 		{
 		}
 
+		protected override void OnClosed(EventArgs e)
+		{
+			Application.Idle -= new EventHandler(Application_Idle);
+			base.OnClosed(e);
+		}
+
 		private static string QuoteDbName(string name)
 		{
 			// Square brackets quote the name, and any "]" is doubled. For example, a]b becomes

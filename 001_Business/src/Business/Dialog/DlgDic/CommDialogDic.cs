@@ -314,6 +314,12 @@ namespace Business.Dialog.DlgDic
 			c1FlexGrid.Cols[3].Width = 300;
 		}
 		
+		protected override void OnClosed(EventArgs e)
+		{
+			Application.Idle -= new EventHandler(Application_Idle);
+			base.OnClosed(e);
+		}
+
 		private void Application_Idle(object sender, EventArgs e)
 		{
 			if (!c1FlexGrid.IsSelectionValid() || c1FlexGrid.Rows.Count <= c1FlexGrid.Rows.Fixed)
