@@ -178,6 +178,18 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void TransportFeeGradesAreStoredUnderTheTransportTheirCaptionNames()
+        {
+            FormItem item = Open("货物等级", 1);
+            BaseGrid grid = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PrjMaterialDrive, "m_Grid_DriveFee");
+            Add(item.ctrlBasePrice.PrjMaterialDrive, "m_Grid_DriveFee", 0);
+            for (int c = grid.ColFixed + 3; c < grid.ColFixed + 6; c++)
+                TheProgram.Edit(grid, grid.Row, c, "等级" + grid[1, c]);
+            Assert.Equal("等级火车,等级汽车,等级船运", Query(item, "SELECT CONCAT_WS(',', TranGoodGride, CarGoodGrid, BoatGoodGrid) FROM priceMaterialDriveSort"));
+            item.Close();
+        }
+
+        [Fact]
         public void AnItemLineOfTheMaterialFormulaGreysItsColumnOfTheMaterialPrices()
         {
             FormItem item = TheProgram.OpenWindow("项目公式");
@@ -300,6 +312,8 @@ namespace WaterCost.Tests
             Assert.Equal("", Shown(grid, code));
             TheProgram.Field<TextBox>(page, "txtResult").Text = "QY";
             Assert.Equal("C00007", Shown(grid, code));
+            TheProgram.Field<TextBox>(page, "txtResult").Text = "C0*1[";
+            Assert.Equal("", Shown(grid, code));
             TheProgram.Field<TextBox>(page, "txtResult").Text = "";
             item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "UPDATE PriceMaterial SET Used = 1 WHERE GljCode = 'C00007'");
             item.ctrlBasePrice.CrownBasePrice.SelectedIndex = 0;
