@@ -90,6 +90,10 @@ namespace WaterCost.Tests
             TheProgram.Edit(tree, row, tree.ColFixed + PrjManualCalCols.ColFormula, "8*1.5");
             Assert.Equal("8*1.5,12.0000,1", Query(item, "SELECT CONCAT_WS(',', Formula, Price, IsPrice + 0) FROM PriceManualCAL WHERE GljCode = '" + code + "'"));
             Assert.Equal("12.0000", Query(item, "SELECT Price FROM PriceManual WHERE GljCode = '" + code + "'"));
+            int copied = GridPages.RowOf(grid, PrjManualCols.GljCode, code);
+            GridPages.Click(grid, grid.UIElement.COMM_COPY, copied);
+            GridPages.Click(grid, grid.UIElement.COMM_PASTE, copied);
+            Assert.Equal("8*1.5", Query(item, "SELECT GROUP_CONCAT(Formula) FROM PriceManualCAL WHERE GljCode = '" + code + "_复制'"));
             item.Close();
         }
 

@@ -318,12 +318,12 @@ namespace WaterCost.Tests
                 {
                     C1.Win.C1FlexGrid.C1FlexGrid types = TheProgram.Find<C1.Win.C1FlexGrid.C1FlexGrid>(form, x => true);
                     TheProgram.Find<Button>(form, b => b.Text == "新建").PerformClick();
-                    TheProgram.Edit(types, types.Rows.Count - 1, 3, "围堰工程");
+                    TheProgram.Edit(types, types.Rows.Count - 1, 3, "围堰工程m3");
                     types.Row = types.Rows.Count - 1;
                     TheProgram.Find<Button>(form, b => b.Text == "确定").PerformClick();
                     return true;
                 });
-                Assert.Equal(6m, System.Convert.ToDecimal(Scalar(win, "SELECT SmallOrder FROM PriceType WHERE TypeName = '围堰工程'")));
+                Assert.Equal(6m, System.Convert.ToDecimal(Scalar(win, "SELECT SmallOrder FROM PriceType WHERE TypeName = '围堰工程㎥'")));
                 Assert.Equal(6, Scalar(win, "SELECT TypeName FROM ProjTable WHERE Name = '围堰填筑'"));
             }
             finally { win.Close(); }

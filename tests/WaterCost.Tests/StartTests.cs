@@ -83,6 +83,7 @@ namespace WaterCost.Tests
             Click(dlg, "DlgLogin_Load");
             Click(dlg, "Button_SqlConfig_Click");
             Assert.Equal(cfg.MAX_HEIGHT, dlg.Height);
+            Assert.True(Ctl<ComboBox>(dlg, "ComboBox_SqlServer").Enabled);
             Assert.Equal(new[] { Resource.Items["KEY_OK_LOGINTEST"] }, TheProgram.Answer(() => Click(dlg, "Button_ConfigOk_Click"), null));
             Ctl<TextBox>(dlg, "TextBox_SqlPassW").Text = "not-the-password";
             Assert.Equal(new[] { Resource.Items["KEY_WAR_LOGINTEST"] }, TheProgram.Answer(() => Click(dlg, "Button_ConfigOk_Click"), null));
