@@ -285,6 +285,27 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void APriceBoundInTenThousandsGivesBothTotalsInTenThousands()
+        {
+            FormItem win = TheProgram.OpenWindow("万元套价");
+            try
+            {
+                win.m_PrjModule.m_PrjProperty.CalcluteUnit = 10000;
+                Sql(win, "INSERT INTO ProjPrice (PriceCode, Name, Unit, Price, PriceSort) VALUES ('C0001', '水轮机安装', '台', 400, 2)");
+                Fundation(win);
+                TheProgram.Find<Crownwood.Magic.Controls.TabControl>(win.ctrlStepGYS, x => true).SelectedIndex = 1;
+                Application.DoEvents();
+                BaseTree grid = (BaseTree)win.m_PrjModule.m_PrjStepMachineFix.TheGrid;
+                int row = AddLeaf(win, grid, "水轮机", "台", "2");
+                TheProgram.Edit(grid, row, grid.ColFixed + PrjStepGysCols.colFixturePrice, "1000");
+                PickPrice(win, "C0001");
+                Suit(win);
+                Assert.Equal("0.08,0.2", string.Format("{0},{1}", grid[row, grid.ColFixed + PrjStepGysCols.colTotal], grid[row, grid.ColFixed + PrjStepGysCols.colFixtureTotal]));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
         public void APriceBindingIsCancelledFromItsCodeCellAfterConfirmation()
         {
             FormItem win = TheProgram.OpenWindow("取消套价");
