@@ -133,8 +133,7 @@ namespace Business.Dialog.EngineePrice
                     System.Diagnostics.Debug.WriteLine("    百分比：" + row["fee"].ToString());
                     value[i] = calcluteFee(keys[i], fee);
                 }
-                fee[feeName] = parser.GetResult(value);
-                fee[feeName] = (double)fee[feeName] * p;
+                fee[feeName] = parser.GetResult(value) * p;
                 return (double)fee[feeName];
             }
         }
