@@ -134,9 +134,9 @@ namespace Business.PrjMaterialCal
 			base.OnBeforeShowGrid (grid);
 			if(grid==null)
 				return;
-			if(grid.Rows.Count<=1)
+			if(grid.Rows.Count<=grid.Rows.Fixed)
 				return;
-			grid.Row =1;
+			grid.Row =grid.Rows.Fixed;
 		}
 
 		public override void OnParentGrid_SelChange(WaterCost.Ixtator.BaseGrid grid,WaterCost.Ixtator.BaseGrid theGrid)
