@@ -33,8 +33,8 @@ Public Class Resource
     End Property
     Default Public ReadOnly Property Item(ByVal key As String, ByVal ParamArray par As Object()) As String
         Get
-            Dim str As String = String.Format(CultureInfo.CurrentCulture, m_resourcemanger.GetString(key, CultureInfo.CurrentCulture), par)
-            If str Is Nothing Then Return "" Else Return str
+            Dim str As String = m_resourcemanger.GetString(key, CultureInfo.CurrentCulture)
+            If str Is Nothing Then Return "" Else Return String.Format(CultureInfo.CurrentCulture, str, par)
         End Get
     End Property
     Default Public ReadOnly Property Item(ByVal key As String, ByVal separator As Char) As String()
@@ -42,7 +42,7 @@ Public Class Resource
             Dim str() As String
             Dim s As String
             s = m_resourcemanger.GetString(key, CultureInfo.CurrentCulture)
-            str = s.Split(separator)
+            If s IsNot Nothing Then str = s.Split(separator)
 
             If str Is Nothing Then
                 Dim str1(0) As String
