@@ -163,12 +163,13 @@ Public Class ReportAllFinal
                 Return True
             Catch ex As Exception
                 MessageBox.Show("总概算表生成过程中出现了错误，请重新生成！", "报表", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Return True
+                Return False
             Finally
 
             End Try
         Catch ex As Exception
-
+            MessageBox.Show("总概算表生成过程中出现了错误：" & ex.Message, "报表", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
         Finally
             Me._module.UnLockConnection()
         End Try
