@@ -143,13 +143,14 @@ Public Class ReportAllGys
                 End With
                 Return True
             Catch ex As Exception
-                ' The user is told to check that the fund-flow calculation finished. True is still
-                ' returned, so the caller continues with the partly filled sheet.
+                ' The user is told to check that the fund-flow calculation finished, and the caller
+                ' gets False.
                 System.Windows.Forms.MessageBox.Show("总概算表生成过程中出现了错误！" & vbCr & "请检查资金流部分是计算完毕。", "报表", Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
-                Return True
+                Return False
             End Try
         Catch ex As Exception
-
+            System.Windows.Forms.MessageBox.Show(ex.Message, "报表", Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+            Return False
         Finally
             ' The connection lock is released on every path, including failures before the fill.
             _module.UnLockConnection()
