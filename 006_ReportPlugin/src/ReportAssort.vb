@@ -36,6 +36,7 @@ Public Class ReportAssort
 #Region "生成报表"
     Public Overrides Function WriteWorkSheet(ByVal cell As AxCELL50Lib.AxCell, ByVal beginSheetIndex As Integer, ByVal endSheetIndex As Integer) As Boolean
         Dim blnResult As Boolean
+        Dim frmPB As frmReportPB = Nothing
         Try
             ' The connection stays locked until the outer Finally, which still runs after the
             ' Return further down.
@@ -45,7 +46,7 @@ Public Class ReportAssort
             Dim dtDetail As DataTable
             Dim strSql As String
 
-            Dim frmPB As frmReportPB = New frmReportPB
+            frmPB = New frmReportPB
             frmPB.Show()
 
             strSql = "select * from PriceAssort"
@@ -140,7 +141,7 @@ Public Class ReportAssort
                             detailUnit = dtDetail.Rows(i).Item("unit")
                             ' The filter matches both code and unit, because the same material
                             ' can appear in different units.
-                            dt2.DefaultView.RowFilter = "detailCode = '" + detailcode + "' and unit='" + detailUnit + "'"
+                            dt2.DefaultView.RowFilter = "detailCode = '" + detailcode.Replace("'", "''") + "' and unit='" + detailUnit.Replace("'", "''") + "'"
                             ' The pair is filled only when exactly one detail row matches. No
                             ' match or several matches leave both cells empty.
                             If dt2.DefaultView.Count = 1 Then
@@ -178,7 +179,11 @@ Public Class ReportAssort
             frmPB = Nothing
             Return blnResult
         Catch ex As Exception
+            Debug.Write(ex.Message)
         Finally
+            If frmPB IsNot Nothing Then
+                frmPB.Close()
+            End If
             _module.UnLockConnection()
         End Try
 
