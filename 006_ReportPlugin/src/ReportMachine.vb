@@ -28,13 +28,14 @@ Public Class ReportMachine
     End Property
     Public Overrides Function WriteWorkSheet(ByVal cell As AxCELL50Lib.AxCell, ByVal beginSheetIndex As Integer, ByVal endSheetIndex As Integer) As Boolean
 
+        Dim basedPB As frmReportPB = Nothing
         Try
             _module.LockConnection()
 
             ' This is always True here, so only the "1" and SumManualMaterial procedure variants
             ' run.
             Dim SumManualMaterial As Boolean = True
-            Dim basedPB As New frmReportPB
+            basedPB = New frmReportPB
 
             basedPB.Show()
 
@@ -153,7 +154,9 @@ Public Class ReportMachine
             basedPB = Nothing
             Return result
         Catch ex As Exception
+            Debug.Write(ex.Message)
         Finally
+            If basedPB IsNot Nothing Then basedPB.Close()
             _module.UnLockConnection()
         End Try
     End Function
