@@ -57,7 +57,6 @@ Public Class ReportMainSumGlj
         MaxGljNUm = datas.Length
 
         Dim frmJD As New frmReportPB
-        frmJD.Show()
         Dim sql As String
         sql = " SELECT A.*,B.FeeSortID , [DBO].FUN_GetUnitPreNum(B.unit) unitnum " & _
               "  FROM ProjTable A , ProjPrice B , ProjTablesort c " & _
@@ -66,6 +65,7 @@ Public Class ReportMainSumGlj
 
         Dim dtMain As DataTable
         dtMain = VbLibrary.DataLayer.SqlHelper.ExecuteDataset(_module.Connection, CommandType.Text, sql).Tables(0)
+        frmJD.Show()
         Dim intRow, intLevelCount, intBeginRow, intBeginCol, intNameCol As Integer
         Dim strHeader() As String
         Dim OutCols() As Integer
@@ -97,13 +97,13 @@ Public Class ReportMainSumGlj
                 For i = 0 To MaxGljNUm - 1
                     s = datas(i)
                     ss = s.Split("|")
-                    .SetCellString(3 + i, 2, 0, ss(0))
+                    .SetCellString(3 + i, 2, intCurSheet, ss(0))
                 Next
                 If dtMain.Rows.Count > intBeginRow Then
                     ' The template has intBeginRow data rows. Extra rows are inserted so every
                     ' item gets its own row; for example, 50 items and 10 template rows inserts
                     ' 40.
-                    .InsertRow(intNameCol + 1, dtMain.Rows.Count - intBeginRow, 0)
+                    .InsertRow(intNameCol + 1, dtMain.Rows.Count - intBeginRow, intCurSheet)
                 End If
                 frmJD.setPB(dtMain.Rows.Count, 0)
 
@@ -126,8 +126,8 @@ Public Class ReportMainSumGlj
                     Amount = Val(DtRow("amount") & "")
                     Dim dtGlj As DataTable
                     Dim selectAmount As Decimal
-                    .SetCellString(1, intCurRow, 0, DtRow("code") & "")
-                    .SetCellString(2, intCurRow, 0, DtRow("name") & "")
+                    .SetCellString(1, intCurRow, intCurSheet, DtRow("code") & "")
+                    .SetCellString(2, intCurRow, intCurSheet, DtRow("name") & "")
 
                     ' Items without a price link show only their code and name, with no material
                     ' quantities.
@@ -163,7 +163,7 @@ Public Class ReportMainSumGlj
                                     Next
                                     ' Zero totals leave the cell blank rather than showing 0.
                                     If selectAmount > 0 Then
-                                        .D(3 + j, CInt(intCurRow), 0, CDbl(selectAmount))
+                                        .D(3 + j, CInt(intCurRow), intCurSheet, CDbl(selectAmount))
                                     End If
                                 End If
                             Next
@@ -182,7 +182,7 @@ Public Class ReportMainSumGlj
         Catch ex As Exception
             Debug.Write(ex.Message)
             MessageBox.Show("生成报表出现错误，请检查后重新生成！", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
-            WriteWorkSheet = True
+            WriteWorkSheet = False
         Finally
         End Try
         ' This runs after the Try block, so the progress form is closed on both success and error.
@@ -259,7 +259,7 @@ Public Class ReportMainSumGlj
                     Dim Str As String = cell.GetCellString(j, i, curSheet) & ""
                     Dim FromatStr As String = Str
                     ' Only the first {...} placeholder in a cell is replaced.
-                    If InStr(Str, "{") > 0 And InStr(Str, "}") > 0 And InStr(Str, "{") > 0 < InStr(Str, "}") Then
+                    If InStr(Str, "{") > 0 And InStr(Str, "}") > 0 And InStr(Str, "{") < InStr(Str, "}") Then
                         ' InStr is 1-based and Substring is 0-based, hence the -1. For
                         ' "单价{PRICE}元", "{" is at 3 and "}" at 9, which gives Substring(2, 7) =
                         ' "{PRICE}".
@@ -387,8 +387,10 @@ Public Class ReportMainSumGlj
                     End If
                 Next
             End With
+            Return True
         Catch ex As Exception
             Debug.Write(ex.Message)
+            Return False
         End Try
     End Function
 #End Region
