@@ -182,7 +182,7 @@ Public Class ReportMainSumGlj_Man
         Catch ex As Exception
             Debug.Write(ex.Message)
             MessageBox.Show("生成报表出现错误，请检查后重新生成！", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
-            ret = True
+            ret = False
         Finally
         End Try
 
