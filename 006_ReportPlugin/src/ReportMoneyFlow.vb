@@ -192,9 +192,10 @@ Public Class ReportMoneyFlow
             Finally
 
             End Try
-            ' A failure is shown only by the message box; the caller gets True either way.
-            Return True
+            ' A failure is shown by the message box, and the caller gets False.
+            Return False
         Catch ex As Exception
+            MessageBox.Show("资金流量计算表生成过程中出现了错误，请重新生成！" & vbCrLf & ex.Message, "报表", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             Me._module.UnLockConnection()
         End Try
