@@ -94,9 +94,9 @@ Public Class ReportMoneyFlowMain
                     For CurrentCol = 1 To .GetCols(ReportSheetIndex) - 1
                         For CurrentRow = UpdateRow - 2 To UpdateRow
                             tempString01 = .GetCellString(CurrentCol, CurrentRow, ReportSheetIndex)
-                            ' A label is rewritten only when RMB is not its first character,
-                            ' since the test is IndexOf > 0.
-                            If tempString01.IndexOf("RMB") > 0 Then
+                            ' A label is rewritten wherever RMB appears in it, including as
+                            ' its first character.
+                            If tempString01.IndexOf("RMB") >= 0 Then
                                 ' Compared with a tolerance rather than by equality. A unit of
                                 ' 1 shows 元, and any other unit shows 万元.
                                 If Math.Abs(_Module.m_PrjProperty.CalcluteUnit - 1D) < 0.00001 Then
@@ -181,7 +181,7 @@ Public Class ReportMoneyFlowMain
                 WriteWorkSheet = True
             Catch err As Exception
                 MessageBox.Show("资金流量表生成过程中出现了错误，请重新生成！", "报表", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                WriteWorkSheet = True
+                WriteWorkSheet = False
             Finally
             End Try
         Catch ex As Exception
