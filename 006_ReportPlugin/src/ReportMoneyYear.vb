@@ -88,12 +88,12 @@ Public Class ReportMoneyYear
                     ReportSheetIndex = CType(beginSheetIndex, Short)
                     ReportCommon.ReportGetTableProperty(cell, ReportSheetIndex, DataHeadTitle, TotalRowPcs, HeadRowIndex, UpdateRow, topTitleNameArr, topRowArr, False)
                     tempString01 = ""
-                    ' A label is rewritten only when RMB is not its first character, since the
-                    ' test is IndexOf > 0.
+                    ' A label is rewritten wherever RMB appears in it, including at its first
+                    ' character.
                     For CurrentCol = 1 To .GetCols(ReportSheetIndex) - 1
                         For CurrentRow = UpdateRow - 2 To UpdateRow
                             tempString01 = .GetCellString(CurrentCol, CurrentRow, ReportSheetIndex)
-                            If tempString01.IndexOf("RMB") > 0 Then
+                            If tempString01.IndexOf("RMB") >= 0 Then
                                 ' Compared with a tolerance rather than by equality. A unit of
                                 ' 1 shows 元, and any other unit shows 万元.
                                 If Math.Abs(_Module.m_PrjProperty.CalcluteUnit - 1D) < 0.00001 Then
@@ -112,7 +112,7 @@ Public Class ReportMoneyYear
                     If YearSum > 1 Then
                         ' The template has one year column, at 4, and the others are inserted
                         ' after it. YearSum = 3 puts the years in columns 4 to 6.
-                        .InsertCol(5, YearSum - 1, 0)
+                        .InsertCol(5, YearSum - 1, ReportSheetIndex)
                         For CurrentCol = 1 To YearSum
                             ' The lower header row gets the bracketed field name, which the
                             ' second layout read turns into the column's data binding.
@@ -178,7 +178,7 @@ Public Class ReportMoneyYear
                 WriteWorkSheet = True
             Catch err As Exception
                 MessageBox.Show("分年度投资表生成过程中出现了错误，请重新生成！", "报表", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                WriteWorkSheet = True
+                WriteWorkSheet = False
             Finally
             End Try
         Catch ex As Exception
