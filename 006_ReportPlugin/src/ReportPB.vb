@@ -98,7 +98,7 @@ Public Class ReportManul
 
 
                         cell.ClearArea(1, nBeginRow, 1, nBeginRow + nTempRows, n, 1)
-                        Dim gljcode As String = dt.Rows(n - beginSheetIndex).Item("gljcode")
+                        Dim gljcode As String = dt.Rows(n).Item("gljcode")
                         Dim sSQL2 As String = ""
                         sSQL2 = "select price, calbase as formula,name,usercode from dbo.pricemanualcal where gljcode=@gljcode"
                         ' Ordering by treecode keeps the calculation rows in tree order on the
