@@ -134,10 +134,9 @@ Public Class ReportPriceMaterial
 
                 Return True
             Catch ex As Exception
-                ' After an error, the message box is the only signal; the method still returns
-                ' True.
+                ' After an error, the message box is shown and the method returns False.
                 MessageBox.Show("材料单价表生成过程中出现了错误，请重新生成！", "报表", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Return True
+                Return False
             Finally
             End Try
         Catch ex As Exception
