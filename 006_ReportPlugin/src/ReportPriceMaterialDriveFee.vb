@@ -196,7 +196,7 @@ Public Class ReportPriceMaterialDriveFee
                                         Feefunction = Fee & "+" & Feefun
                                     End If
 
-                                    .SetCellString(8, 8 + j + i * 5, nCurrentSheet, Fee)      '运输费用计算式
+                                    .SetCellString(8, 8 + j + i * 5, nCurrentSheet, Feefunction)      '运输费用计算式
                                     .SetCellString(12, 8 + j + i * 5, nCurrentSheet, dt_3.Rows(j).Item("DriveFeeSUM"))        '运输费用小计
                                 Catch ex As Exception
 
