@@ -149,7 +149,7 @@ Public Class ReportPriceMaterialDriveFee_1
                                 .SetCellAlign(1, 7 + i * 5, nCurrentSheet, 36)
 
                                 .SetCellString(2, 11 + i * 5, nCurrentSheet, "综合运杂费")
-                                .SetCellAlign(1, 7 + i * 5, nCurrentSheet, 36)
+                                .SetCellAlign(2, 11 + i * 5, nCurrentSheet, 36)
                             Next
 
                         End If
@@ -191,7 +191,7 @@ Public Class ReportPriceMaterialDriveFee_1
                                         Feefunction = Fee & "+" & Feefun
                                     End If
 
-                                    .SetCellString(10, 7 + j + i * 5, nCurrentSheet, Fee)      '运输费用计算式
+                                    .SetCellString(10, 7 + j + i * 5, nCurrentSheet, Feefunction)      '运输费用计算式
                                     .SetCellString(12, 7 + j + i * 5, nCurrentSheet, dt_3.Rows(j).Item("DriveFeeSUM"))        '运输费用小计
                                 Catch ex As Exception
 
