@@ -37,13 +37,13 @@ Public Class ReportProjDepend
             Dim pb As New frmReportPB()
             pb.Show()
 
-            Dim sql As String
-            sql = "SELECT sortID, sortcode,sortname ,SortTotal,SortFixtureTotal " _
-                 & " FROM ProjTableSort where sortid =5"
-            dt = SqlHelper.ExecuteDataset(_module.Connection, CommandType.Text, sql).Tables(0)
-            dtSortTotal = SqlHelper.ExecuteDataset(_module.Connection, CommandType.Text, "PR_Report_ProjTable @sortid= 5").Tables(0)
-
             Try
+                Dim sql As String
+                sql = "SELECT sortID, sortcode,sortname ,SortTotal,SortFixtureTotal " _
+                     & " FROM ProjTableSort where sortid =5"
+                dt = SqlHelper.ExecuteDataset(_module.Connection, CommandType.Text, sql).Tables(0)
+                dtSortTotal = SqlHelper.ExecuteDataset(_module.Connection, CommandType.Text, "PR_Report_ProjTable @sortid= 5").Tables(0)
+
                 With cell
                     Dim nRows, nNextRows, nStartRows, nCols, nPrimaryCols As Integer 'n将影响当前行
                     Dim strFields() As String
@@ -127,7 +127,7 @@ Public Class ReportProjDepend
             pb = Nothing
             Return bResult
         Catch ex As Exception
-
+            Debug.Write(ex.Message)
         Finally
             _module.UnLockConnection()
         End Try
