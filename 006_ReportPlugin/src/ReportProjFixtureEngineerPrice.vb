@@ -56,7 +56,6 @@ Public Class ReportProjFixtureEngineerPrice
         strFields = strFieldSplit.Split(",")
         intRowIdxPB = strFields.Length + 4 - 1
         Dim frmPB As New frmReportPB
-        frmPB.Show()
         ' Both queries must return priceid, code, name, unit, FeeSortID and unitnum, which the row
         ' loop reads by name.
         Dim strSql As String = " SELECT A.* , B.FeeSortID ,[DBO].FUN_GetUnitPreNum(B.unit) unitnum   FROM ProjTable A , ProjPrice B  where a.PriceID=B.priceID  and b.pricesort=2 order by A.sortId,A.Treecode "
@@ -64,6 +63,7 @@ Public Class ReportProjFixtureEngineerPrice
             strSql = " select   priceid,pricecode as code,name,price,unit,FeeSortID,[DBO].FUN_GetUnitPreNum( unit) unitnum from ProjPrice where pricesort=2 and priceid in(select priceid from ProjTable where priceid<>-1) "
         End If
         Dim Dt As DataTable = VbLibrary.DataLayer.SqlHelper.ExecuteDataset(_module.Connection, CommandType.Text, strSql).Tables(0)
+        frmPB.Show()
 
         Try
             With cell
@@ -127,9 +127,10 @@ Public Class ReportProjFixtureEngineerPrice
                     Dim Ds As DataTable = VbLibrary.DataLayer.SqlHelper.ExecuteDataset(_module.Connection, CommandType.Text, "exec PR_Report_SumProjPriceOnePrice " & PriceID).Tables(0)
                     Dim SumPriceTotal, SumFixTotal As Single
                     Dim sumFeeSortID As String
-                    ' A Dim inside a loop keeps its value between passes, so the total is reset
-                    ' explicitly for each price.
+                    ' A Dim inside a loop keeps its value between passes, so the total and fee sort
+                    ' id are reset explicitly for each price.
                     SumPriceTotal = 0
+                    sumFeeSortID = Nothing
                     ' The procedure must return at least one row. An empty result throws, and the
                     ' whole report returns False.
                     If Ds.Rows(0)(0) IsNot System.DBNull.Value Then
@@ -217,6 +218,7 @@ Public Class ReportProjFixtureEngineerPrice
                 .ShowDialog()
                 strSetupNew = .strSetup
             End With
+            frmConfiger.Dispose()
             ' The option is saved only when it changed or none existed, and True tells the caller
             ' a new option was stored. Errors are swallowed and give False, and the connection is
             ' always unlocked.
