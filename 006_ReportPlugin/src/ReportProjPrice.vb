@@ -54,6 +54,7 @@ Public Class ReportProjPrice
         Dim m_dr() As DataRow
         Dim dt As DataTable
         Dim myOption As option_report.frm_option
+        Dim frm As frmReportPB = Nothing
         Try
             ' The lock is released in Finally, so every exit path unlocks it.
             _module.LockConnection()
@@ -85,7 +86,7 @@ Public Class ReportProjPrice
 
             Dim i_j As Integer
 
-            Dim frm As New frmReportPB
+            frm = New frmReportPB
             frm.Show()
 
             method = " exec PR_Report_ProjPrice  " & report & ",'',2"
@@ -103,6 +104,7 @@ Public Class ReportProjPrice
                     frm.setPB(dt.Rows.Count, 0)
                     Dim dtArrayList As New ArrayList
                     Dim NewTable As Boolean = True
+                    Dim tbhashtb As New Hashtable
                     Dim arryCount As Integer = 0
                     For rowIndex As Integer = 0 To dt.Rows.Count - 1
                         Dim dtRow As DataRow = dt.Rows(rowIndex)
@@ -125,8 +127,8 @@ Public Class ReportProjPrice
                         ' The last data row always enters here, so a page holding fewer than
                         ' dblprice prices is still printed.
                         If NewTable Or rowIndex = dt.Rows.Count - 1 Then
-                            Dim tbhashtb As New Hashtable
                             If NewTable Then
+                                tbhashtb = New Hashtable
                                 Dim dtResult As DataTable
                                 Dim dtResultChanged As DataTable
                                 Dim FeeSortID As Integer = dtRow("FeesortId")
@@ -142,7 +144,7 @@ Public Class ReportProjPrice
 
                             ' A page is written once dblprice prices are gathered or the data
                             ' ends, then the counter restarts at slot 0.
-                            If arryCount = dblprice Or rowIndex = dt.Rows.Count - 1 Then
+                            If arryCount = dblprice Or (rowIndex = dt.Rows.Count - 1 And arryCount > 0) Then
 
                                 arryCount = 0
                                 ' getSpecialTable adds columns to dtCost(0) and returns that same
@@ -260,6 +262,7 @@ Public Class ReportProjPrice
         Catch ex As Exception
         Finally
             _module.UnLockConnection()
+            If frm IsNot Nothing Then frm.Close()
         End Try
 
     End Function
