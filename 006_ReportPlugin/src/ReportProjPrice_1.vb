@@ -33,6 +33,7 @@ Public Class ReportProjPrice_1
     End Property
 
     Public Overrides Function WriteWorkSheet(ByVal cell As AxCELL50Lib.AxCell, ByVal beginSheetIndex As Integer, ByVal endSheetIndex As Integer) As Boolean
+        Dim frm As frmReportPB = Nothing
         Try
             _module.LockConnection()
             Dim NumIndex(2) As Integer
@@ -52,7 +53,7 @@ Public Class ReportProjPrice_1
             Else
                 blnIsReport = 0
             End If
-            Dim frm As New frmReportPB
+            frm = New frmReportPB
             frm.Show()
 
             Dim sSql As String
@@ -162,6 +163,7 @@ Public Class ReportProjPrice_1
 
             Catch e As Exception
                 Debug.Write(e.Message)
+                Throw
             End Try
 
             ' The first HeadRow rows of sheet 0 are removed once at least one block has been
@@ -176,6 +178,7 @@ Public Class ReportProjPrice_1
             frm = Nothing
         Catch
         Finally
+            If frm IsNot Nothing Then frm.Close()
             _module.UnLockConnection()
         End Try
     End Function
