@@ -76,6 +76,8 @@ Public Class ReportProjPrice_Fundation
         Dim j As Integer
         Dim lastsheet As Short
         Dim id As Integer
+        Dim htPricename As New Hashtable
+        Dim pb As frmReportPB
         Try
             ' Released in the outer Finally, so the connection is unlocked even when filling
             ' fails.
@@ -106,7 +108,7 @@ Public Class ReportProjPrice_Fundation
             ' column and indices 1..PpriceNum are the amount columns.
             ReDim Rows(PpriceNum + 1)
 
-            Dim pb As New frmReportPB
+            pb = New frmReportPB
 
 
             pb.Show()
@@ -158,7 +160,6 @@ Public Class ReportProjPrice_Fundation
                         ' The last row always enters, even if it is a repeat, so that a partly
                         ' filled group is still written.
                         If ExcuteReport Or rowIndex = dt.Rows.Count - 1 Then
-                            Dim htPricename As New Hashtable
                             If ExcuteReport Then
                                 curFeeSortID = CType(row("FeesortId"), Integer)
                                 Dim priceall As PriceAbalyseReport = New PriceAbalyseReport
@@ -174,7 +175,7 @@ Public Class ReportProjPrice_Fundation
                             End If
                             ' Flushes when all PpriceNum slots are filled or the data ends.
                             ' With 3 per sheet and 7 items, the blocks hold 3, 3 and 1 items.
-                            If feesort = PpriceNum Or rowIndex = dt.Rows.Count - 1 Then
+                            If feesort = PpriceNum Or (rowIndex = dt.Rows.Count - 1 And feesort > 0) Then
                                 feesort = 0
 
                                 tbPrice = getSpecialTable(PpriceNum, dtprice, True)
@@ -276,8 +277,9 @@ Public Class ReportProjPrice_Fundation
             pb = Nothing
             Exit Try
         Catch ex As Exception
-
+            System.Diagnostics.Debug.Write(ex.Message)
         Finally
+            If Not pb Is Nothing Then pb.Close()
             _module.UnLockConnection()
         End Try
     End Function
@@ -375,6 +377,7 @@ Public Class ReportProjPrice_Fundation
                                 sql = "select A.rationcode , B.amount  from ProjRation A, ProjPriceAndRation B " & _
                                 " where   a.rationid=B.rationid and  B.priceid=" & dtRow("priceId")
                                 dt = SqlHelper.ExecuteDataset(item.Connection, CommandType.Text, sql).Tables(0)
+                                strResult = ""
                                 For Each rowDecode In dt.Rows '相当于rptItemEquipDes
                                     strCode = Trim(rowDecode(0))
                                     strResult = strResult & "," & strCode
