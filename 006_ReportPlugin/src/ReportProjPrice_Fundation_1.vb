@@ -36,6 +36,7 @@ Public Class ReportProjPrice_Fundation_1
     End Property
 
     Public Overloads Overrides Function WriteWorkSheet(ByVal cell As AxCell, ByVal beginSheetIndex As Integer, ByVal endSheetIndex As Integer) As Boolean
+        Dim f11 As frmReportPB = Nothing
         Try
             ' Every query below runs on this locked connection; the outer Finally always
             ' unlocks it, even when an exception is swallowed.
@@ -65,7 +66,7 @@ Public Class ReportProjPrice_Fundation_1
                 strReport = 1
             End If
 
-            Dim f11 As New frmReportPB
+            f11 = New frmReportPB
             f11.Show()
 
             Dim strsql As String
@@ -189,21 +190,25 @@ Public Class ReportProjPrice_Fundation_1
                 End With
             Catch ex As Exception
                 Debug.Write(ex.Message)
+                Throw
             Finally
             End Try
             ' intTableIndex is only changed by InsertCopy here. The first intBeginCol rows are
             ' deleted only after it has moved past 0.
             If intTableIndex > 0 Then
-                cell.DeleteRow(1, intBeginCol, 0)
+                cell.DeleteRow(1, intBeginCol, beginSheetIndex)
             End If
-            ' The result is set only after the whole fill. An exception thrown outside the
-            ' inner Try skips it and returns False.
+            ' The result is set only after the whole fill. An exception thrown during the
+            ' fill skips it and returns False.
             WriteWorkSheet = True
             f11.Close()
             f11 = Nothing
         Catch ex As Exception
         Finally
             _module.UnLockConnection()
+            If Not f11 Is Nothing Then
+                f11.Close()
+            End If
         End Try
     End Function
 
