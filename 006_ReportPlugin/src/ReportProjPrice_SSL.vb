@@ -37,6 +37,7 @@ Public Class ReportProjPrice_SSL
     ''' <returns>执行成功与否</returns>
     ''' <remarks></remarks>
     Public Overrides Function WriteWorkSheet(ByVal cell As AxCELL50Lib.AxCell, ByVal beginSheetIndex As Integer, ByVal endSheetIndex As Integer) As Boolean
+        Dim frm As frmReportPB = Nothing
         Try
             ' The connection stays locked for the whole fill and is released in Finally.
             _Module.LockConnection()
@@ -63,7 +64,7 @@ Public Class ReportProjPrice_SSL
             Dim firstIndex(PpricenumID + 1) As Integer
 
             Dim Step1 As Integer = 0
-            Dim frm As New frmReportPB
+            frm = New frmReportPB
             frm.Show()
 
             Dim sql As String = " SELECT  c.priceid,c.pricecode  ,c.feesortID, " & _
@@ -89,6 +90,7 @@ Public Class ReportProjPrice_SSL
                     Dim IsCanCopy As Boolean = True
                     Dim ArrayPriceID As New ArrayList
                     Dim ArrayN As Integer = 0   '对二个子节点计数，达到二就清空数组
+                    Dim curHashtable As New Hashtable
                     For index As Integer = 0 To dtSheet.Rows.Count - 1
                         Dim dr As DataRow = dtSheet.Rows(index)
                         ' A True return from PBAdd ends the loop at once, and the group gathered
@@ -114,9 +116,8 @@ Public Class ReportProjPrice_SSL
                         ' The last row always enters, so a partly filled group is written out even
                         ' when that row is a skipped duplicate.
                         If IsCanCopy Or index = dtSheet.Rows.Count - 1 Then
-                            ' curHashtable is new for each row, so the GljSort lookup below uses
-                            ' only the entries from the last price added.
-                            Dim curHashtable As New Hashtable
+                            ' GenPriceReportTable replaces curHashtable with each new price's
+                            ' entries, which a group closed by a skipped duplicate row still reads.
                             If IsCanCopy Then
                                 Dim FeeSortID As Integer = dr("FeesortId")
                                 Dim prit As New Business.Dialog.EngineePrice.PriceAbalyseReport
@@ -131,7 +132,7 @@ Public Class ReportProjPrice_SSL
 
                             ' A group is written when it holds PpricenumID prices or the data
                             ' ends, so the final group may hold fewer.
-                            If ArrayN = PpricenumID Or index = dtSheet.Rows.Count - 1 Then
+                            If ArrayN = PpricenumID Or (index = dtSheet.Rows.Count - 1 And ArrayN > 0) Then
                                 ArrayN = 0
                                 dt = getSpecialTable(PpricenumID, tbArray, True)
                                 tempDT = getSpecialTable(PpricenumID, tempArray, False)
@@ -228,6 +229,7 @@ Public Class ReportProjPrice_SSL
                 End With
             Catch ex As Exception
                 Debug.Write(ex.Message)
+                Throw
             Finally
             End Try
             If Step1 > 0 Then
@@ -236,14 +238,14 @@ Public Class ReportProjPrice_SSL
                 ' sheet 0.
                 cell.DeleteRow(1, rowCopyCount, 0)
             End If
-            ' Errors inside the fill are only written to Debug, so True is still returned after
-            ' them. Only an error outside the fill leaves the default False.
+            ' An error inside or outside the fill leaves the default False.
             WriteWorkSheet = True
             frm.Close()
             frm = Nothing
         Catch ex2 As Exception
-
+            Debug.Write(ex2.Message)
         Finally
+            If frm IsNot Nothing Then frm.Close()
             _Module.UnLockConnection()
         End Try
     End Function
