@@ -32,6 +32,7 @@ Public Class ReportProjPrice_SSL_1
 
     Public Overrides Function WriteWorkSheet(ByVal cell As AxCELL50Lib.AxCell, ByVal beginSheetIndex As Integer, ByVal endSheetIndex As Integer) As Boolean
         Dim noVersionString As Boolean
+        Dim frmRepPrice As frmReportPB = Nothing
         Try
             ' The connection stays locked for the whole run and is released in Finally, even after
             ' an exception.
@@ -56,7 +57,6 @@ Public Class ReportProjPrice_SSL_1
             Dim alRate As ArrayList
             Dim htbel As Hashtable
             Dim strSelectGljCode As String
-            Dim frmRepPrice As frmReportPB
             Dim col As Integer
 
             Dim drPrice As DataRow
@@ -194,8 +194,9 @@ Public Class ReportProjPrice_SSL_1
             frmRepPrice = Nothing
             Return noVersionString
         Catch ex As Exception
-
+            Debug.Write(ex.Message)
         Finally
+            If frmRepPrice IsNot Nothing Then frmRepPrice.Close()
             _module.UnLockConnection()
         End Try
     End Function
@@ -227,7 +228,7 @@ Public Class ReportProjPrice_SSL_1
                     For j = 1 To .GetCols(curSheet) - 1
                         strCell = .GetCellString(j, i, curSheet) & ""
                         StrSourece = strCell
-                        If InStr(strCell, "{") > 0 And InStr(strCell, "}") > 0 And InStr(strCell, "{") > 0 < InStr(strCell, "}") Then
+                        If InStr(strCell, "{") > 0 And InStr(strCell, "}") > 0 And InStr(strCell, "{") < InStr(strCell, "}") Then
                             ' Takes the first {...} token with its braces, e.g. "Code: {DECODE}"
                             ' gives "{DECODE}"; only that one token per cell is replaced.
                             strFiledName = strCell.Substring(InStr(strCell, "{") - 1, InStr(strCell, "}") - InStr(strCell, "{") + 1)
