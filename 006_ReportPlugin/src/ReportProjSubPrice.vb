@@ -72,7 +72,13 @@ Public Class ReportProjSubPrice
             sql = " select  priceid,pricecode as code,name,price,unit,FeeSortID,[DBO].FUN_GetUnitPreNum( unit) unitnum from ProjPrice where pricesort=1 and priceid in(select priceid from ProjTable where priceid<>-1) "
         End If
 
-        Dim DeFeeSortTable As DataTable = VbLibrary.DataLayer.SqlHelper.ExecuteDataset(Me._module.Connection, CommandType.Text, sql).Tables(0)
+        Dim DeFeeSortTable As DataTable
+        Try
+            DeFeeSortTable = VbLibrary.DataLayer.SqlHelper.ExecuteDataset(Me._module.Connection, CommandType.Text, sql).Tables(0)
+        Catch
+            basedPB.Close()
+            Throw
+        End Try
         Dim result As Boolean
 
         Try
