@@ -30,9 +30,10 @@ Public Class ReportProjTable
     End Property
 
     Public Overloads Overrides Function WriteWorkSheet(ByVal cell As AxCELL50Lib.AxCell, ByVal beginSheetIndex As Integer, ByVal endSheetIndex As Integer) As Boolean
+        Dim frmPB As frmReportPB = Nothing
         Try
             _module.LockConnection()
-            Dim frmPB As New frmReportPB
+            frmPB = New frmReportPB
             frmPB.Show()
             Dim strSql As String
             Dim Dt, dt2 As DataTable
@@ -64,7 +65,7 @@ Public Class ReportProjTable
                     For i As Integer = 1 To .GetCols(CType(beginSheetIndex, Short)) - 1
                         For j As Integer = LevelCol - 2 To LevelCol
                             strFilter = .GetCellString(i, j, CType(beginSheetIndex, Short))
-                            If strFilter.IndexOf("RMB") > 0 Then
+                            If strFilter.IndexOf("RMB") >= 0 Then
                                 If Convert.ToDouble(Math.Abs(_module.m_PrjProperty.CalcluteUnit - 1)) < 0.00001 Then
                                     strFilter = strFilter.Replace("RMB", "元")
                                 Else
@@ -118,7 +119,7 @@ Public Class ReportProjTable
             ' False, and the connection is unlocked either way.
             Return WriteWorkSheet
         Catch ex As Exception
-
+            If frmPB IsNot Nothing Then frmPB.Close()
         Finally
             _module.UnLockConnection()
         End Try
