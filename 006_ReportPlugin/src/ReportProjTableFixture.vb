@@ -47,7 +47,6 @@ Public Class ReportProjTableFixture
             Dim dtFixturePrice As DataTable
             Dim pb As New frmReportPB
             Dim result As Boolean
-            pb.Show()
 
             ' Only sort 2 is read, so dt has at most one row. The procedure call below is limited
             ' to the same sort.
@@ -57,6 +56,7 @@ Public Class ReportProjTableFixture
             ' Price rows are fetched once here. Each sort is then picked out with RowFilter
             ' instead of a new query.
             dtFixturePrice = SqlHelper.ExecuteDataset(Me._module.Connection, CommandType.Text, "PR_Report_ProjTableFixture  @sortid=2").Tables(0)
+            pb.Show()
 
             Try
                 With cell
@@ -138,7 +138,7 @@ Public Class ReportProjTableFixture
             pb = Nothing
             Return result
         Catch ex As Exception
-
+            Debug.Write(ex.Message)
         Finally
             Me._module.UnLockConnection()
         End Try
