@@ -87,7 +87,7 @@ Public Class ReportProjTableMMFixture
                                 ' Only the last three rows of the template header block are
                                 ' scanned. A label containing "RMB" gets the unit the project uses
                                 ' for amounts.
-                                If ValueText.IndexOf("RMB") > 0 Then
+                                If ValueText.IndexOf("RMB") >= 0 Then
                                     ' A calculation unit of 1 means amounts are in yuan; any other
                                     ' value means ten-thousand yuan. The tolerance keeps a stored
                                     ' 0.99999 from counting as ten-thousand yuan.
@@ -163,6 +163,11 @@ Public Class ReportProjTableMMFixture
                 frmPB = Nothing
                 Return TSpace
             Catch ex As Exception
+                Debug.Write(ex.Message)
+                If Not frmPB Is Nothing Then
+                    frmPB.Close()
+                    frmPB = Nothing
+                End If
 
             End Try
 
