@@ -39,11 +39,11 @@ Public Class ReportProjtemp
 
             Dim DtSec, dtSheetCal As DataTable
             Dim FPB As New frmReportPB
-            FPB.Show()
             Dim strSQl As String
             strSQl = "SELECT sortID, sortcode,sortname ,SortTotal,SortFixtureTotal  FROM ProjTableSort where sortid =4"
             DtSec = SqlHelper.ExecuteDataset(_module.Connection, CommandType.Text, strSQl).Tables(0)
             dtSheetCal = SqlHelper.ExecuteDataset(_module.Connection, CommandType.Text, "PR_Report_ProjTable @sortid= 4").Tables(0)
+            FPB.Show()
             Try
 
                 With cell
@@ -65,7 +65,7 @@ Public Class ReportProjtemp
                         ' at ColCount on the first page.
                         For j = ColCount - 2 To ColCount
                             strText = .GetCellString(i, j, curSheet)
-                            If strText.IndexOf("RMB") > 0 Then
+                            If strText.IndexOf("RMB") >= 0 Then
                                 ' A unit of 1, within floating tolerance, means yuan. Any other
                                 ' value means ten-thousand yuan.
                                 If Math.Abs(_module.m_PrjProperty.CalcluteUnit - 1) < 0.00001 Then
