@@ -105,6 +105,7 @@ Public Class ReportSBDriveFee
                                         End If
                                     Else
                                         If field = "SBFrom" Then
+                                            sTemp = ""
                                             ' An origin code of 1 shows as domestic and 2 as
                                             ' imported.
                                             If row(field) = 1 Then
@@ -130,7 +131,7 @@ Public Class ReportSBDriveFee
                 Return True
             Catch ex As Exception
                 MessageBox.Show("主要设备运杂费率计算表生成过程中出现了错误，请重新生成！", "报表", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Return True
+                Return False
             Finally
 
             End Try
