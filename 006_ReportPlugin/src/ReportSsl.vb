@@ -74,7 +74,7 @@ Public Class ReportSSL
 
                         ' Clears the template data rows so unused positions stay blank.
                         .ClearArea(1, BeginRow, .GetCols(row_i), BeginRow + nTitleRow, row_i, 1)
-                        Dim gljcode As String = dt.Rows(row_i - beginSheetIndex)("gljcode")
+                        Dim gljcode As String = dt.Rows(row_i)("gljcode")
 
                         Dim sql_str As String = ""
                         sql_str = "select * from dbo.PriceSslTable where gljcode='" + Replace(gljcode, "'", "''") + "' order by treecode"
