@@ -167,8 +167,8 @@ Public Class ReportSumEngineer
                 End If
             Next
 
-            ' There is no ORDER BY, so the row order is whatever the join returns.
-            sql = "select a.code ,a.name,b.* from dbo.ProjTable a,#T b where a.treeid=b.treeid"
+            ' Rows come out in tree order: the summary table first, then the sub-tables, each by treecode.
+            sql = "select a.code ,a.name,b.* from dbo.ProjTable a,#T b where a.treeid=b.treeid order by a.sortid, a.treecode"
 
             dtSumEngineer = SqlHelper.ExecuteDataset(_module.Connection, CommandType.Text, sql).Tables(0)
 
