@@ -83,10 +83,10 @@ Public Class ReportSumGlj
                                     ' Titles carry one bracket character on each side, so
                                     ' "[Price]" reads field Price.
                                     Try
-                                        '当标准表格不符时，以变数组越界提示用户.
+                                        '当标准表格不符时，跳过该列.
                                         str = Title(ExcelCol).Substring(1, Title(ExcelCol).Length - 2)
                                     Catch ex As Exception
-
+                                        Continue For
                                     End Try
                                     sj_str = Trim(drow(str) & "")
                                     ' A non-negative colFormat is the decimal places of a numeric
@@ -95,7 +95,7 @@ Public Class ReportSumGlj
                                     ' written.
                                     If colFormat(ExcelCol) >= 0 Then
                                         Dim strNum As String = New String("0", colFormat(ExcelCol))
-                                        Dim db As Decimal = Format$(Val(sj_str), "#." & strNum)
+                                        Dim db As Decimal = Format$(Val(sj_str), If(strNum = "", "0", "#." & strNum))
                                         If db > 0 Then .SetCellDouble(ExcelCol, ExcelRow, SheetCol, db)
                                     Else
                                         .SetCellString(ExcelCol, ExcelRow, SheetCol, sj_str)
@@ -138,7 +138,8 @@ Public Class ReportSumGlj
             pb = Nothing
             Return bOK
         Catch ex As Exception
-
+            If pb IsNot Nothing Then pb.Close()
+            MsgBox(ex.Message)
         Finally
             _module.UnLockConnection()
 
