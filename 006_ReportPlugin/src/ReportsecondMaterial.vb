@@ -161,11 +161,13 @@ Public Class ReportsecondMaterial
 
             Catch ex As Exception
                 MessageBox.Show("材料单价表生成过程中出现了错误，请重新生成！", "报表", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                blnResult = True
+                blnResult = False
             Finally
             End Try
             Return blnResult
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "报表", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
         Finally
             ' The unlock runs after the Return above as well.
             _module.UnLockConnection()
