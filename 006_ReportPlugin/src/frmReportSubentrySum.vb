@@ -133,8 +133,13 @@ Public Class frmReportSubentrySum
             If .SelectedIndex > 0 Then
                 Dim selectedItem = .Items(.SelectedIndex)
                 Dim prevItem = .Items(.SelectedIndex - 1)
+                Dim idx As Int32 = .SelectedIndex
+                Dim selectedChecked As Boolean = .GetItemChecked(idx)
+                Dim prevChecked As Boolean = .GetItemChecked(idx - 1)
                 .Items(.SelectedIndex) = prevItem
                 .Items(.SelectedIndex - 1) = selectedItem
+                .SetItemChecked(idx, prevChecked)
+                .SetItemChecked(idx - 1, selectedChecked)
                 .SelectedIndex = .SelectedIndex - 1
             End If
         End With
@@ -145,8 +150,13 @@ Public Class frmReportSubentrySum
             If .SelectedIndex >= 0 AndAlso .SelectedIndex < .Items.Count - 1 Then
                 Dim selectedItem = .Items(.SelectedIndex)
                 Dim nextItem = .Items(.SelectedIndex + 1)
+                Dim idx As Int32 = .SelectedIndex
+                Dim selectedChecked As Boolean = .GetItemChecked(idx)
+                Dim nextChecked As Boolean = .GetItemChecked(idx + 1)
                 .Items(.SelectedIndex) = nextItem
                 .Items(.SelectedIndex + 1) = selectedItem
+                .SetItemChecked(idx, nextChecked)
+                .SetItemChecked(idx + 1, selectedChecked)
                 .SelectedIndex = .SelectedIndex + 1
             End If
         End With
