@@ -41,8 +41,8 @@ Public Class frmSumGljSetup
         ' Until this is set, loadGlj and selGlj return at once, so the events raised while c1Sort
         ' is filled do no work.
         NotLoad = True
-        selGlj()
         loadGlj()
+        selGlj()
 
     End Function
     Private NotLoad As Boolean
@@ -87,8 +87,7 @@ Public Class frmSumGljSetup
     End Sub
     Private Sub c1Sort_AfterRowColChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs) Handles c1Sort.AfterRowColChange
         With c1Sort
-            If .Row > 0 Then lblGlj.Text = "【" & .GetData(.Row, 0) & "】人材机列表："
-            lblGlj.Text = ""
+            If .Row >= 0 Then lblGlj.Text = "【" & .GetData(.Row, 0) & "】人材机列表：" Else lblGlj.Text = ""
         End With
         txtKey.Text = ""
         loadGlj()
@@ -203,6 +202,10 @@ Public Class frmSumGljSetup
 
     Private Sub txtKey_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtKey.TextChanged
         loadGlj()
+        ' Items already in c1Sel are taken out of the reloaded list, so none shows in both grids.
+        For i As Integer = c1Detail.Rows.Count - 1 To 1 Step -1
+            If c1Sel.FindRow(c1Detail.GetData(i, 1), 1, 1, False) > 0 Then c1Detail.RemoveItem(i)
+        Next
     End Sub
 
     Private Sub c1Detail_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles c1Detail.DoubleClick, btnC1Sel.Click
@@ -210,6 +213,7 @@ Public Class frmSumGljSetup
         Try
             With c1Detail
                 Dim i As Integer, j As Short, s As String
+                If .Row < 1 Then Exit Sub
 
                 c1Sel.Rows.Add()
                 For i = 0 To .Cols.Count - 1
@@ -233,7 +237,7 @@ Public Class frmSumGljSetup
                 End With
             End With
         Catch ex As Exception
-
+            Debug.Write(ex.Message)
         End Try
     End Sub
 
@@ -244,7 +248,7 @@ Public Class frmSumGljSetup
     Private Sub c1Sel_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles c1Sel.DoubleClick, _
         btnC1Del.Click
         Try
-            Dim i As Short, s As String
+            Dim i As Short, s As String = ""
             With c1Sel
                 ' Row 0 is the header, so it is never removed.
                 If .Row > 0 Then .RemoveItem(.Row)
@@ -252,7 +256,7 @@ Public Class frmSumGljSetup
                 For i = 1 To .Rows.Count - 1
                     s &= "*" & Trim(.GetData(i, 1) & "")
                 Next
-                s = Microsoft.VisualBasic.Right(s, s.Length - 1)
+                If s.Length > 0 Then s = Microsoft.VisualBasic.Right(s, s.Length - 1)
             End With
             With c1Sort
                 .SetData(.Row, 2, s, True)
