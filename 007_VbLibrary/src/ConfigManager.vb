@@ -61,6 +61,8 @@ Public NotInheritable Class ConfigManager
             Try
                 LoadXmlFile(doc, fileName)
             Catch e As XmlException
+                doc = New XmlDocument()
+                doc.AppendChild(doc.CreateElement("configuration"))
             End Try
         Else
             Dim docRoot As XmlNode = doc.CreateElement("configuration")
