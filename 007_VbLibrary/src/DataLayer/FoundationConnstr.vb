@@ -167,15 +167,16 @@ Namespace DataLayer
             Dim bOk As Boolean
             Dim conn As SqlConnection
             Dim result As DbConnetError = DbConnetError.Ok
+            Dim isLocal As Boolean = False
             bOk = True
 
             If sqlServerName Is Nothing OrElse sqlServerName.Length = 0 OrElse sqlServerName.Equals("本机") OrElse sqlServerName.ToUpper() = "(LOCAL)" OrElse sqlServerName.ToUpper() = "LOCALHOST" OrElse sqlServerName = "." Then
                 sqlServerName = "."
-                m_IsLocal = True
+                isLocal = True
             End If
 
             Dim connStr As String
-            Dim sc As ServiceController
+            Dim sc As ServiceController = Nothing
             Try
                 sc = New ServiceController("MSSQLSERVER", sqlServerName)
                 If sc.Status <> ServiceControllerStatus.Running Then
@@ -183,6 +184,9 @@ Namespace DataLayer
                     System.Threading.Thread.Sleep(3000)
                 End If
             Catch ex As Exception
+                Debug.WriteLine(ex.Message)
+            Finally
+                If sc IsNot Nothing Then sc.Dispose()
             End Try
 
             ' Mono's SqlClient refuses the keyword Connection Reset, so the pool's default applies.
@@ -218,8 +222,9 @@ Namespace DataLayer
                 m_SqlSerName = sqlServerName
                 m_SqlUserName = sqlUser
                 m_SqlPassWord = sqlPW
-                m_BaseName = sqlServerName
+                m_BaseName = dbBaseName
                 m_BasicConnstr = connStr
+                m_IsLocal = isLocal
             End If
             Return result
         End Function
