@@ -300,8 +300,9 @@ Namespace DataLayer
                         ' is left out.
                         If Not (objResult Is Nothing OrElse objResult Is DBNull.Value) Then
                             Dim n As Integer
+                            Dim itemName As String = CStr(SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.Text, String.Format("SELECT ITEMNAME FROM {0}..ITEMSETUP", DbList(i))))
                             n = m_dbNames.Add(DbList(i))
-                            m_itemNames.Add(CStr(SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.Text, String.Format("SELECT ITEMNAME FROM {0}..ITEMSETUP", DbList(i)))))
+                            m_itemNames.Add(itemName)
                         End If
                     End If
                 Catch ex As SqlClient.SqlException
@@ -335,9 +336,9 @@ Namespace DataLayer
 
             iCount = DbList.Count - 1
             If iCount < 0 Then Exit Sub
-            ' One slot for each candidate database, so on a first call every accepted database has
-            ' room at the index returned by Add.
-            ReDim m_CanDo(iCount)
+            ' One slot for each existing entry plus each candidate database, so every accepted
+            ' database has room at the index returned by Add.
+            ReDim Preserve m_CanDo(m_dbNames.Count + iCount)
             For i = 0 To iCount
                 Try
                     strSQL = String.Format("SELECT COUNT(*) FROM {0}..SYSOBJECTS WHERE XTYPE='U'", DbList(i))
@@ -352,8 +353,9 @@ Namespace DataLayer
                         objResult = SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.Text, String.Format("SELECT ABILITY FROM {0}..ITEMUSER WHERE USERNAME = @UserName", DbList(i)), New SqlClient.SqlParameter("@UserName", If(userName, "")))
                         If Not (objResult Is Nothing OrElse objResult Is DBNull.Value) Then
                             Dim n As Integer
+                            Dim itemName As String = CStr(SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.Text, String.Format("SELECT ITEMNAME FROM {0}..ITEMSETUP", DbList(i))))
                             n = m_dbNames.Add(DbList(i))
-                            m_itemNames.Add(CStr(SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.Text, String.Format("SELECT ITEMNAME FROM {0}..ITEMSETUP", DbList(i)))))
+                            m_itemNames.Add(itemName)
                             m_CanDo(n) = CInt(objResult)
                         End If
                     End If
