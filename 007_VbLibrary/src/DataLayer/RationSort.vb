@@ -51,8 +51,8 @@ Namespace DataLayer
         Public Overrides Function GetNextEmptyRow() As System.Data.DataRow
             Dim row As DataRow = m_dataTable.NewRow
             ' With AutoSave the id is fetched fresh from the server for each new row; otherwise a
-            ' local counter advances. If NextId returned 5, an AutoSave row gets 5, while a
-            ' non-AutoSave row gets 6 and the counter becomes 6.
+            ' local counter advances. If NextId returned 5, an AutoSave row gets 5, and a
+            ' non-AutoSave row also gets 5 while the counter becomes 6.
             If AutoSave Then
                 m_nextid = SqlHelper.ExecuteScalar(FoundationConnstr.ConnStr, CommandType.StoredProcedure, "[dbo].[PR_FoundationRationSort_NextId]")
                 If m_nextid Is Nothing OrElse m_nextid Is DBNull.Value Then m_nextid = 1
@@ -60,10 +60,11 @@ Namespace DataLayer
                 row(0) = m_nextid
                 ' SortIndex starts with the same value as the id.
                 row(1) = m_nextid
+                m_nextid = CInt(m_nextid) + 1
             Else
                 Dim n As Integer = CInt(m_nextid)
-                row(0) = n + 1
-                row(1) = n + 1
+                row(0) = n
+                row(1) = n
                 m_nextid = n + 1
             End If
             ' Name and Memo start as empty strings rather than DBNull.
