@@ -169,8 +169,8 @@ Public Class DropGridDlg
         If col > 0 AndAlso col < _flex.Rows.Count Then
             _flex.Row = col
             _handler.Invoke(CType(_flex.Rows(_flex.Row).DataSource, DataRowView).Row)
+            _finish = True
         End If
-        _finish = True
         Me.Close()
     End Sub
 
