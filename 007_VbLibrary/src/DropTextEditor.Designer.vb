@@ -31,7 +31,7 @@ Partial Class DropTextEditor
         Me.TextBoxEdit.Location = New System.Drawing.Point(0, 0)
         Me.TextBoxEdit.Multiline = True
         Me.TextBoxEdit.Name = "TextBoxEdit"
-        Me.TextBoxEdit.ScrollBars = System.Windows.Forms.ScrollBars.Horizontal
+        Me.TextBoxEdit.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.TextBoxEdit.Size = New System.Drawing.Size(292, 158)
         Me.TextBoxEdit.TabIndex = 0
         Me.TextBoxEdit.Text = ""
