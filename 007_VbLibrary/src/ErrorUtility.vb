@@ -60,7 +60,7 @@ Public Class ErrorUtility
         '如果设置了忽略主键冲突，则自动清除行错误。 
         '如果设置了忽略主键冲突，在发生错误时，用户直接拒绝，不显示提示
         '防止Error消息弹出，产生坏的用户感受!!
-        If IgnorKeyRepeat AndAlso row.RowError Is "KeyRepeated" Then
+        If IgnorKeyRepeat AndAlso row.RowError = "KeyRepeated" Then
             ' Duplicate-key rows are cleared and rolled back with no message when
             ' IgnorKeyRepeat is set, as the remarks require.
             row.ClearErrors()
