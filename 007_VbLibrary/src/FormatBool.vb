@@ -32,7 +32,7 @@ Public Class FormatBool
 
             If theformat.StartsWith("I") Then
                 If arg Is Nothing Then
-                    returnValue = (arg).ToString
+                    returnValue = String.Empty
                 Else
                     If CBool(arg) Then
                         returnValue = "1"
@@ -43,7 +43,7 @@ Public Class FormatBool
             Else
                 If TypeOf arg Is IFormattable Then
                     returnValue = _
-                        (CType(arg, IFormattable)).ToString(returnValue, provider)
+                        (CType(arg, IFormattable)).ToString(theformat, provider)
                 Else
                     ' A value that is not IFormattable goes through CBool, so it must be
                     ' convertible to Boolean.
