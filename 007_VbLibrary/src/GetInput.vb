@@ -37,9 +37,9 @@ Public Class GetInput
         If Double.IsNaN(defaultValue) Then
             m_dlg.TextBoxInput.Text = ""
         Else
-            ' 2.5 gives "2.50000000" and shows "2.5"; 3 shows "3"; 0 formats as ".00000000" and
-            ' shows empty.
-            Dim val As String = defaultValue.ToString("#.00000000")
+            ' 2.5 gives "2.50000000" and shows "2.5"; 3 shows "3"; 0 formats as "0.00000000" and
+            ' shows "0".
+            Dim val As String = defaultValue.ToString("0.00000000")
             m_dlg.TextBoxInput.Text = val.TrimEnd("0"c).TrimEnd("."c)
         End If
 
