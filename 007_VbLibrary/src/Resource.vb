@@ -51,12 +51,12 @@ Public Class Resource
         Get
             Dim str As String
 
-            str = String.Format(CultureInfo.CurrentCulture, Me.m_resourcemanger.GetString(key, CultureInfo.CurrentCulture), par)
+            str = Me.m_resourcemanger.GetString(key, CultureInfo.CurrentCulture)
 
             If (str Is Nothing) Then
                 Return ""
             Else
-                Return str
+                Return String.Format(CultureInfo.CurrentCulture, str, par)
             End If
         End Get
     End Property
@@ -69,6 +69,7 @@ Public Class Resource
             Dim str, retStr() As String
 
             str = Me.m_resourcemanger.GetString(key, CultureInfo.CurrentCulture)
+            If str Is Nothing Then str = ""
             retStr = str.Split(separator)
             If (retStr Is Nothing) Then
                 Dim defstr(0) As String
