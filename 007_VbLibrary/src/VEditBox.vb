@@ -236,12 +236,16 @@ Public Class VEditBox
     Public Function ValidateSetData(ByVal row As DataRow) As Boolean Implements IRowControl.ValidateSetData
         Select Case m_DataType
             Case DataTypeEnum.text
-                Me.Text = DirectCast(row(m_RowIndex), String)
+                Me.Text = row(m_RowIndex).ToString()
 
             Case DataTypeEnum.numeric
                 Dim oNumberInfo As New System.Globalization.NumberFormatInfo()
                 oNumberInfo.NumberDecimalDigits = m_DecimalDigits
-                Me.Text = CDec(row(m_RowIndex)).ToString("N", oNumberInfo)
+                If row.IsNull(m_RowIndex) Then
+                    Me.Text = ""
+                Else
+                    Me.Text = CDec(row(m_RowIndex)).ToString("N", oNumberInfo)
+                End If
 
             Case DataTypeEnum.int
                 Me.Text = row(m_RowIndex).ToString()
@@ -270,17 +274,17 @@ Public Class VEditBox
                 value = Me.Text.Trim()
 
             Case DataTypeEnum.int
-                value = Integer.Parse(Text)
+                If Text.Trim().Length > 0 Then value = Integer.Parse(Text, System.Globalization.NumberStyles.Number)
 
             Case DataTypeEnum.numeric
-                value = Decimal.Parse(Text)
+                If Text.Trim().Length > 0 Then value = Decimal.Parse(Text)
         End Select
         Return value
     End Function
 
     Public Sub C1EditorInitialize(ByVal value As Object, ByVal editorAttributes As System.Collections.IDictionary) Implements C1.Win.IC1EmbeddedEditor.C1EditorInitialize
-        Me.Text = value.ToString()
-        m_OldValue = value.ToString()
+        Me.Text = Convert.ToString(value)
+        m_OldValue = Convert.ToString(value)
         Me.BackColor = CType(editorAttributes("BackColor"), System.Drawing.Color)
         Me.ForeColor = CType(editorAttributes("ForeColor"), System.Drawing.Color)
     End Sub
@@ -311,7 +315,7 @@ Public Class VEditBox
     End Sub
 
     Public Function C1EditorValueIsValid() As Boolean Implements C1.Win.IC1EmbeddedEditor.C1EditorValueIsValid
-        Return Me.Text.StartsWith(m_Prefix.ToString())
+        Return m_Prefix = " "c OrElse Me.Text.StartsWith(m_Prefix.ToString())
     End Function
 
 #End Region
