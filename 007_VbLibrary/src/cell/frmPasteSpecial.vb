@@ -56,6 +56,7 @@ Public Class frmPasteSpecial
         Dim frmParent As Object
         Dim iSkipBlank As Integer
         Dim objCell As Object
+        frmParent = Me.Owner
         objCell = frmParent.Cell1
         iSamePaste = chkSamePaste.CheckState
         iSkipBlank = chkSkipBlankCell.CheckState
