@@ -95,7 +95,7 @@ Public Class ReportCommon
 
             ' Only the first {...} pair in a cell is treated as a placeholder; its inner text must
             ' be a column of dtRow, or the exception ends filling for the rest of the range.
-            If (InStr(s, "{") > 0 And InStr(s, "}") > 0 And InStr(s, "{") > 0 < InStr(s, "}")) Then
+            If (InStr(s, "{") > 0 And InStr(s, "}") > 0 And InStr(s, "{") < InStr(s, "}")) Then
               sVarName = s.Substring(InStr(s, "{") - 1, InStr(s, "}") - InStr(s, "{") + 1)
               If sVarName.Length > 2 Then
                 ' Replace swaps every occurrence of that placeholder in the cell; an empty "{}" is
@@ -133,7 +133,7 @@ Public Class ReportCommon
             s = (.GetCellString(j, i, curSheet) & "")
             sOld = s
 
-            If (InStr(s, "{") > 0 And InStr(s, "}") > 0 And InStr(s, "{") > 0 < InStr(s, "}")) Then
+            If (InStr(s, "{") > 0 And InStr(s, "}") > 0 And InStr(s, "{") < InStr(s, "}")) Then
               sVarName = s.Substring(InStr(s, "{") - 1, InStr(s, "}") - InStr(s, "{") + 1)
               If sVarName.Length > 2 Then
                 s = Replace(s, sVarName, dtRow(sVarName.Substring(1, sVarName.Length - 2)))
@@ -176,7 +176,7 @@ Public Class ReportCommon
             s = (.GetCellString(j, i, curSheet) & "")
             sOld = s
 
-            If (InStr(s, "{") > 0 And InStr(s, "}") > 0 And InStr(s, "{") > 0 < InStr(s, "}")) Then
+            If (InStr(s, "{") > 0 And InStr(s, "}") > 0 And InStr(s, "{") < InStr(s, "}")) Then
               sVarName = s.Substring(InStr(s, "{") - 1, InStr(s, "}") - InStr(s, "{") + 1)
               If sVarName.Length > 2 Then
                 s = Replace(s, sVarName, dtRow(sVarName.Substring(1, sVarName.Length - 2)))

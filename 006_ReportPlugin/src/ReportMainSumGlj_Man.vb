@@ -255,7 +255,7 @@ Public Class ReportMainSumGlj_Man
                         cellData = .GetCellString(ColIndex, iRowIndex, curSheet) & ""
                         tempStr = cellData
                         ' 开始替换
-                        If InStr(cellData, "{") > 0 And InStr(cellData, "}") > 0 And InStr(cellData, "{") > 0 < InStr(cellData, "}") Then
+                        If InStr(cellData, "{") > 0 And InStr(cellData, "}") > 0 And InStr(cellData, "{") < InStr(cellData, "}") Then
                             ' Only the first "{...}" token in a cell, braces included, is taken
                             ' and replaced.
                             tempStr1 = cellData.Substring(InStr(cellData, "{") - 1, InStr(cellData, "}") - InStr(cellData, "{") + 1)

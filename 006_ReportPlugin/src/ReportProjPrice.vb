@@ -323,7 +323,7 @@ Public Class ReportProjPrice
                     For curCol = 1 To .GetCols(curSheet) - 1
                         strCodes = .GetCellString(curCol, curRow, curSheet) & ""
                         strValue = strCodes
-                        If InStr(strCodes, "{") > 0 And InStr(strCodes, "}") > 0 And InStr(strCodes, "{") > 0 < InStr(strCodes, "}") Then
+                        If InStr(strCodes, "{") > 0 And InStr(strCodes, "}") > 0 And InStr(strCodes, "{") < InStr(strCodes, "}") Then
                             ' This holds a column index, and it keeps its value from earlier rows
                             ' when a row has no placeholder. The caller passes it on as a column.
                             RowAdded = curCol
@@ -338,7 +338,7 @@ Public Class ReportProjPrice
 
                         strCodes = .GetCellString(curCol, curRow, curSheet) & ""
                         strValue = strCodes
-                        If InStr(strCodes, "{") > 0 And InStr(strCodes, "}") > 0 And InStr(strCodes, "{") > 0 < InStr(strCodes, "}") Then
+                        If InStr(strCodes, "{") > 0 And InStr(strCodes, "}") > 0 And InStr(strCodes, "{") < InStr(strCodes, "}") Then
                             ' InStr is 1-based, hence the -1. For "x{DECODE}", "{" is at 2 and "}"
                             ' at 9, so Substring(1, 8) gives "{DECODE}".
                             curStr = strCodes.Substring(InStr(strCodes, "{") - 1, InStr(strCodes, "}") - InStr(strCodes, "{") + 1)

@@ -354,7 +354,7 @@ Public Class ReportProjPrice_Fundation
                     For j = 1 To .GetCols(curSheet) - 1
                         strCell = .GetCellString(j, rowNo1, curSheet) & ""
                         strCell1 = strCell
-                        If InStr(strCell, "{") > 0 And InStr(strCell, "}") > 0 And InStr(strCell, "{") > 0 < InStr(strCell, "}") Then
+                        If InStr(strCell, "{") > 0 And InStr(strCell, "}") > 0 And InStr(strCell, "{") < InStr(strCell, "}") Then
                             FootCol = j
                             Exit For
                         End If
@@ -363,7 +363,7 @@ Public Class ReportProjPrice_Fundation
                     For i = 1 To FootCol
                         strCell = .GetCellString(i, rowNo1, curSheet) & ""
                         strCell1 = strCell
-                        If InStr(strCell, "{") > 0 And InStr(strCell, "}") > 0 And InStr(strCell, "{") > 0 < InStr(strCell, "}") Then
+                        If InStr(strCell, "{") > 0 And InStr(strCell, "}") > 0 And InStr(strCell, "{") < InStr(strCell, "}") Then
                             ' Takes the text from the first "{" to the first "}", braces
                             ' included. For "Code: {DECODE}" this gives "{DECODE}".
                             strItem1 = strCell.Substring(InStr(strCell, "{") - 1, InStr(strCell, "}") - InStr(strCell, "{") + 1)

@@ -278,10 +278,10 @@ Public Class ReportProjPrice_SSL
                 For i As Integer = 1 To cell.GetCols(curSheet) - 1
                     kk = cell.GetCellString(i, intRow, curSheet) & ""
                     Dim MK As String = kk
-                    ' A cell counts as a placeholder when it holds both "{" and "}". intDataSymbol
+                    ' A cell counts as a placeholder when it holds a "{" before a "}". intDataSymbol
                     ' is not reset per row, so a row with no placeholder reuses the previous row's
                     ' column as its range.
-                    If InStr(kk, "{") > 0 And InStr(kk, "}") > 0 And InStr(kk, "{") > 0 < InStr(kk, "}") Then
+                    If InStr(kk, "{") > 0 And InStr(kk, "}") > 0 And InStr(kk, "{") < InStr(kk, "}") Then
                         intDataSymbol = i
                         Exit For
                     End If
@@ -289,7 +289,7 @@ Public Class ReportProjPrice_SSL
                 For i As Integer = 1 To intDataSymbol
                     Dim str1 As String = cell.GetCellString(i, intRow, curSheet) & ""
                     Dim Strnext As String = str1
-                    If InStr(str1, "{") > 0 And InStr(str1, "}") > 0 And InStr(str1, "{") > 0 < InStr(str1, "}") Then
+                    If InStr(str1, "{") > 0 And InStr(str1, "}") > 0 And InStr(str1, "{") < InStr(str1, "}") Then
                         ' Takes the text from the first "{" to the first "}", e.g. "单位{deunit}"
                         ' gives "{deunit}". Only that one placeholder per cell is replaced.
                         Dim tmpStr As String = str1.Substring(InStr(str1, "{") - 1, InStr(str1, "}") - InStr(str1, "{") + 1)
