@@ -93,7 +93,7 @@ Public Class ReportAllFinal
                     For iCol = 1 To .GetCols(CurSheet) - 1
                         For iRow = TempletRows - 2 To TempletRows
                             singleValue = .GetCellString(iCol, iRow, CurSheet)
-                            If singleValue.IndexOf("RMB") > 0 Then
+                            If singleValue.IndexOf("RMB") >= 0 Then
                                 If System.Math.Abs(Me._module.m_PrjProperty.CalcluteUnit - 1) < 0.00001 Then
                                     singleValue = singleValue.Replace("RMB", "元")
 

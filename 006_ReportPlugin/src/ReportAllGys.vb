@@ -81,7 +81,7 @@ Public Class ReportAllGys
                     For iCostPriceCount = 1 To .GetCols(cellSheet) - 1
                         For idx As Integer = nPrimaryCols - 2 To nPrimaryCols
                             strTemp = .GetCellString(iCostPriceCount, idx, cellSheet)
-                            If strTemp.IndexOf("RMB") > 0 Then
+                            If strTemp.IndexOf("RMB") >= 0 Then
                                 If System.Math.Abs(_module.m_PrjProperty.CalcluteUnit - 1) < 0.00001 Then
                                     strTemp = strTemp.Replace("RMB", "元")
                                 Else

@@ -62,9 +62,7 @@ Public Class ReportProjDepend
                         ' scanned for the unit caption.
                         For idx As Integer = nPrimaryCols - 2 To nPrimaryCols
                             strTemp = .GetCellString(iPubCostPriceCount, idx, cellSheet)
-                            ' IndexOf > 0 replaces "RMB" only when text precedes it. A caption
-                            ' starting with "RMB" is left unchanged.
-                            If strTemp.IndexOf("RMB") > 0 Then
+                            If strTemp.IndexOf("RMB") >= 0 Then
                                 ' A unit of 1, compared with a tolerance because it is a floating
                                 ' value, means yuan. Any other unit shows ten-thousand yuan.
                                 If System.Math.Abs(_module.m_PrjProperty.CalcluteUnit - 1) < 0.00001 Then

@@ -75,11 +75,10 @@ Public Class ReportProjTableFixture
                     '====更改报表的输出单位
                     For iCol = 1 To .GetCols(CurSheet) - 1
                         ' The unit placeholder is looked for only in the three rows that end at
-                        ' TempletRows, and only in columns before the last one. IndexOf > 0 leaves
-                        ' a cell unchanged when it starts with "RMB".
+                        ' TempletRows, and only in columns before the last one.
                         For iRow = TempletRows - 2 To TempletRows
                             singleValue = .GetCellString(iCol, iRow, CurSheet)
-                            If singleValue.IndexOf("RMB") > 0 Then
+                            If singleValue.IndexOf("RMB") >= 0 Then
                                 ' A calculation unit of 1 selects yuan and any other value selects
                                 ' ten-thousand yuan. The 0.00001 tolerance keeps a stored
                                 ' 0.9999999 counting as 1.
