@@ -284,8 +284,8 @@ Public Class ReportTests
     Const DriveSort As String = "INSERT INTO priceMaterialDriveSort (driveSortID, driveSortName, driveunit, TranGoodNum, CarGoodNum, Price) VALUES (1, '水泥', 't', 30, 70, 45.6)",
         DriveMain As String = "INSERT INTO priceMaterialDriveMain (driveSortID, ConditionID, `Condition`, ConditionAdress, ConditionPercent, ConditionNum) VALUES " &
             "(1, 1, '厂家', '某水泥厂', 60, 40), (1, 2, '中转站', '某火车站', 40, 53.9)",
-        DriveDetail As String = "INSERT INTO priceMaterialDriveDetail (driveSortID, ConditionID, DriveFeeSortName, DriveBEAdress, DriveLenght, DriveFeeFormula, DriveFeeSUM) VALUES " &
-            "(1, 1, '汽车运费', '水泥厂-工地', 30, '0.5×30+1.2', 16.2), (1, 2, '火车运费', '车站-工地', 120, '0.2×120', 24)"
+        DriveDetail As String = "INSERT INTO priceMaterialDriveDetail (driveSortID, ConditionID, DriveFeeSortName, DriveBEAdress, DriveLenght, DriveFeeFormula, DriveFeeFormulaOther, DriveFeeSUM) VALUES " &
+            "(1, 1, '汽车运费', '水泥厂-工地', 30, '0.5×30+1.2', NULL, 16.2), (1, 2, '火车运费', '车站-工地', 120, '0.2×120', '2.5', 26.5)"
 
     <Fact>
     Public Sub MaterialTransportListsEachDeliveryConditionInItsOwnBlock()
@@ -295,13 +295,14 @@ Public Class ReportTests
         Assert.Equal("水泥", one.GetCellString(9, 2, 0))
         Assert.Equal("中转站", one.GetCellString(4, 3, 0))
         Assert.Equal("1|汽车运费||||水泥厂-工地||30.0000||0.5×30+1.2||16.2000", Row(one, 0, 7))
-        Assert.Equal("2|火车运费||||车站-工地||120.0000||0.2×120||24.0000", Row(one, 0, 12))
+        Assert.Equal("2|火车运费||||车站-工地||120.0000||0.2×120+2.5||26.5000", Row(one, 0, 12))
         Assert.Equal("53.9000", one.GetCellString(12, 16, 0))
         Assert.Equal("45.6000", one.GetCellString(10, one.GetRows(0) - 1, 0))
 
         Dim two As AxCell = Generate(m, "ReportPriceMaterialDriveFee")
         Assert.Equal("某火车站", two.GetCellString(3, 15, 0))
         Assert.Equal("火车运费", two.GetCellString(4, 13, 0))
+        Assert.Equal("0.2×120+2.5", two.GetCellString(8, 13, 0))
         Assert.Equal("每t运杂费(元)", two.GetCellString(1, two.GetRows(0) - 1, 0))
         Assert.Equal("45.6000", two.GetCellString(12, two.GetRows(0) - 1, 0))
     End Sub
@@ -482,6 +483,18 @@ Public Class ReportTests
         Assert.Equal("A0002|高级工|工时|6.61|100.00|661.00|200.00|1322.00", Row(cell, 0, 7))
         ' The fee rows that the options show follow the lines.
         Assert.Equal("1|人工费||||661.00||1322.00", Row(cell, 0, 9))
+    End Sub
+
+    <Fact>
+    Public Sub ZhejiangAnalysesKeepTheLinesOfALastPriceMadeOfTwoNorms()
+        Dim m As PrjModule = Project("单价分析表两定额", Prices, Rations, PriceRations, Details,
+            "INSERT INTO ProjPriceAndRation (PriceID, RationID, Amount) VALUES (2, 1, 1), (1, 2, 1)")
+        ' Not summed, each price's second norm gives the query's last row, which repeats the price.
+        For Each name As String In {"ReportProjPrice", "ReportProjPrice_Fundation"}
+            Report(m, name).SaveOption(New option_report.frm_option With {.report = False, .dblprice = 2})
+        Next
+        Assert.Contains("A0002|高级工|工时|6.61|100.00|661.00", Text(Generate(m, "ReportProjPrice")))
+        Assert.Contains("C00006|柴油|kg|6.50|3.00|19.50", Text(Generate(m, "ReportProjPrice_Fundation")))
     End Sub
 
     <Fact>
