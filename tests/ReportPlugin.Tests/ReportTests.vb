@@ -7,7 +7,7 @@ Imports Business.DataAccess.PrjReport.ReportClass
 Imports WaterCost.Tests
 
 ''' <summary>
-''' The reports of the plug-in generated as the report page does (jobs 93–126): template opened, WriteWorkSheet over
+''' The reports of the plug-in generated as the report page does: template opened, WriteWorkSheet over
 ''' the project's data while the user answers what it asks.
 ''' </summary>
 Public Class ReportTests

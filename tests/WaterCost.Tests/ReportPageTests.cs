@@ -16,7 +16,7 @@ using Xunit;
 namespace WaterCost.Tests
 {
     /// <summary>
-    /// The 报表输出 page (jobs 84–92), on a project holding one unit price of each kind, used in the
+    /// The 报表输出 page, on a project holding one unit price of each kind, used in the
     /// estimate lists, the annual investment and the money flow.
     /// </summary>
     public class ReportPageTests
