@@ -62,7 +62,6 @@ Public Class ReportProjSubPrice
 
         Dim basedPB As New frmReportPB
 
-        basedPB.Show()
         Dim sql As String = ""
         sql = " SELECT A.* , B.FeeSortID ,[DBO].FUN_GetUnitPreNum(B.unit) unitnum   FROM ProjTable A , ProjPrice B  where a.PriceID=B.priceID and b.pricesort=1 order by A.sortId,A.Treecode "
         ' With the flag off, each referenced ProjPrice row appears once, and rows with priceid -1
@@ -72,13 +71,8 @@ Public Class ReportProjSubPrice
             sql = " select  priceid,pricecode as code,name,price,unit,FeeSortID,[DBO].FUN_GetUnitPreNum( unit) unitnum from ProjPrice where pricesort=1 and priceid in(select priceid from ProjTable where priceid<>-1) "
         End If
 
-        Dim DeFeeSortTable As DataTable
-        Try
-            DeFeeSortTable = VbLibrary.DataLayer.SqlHelper.ExecuteDataset(Me._module.Connection, CommandType.Text, sql).Tables(0)
-        Catch
-            basedPB.Close()
-            Throw
-        End Try
+        Dim DeFeeSortTable As DataTable = VbLibrary.DataLayer.SqlHelper.ExecuteDataset(Me._module.Connection, CommandType.Text, sql).Tables(0)
+        basedPB.Show()
         Dim result As Boolean
 
         Try
