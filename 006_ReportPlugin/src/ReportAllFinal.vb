@@ -128,10 +128,10 @@ Public Class ReportAllFinal
                                 Dim strKey As String
                                 strKey = TempletCols_Fld(col).Substring(1, TempletCols_Fld(col).Length - 2)
                                 If dr.Item(strKey) IsNot DBNull.Value Then
-                                    ' Same rule as FillCellData: only positive amounts are
+                                    ' Same rule as FillCellData: amounts other than zero are
                                     ' written, rounded to the column's digits.
                                     If IsNumeric(dr.Item(strKey)) And TempletCols_Digital(col) > 0 Then
-                                        If dr.Item(strKey) > 0 Then
+                                        If dr.Item(strKey) <> 0 Then
                                             Dim db As Decimal
                                             db = dr.Item(strKey)
                                             Dim strDigt As String = StrDup(TempletCols_Digital(col), "0")

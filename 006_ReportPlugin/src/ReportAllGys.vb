@@ -117,9 +117,9 @@ Public Class ReportAllGys
 
                                 If DtRow.Item(sTitle) IsNot DBNull.Value Then
                                     If IsNumeric(DtRow(sTitle)) And intNumDigital(m) > 0 Then
-                                        ' Only positive amounts are written, so zero or negative
-                                        ' values leave the cell blank.
-                                        If DtRow(sTitle) > 0 Then
+                                        ' Zero amounts are not written, so they leave the cell
+                                        ' blank.
+                                        If DtRow(sTitle) <> 0 Then
                                             Dim tmpvalue As Decimal = CType(DtRow(sTitle), Decimal)
                                             Dim noStr As String
                                             noStr = New String("0", intNumDigital(m))

@@ -216,7 +216,7 @@ Public Class ReportCommon
               If IsNumeric(DtRow(s)) And intNumDigital(i) > 0 Then
 
                 '如果数据等于0就不处理了
-                If DtRow(s) > 0 Then
+                If DtRow(s) <> 0 Then
                   Dim dblValue As Decimal = DtRow(s)
                   Dim strDigit As String = New String("0", intNumDigital(i))
                   '应该到表中设置, 但是, 匆匆修改, 只有这里处理才能符合要求
@@ -303,7 +303,7 @@ Public Class ReportCommon
               FieldName = strFiled(Col).Substring(1, strFiled(Col).Length - 2)
               If DtRow(FieldName) IsNot System.DBNull.Value Then
                 If IsNumeric(DtRow(FieldName)) And intNumDigital(Col) > 0 Then
-                  If DtRow(FieldName) > 0 Then
+                  If DtRow(FieldName) <> 0 Then
                     IntDouble = DtRow(FieldName)
                     SDecimal = New String("0", intNumDigital(Col)) '填充数字
                     IntDouble = Format(IntDouble, "#." & SDecimal)

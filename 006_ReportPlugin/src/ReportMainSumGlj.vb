@@ -364,10 +364,9 @@ Public Class ReportMainSumGlj
                         If strfieldName = "memo" Then
                         ElseIf DtRow(strfieldName) IsNot System.DBNull.Value Then
                             ' Numeric values with a positive digit count are written as numbers,
-                            ' and only when greater than zero. All other values are written as
-                            ' text.
+                            ' and only when not zero. All other values are written as text.
                             If IsNumeric(DtRow(strfieldName)) And intNumDigital(intCol) > 0 Then
-                                If DtRow(strfieldName) > 0 Then
+                                If DtRow(strfieldName) <> 0 Then
                                     Dim dValue As Decimal
                                     Dim s As String
                                     dValue = DtRow(strfieldName)

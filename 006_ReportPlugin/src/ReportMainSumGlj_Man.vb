@@ -361,10 +361,10 @@ Public Class ReportMainSumGlj_Man
                         Else
                             If DtRow(filed) IsNot DBNull.Value Then
                                 ' Numeric values with a digit count above zero are written as
-                                ' numbers, and only when positive. Everything else is written as
+                                ' numbers, and only when not zero. Everything else is written as
                                 ' text.
                                 If IsNumeric(DtRow(filed)) And intNumDigital(i) > 0 Then
-                                    If DtRow(filed) > 0 Then
+                                    If DtRow(filed) <> 0 Then
                                         cellData = CDec(DtRow(filed))
                                         ' A digit count of 2 gives the format "#.00".
                                         strVal = New String("0", intNumDigital(i))

@@ -158,7 +158,7 @@ Public Class ReportMoneyFlowMain
                                     ' 0 writes the value as text.
                                     If IsNumeric(dataRow.Item(selectData)) And topRowArr(updateCol) > 0 Then
                                         ' Only zero leaves the cell blank. Negative flows are
-                                        ' written, unlike in the annual investment table.
+                                        ' written.
                                         If dataRow.Item(selectData) <> 0 Then
                                             TotalValue01 = dataRow.Item(selectData)
                                             ' With 2 places the format is "#.00", so -1234.567

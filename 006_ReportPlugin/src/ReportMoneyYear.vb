@@ -155,8 +155,8 @@ Public Class ReportMoneyYear
                                     ' topRowArr holds the column's decimal places. A value of
                                     ' 0 writes the value as text.
                                     If IsNumeric(dataRow.Item(selectData)) And topRowArr(updateCol) > 0 Then
-                                        ' Zero and negative amounts leave the cell blank.
-                                        If dataRow.Item(selectData) > 0 Then
+                                        ' Zero amounts leave the cell blank.
+                                        If dataRow.Item(selectData) <> 0 Then
                                             TotalValue01 = dataRow.Item(selectData)
                                             ' With 2 places the format is "#.00", so 1234.567 is
                                             ' stored as 1234.57.

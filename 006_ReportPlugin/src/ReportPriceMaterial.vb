@@ -112,9 +112,9 @@ Public Class ReportPriceMaterial
                                 If dr(pcell) Is DBNull.Value = False Then
                                     ' columnRepeat gives the number of decimals. With 2, the value
                                     ' 3.456 is written as 3.46. Numeric values with 0 decimals are
-                                    ' written as text. Zero or negative numbers are left blank.
+                                    ' written as text. Zero is left blank.
                                     If IsNumeric(dr(pcell)) And columnRepeat(i) > 0 Then
-                                        If dr(pcell) > 0 Then
+                                        If dr(pcell) <> 0 Then
                                             Dim tmpn As Decimal = dr(pcell)
                                             Dim tmpS As String = New String("0"c, columnRepeat(i))
                                             tmpn = Format(tmpn, "#." & tmpS)

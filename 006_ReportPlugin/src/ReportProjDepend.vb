@@ -157,9 +157,9 @@ Public Class ReportProjDepend
                                 ' A numeric value goes in as a rounded number only when the column
                                 ' has decimal places. Otherwise it is written as text.
                                 If IsNumeric(DtRow(strKey)) And intNumDigital(iis) > 0 Then
-                                    ' Only positive numbers are written, so a zero or negative
-                                    ' amount leaves the cell blank.
-                                    If DtRow(strKey) > 0 Then
+                                    ' A zero amount is not written, so it leaves the cell
+                                    ' blank.
+                                    If DtRow(strKey) <> 0 Then
                                         decVaule = CType(DtRow(strKey), Decimal)
                                         noStr = New String("0", intNumDigital(iis))
                                         ' The "#." mask with intNumDigital zeros rounds to that

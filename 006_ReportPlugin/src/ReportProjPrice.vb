@@ -106,6 +106,7 @@ Public Class ReportProjPrice
                     Dim NewTable As Boolean = True
                     Dim tbhashtb As New Hashtable
                     Dim arryCount As Integer = 0
+                    Dim PagePriceIDs As String = ""
                     For rowIndex As Integer = 0 To dt.Rows.Count - 1
                         Dim dtRow As DataRow = dt.Rows(rowIndex)
                         ' A True result ends the loop, and prices gathered but not yet written are
@@ -140,6 +141,7 @@ Public Class ReportProjPrice
                                 dtCostChanged(arryCount) = dtResultChanged
                                 m_dr(arryCount) = dtRow
                                 arryCount = arryCount + 1
+                                PagePriceIDs = PagePriceIDs & "," & PriceID
                             End If
 
                             ' A page is written once dblprice prices are gathered or the data
@@ -206,7 +208,7 @@ Public Class ReportProjPrice
                                             For rowCurrentIndex As Integer = 0 To dtrsData.DefaultView.Count - 1
                                                 InsertCopy(cell, CurSheet, intDj, rowcounts, rowbegin, rowend, colheaderbegin, CodeColIndex, False)
                                                 intFillCellpos = FillCellData(cell, CurSheet, dtrsData.DefaultView.Item(rowCurrentIndex).Row, rowcounts, CodeColIndex, _
-                                                            strField, IntNumDigital, PriceID, dblprice)
+                                                            strField, IntNumDigital, PagePriceIDs.Substring(1), dblprice)
                                                 rowcounts = rowcounts + 1
                                             Next
                                         End If
@@ -228,6 +230,7 @@ Public Class ReportProjPrice
                                 Next
                                 ' One blank row is left after each page block.
                                 rowcounts = rowcounts + 1
+                                PagePriceIDs = ""
                             End If
                         End If
                     Next
@@ -388,7 +391,7 @@ Public Class ReportProjPrice
     End Function
     Public Function FillCellData(ByVal cell As AxCELL50Lib.AxCell, ByVal curSheet As Integer, ByVal DtRow As DataRow, _
                            ByVal curRow As Integer, ByVal ColCount As Integer, _
-                           ByVal strFiled() As String, ByVal intNumDigital() As Integer, ByVal PriceID As Integer, ByVal PpriceNum As Integer) As Integer()
+                           ByVal strFiled() As String, ByVal intNumDigital() As Integer, ByVal PriceID As String, ByVal PpriceNum As Integer) As Integer()
         Dim strValue As String
         Dim dcValue As Decimal
         Dim Numvalue As String
@@ -427,17 +430,17 @@ Public Class ReportProjPrice
                             End If
                             ' Quotes in the name are doubled for the RowFilter literal. Only the
                             ' first match is written.
-                            Me.dtMemo.DefaultView.RowFilter = "priceid = (" & PriceID & ") and name='" & Replace(DtRow("name") & "", "'", "''") & "'"
+                            Me.dtMemo.DefaultView.RowFilter = "priceid in (" & PriceID & ") and name='" & Replace(DtRow("name") & "", "'", "''") & "'"
                             If Me.dtMemo.DefaultView.Count >= 1 Then
                                 .SetCellString(curCol, curRow, curSheet, Me.dtMemo.DefaultView(0).Row("memo"))
                             End If
                             'N0.31 文件修改中数字值位数的保留
                         ElseIf DtRow(strValue) IsNot DBNull.Value Then
-                            ' Positive numbers are rounded to the column's digits, and zero or
-                            ' negative values leave the cell blank. Example: 3.456 with 2 digits
+                            ' Numbers are rounded to the column's digits, and zero leaves the
+                            ' cell blank. Example: 3.456 with 2 digits
                             ' is written as 3.46.
                             If IsNumeric(DtRow(strValue)) = True And intNumDigital(curCol) > 0 Then
-                                If DtRow(strValue) > 0 Then
+                                If DtRow(strValue) <> 0 Then
                                     dcValue = DtRow(strValue)
                                     strFormat = StrDup(intNumDigital(curCol), "0")
                                     dcValue = Format(dcValue, "#." & strFormat)

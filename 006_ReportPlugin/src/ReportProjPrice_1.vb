@@ -338,11 +338,11 @@ Public Class ReportProjPrice_1
                         Else
                             If DtRow(str) Is System.DBNull.Value = False Then
                                 ' Numeric values with a digit count above 0 are rounded to that
-                                ' many places, so 12.346 with 2 digits becomes 12.35. Zero and
-                                ' negative values leave the cell empty. Other values are written
+                                ' many places, so 12.346 with 2 digits becomes 12.35. Zero leaves
+                                ' the cell empty. Other values are written
                                 ' as text.
                                 If IsNumeric(DtRow(str)) And intNumDigital(i) > 0 Then
-                                    If DtRow(str) > 0 Then
+                                    If DtRow(str) <> 0 Then
                                         Dim num As Decimal = DtRow(str)
                                         Dim numDigital As String
                                         numDigital = New String("0", intNumDigital(i))

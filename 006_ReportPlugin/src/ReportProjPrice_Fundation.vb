@@ -53,6 +53,7 @@ Public Class ReportProjPrice_Fundation
         Dim tmpFootColName As String
         Dim HeadRows, FootRows As Integer
         Dim tmpID As Integer
+        Dim BlockPriceIDs As String = ""
         Dim SortID As Integer
         Dim oldID As Integer
         Dim ExcuteReport As Boolean
@@ -171,6 +172,7 @@ Public Class ReportProjPrice_Fundation
 
                                 dtPriceHead(feesort) = row
                                 feesort = feesort + 1
+                                BlockPriceIDs = BlockPriceIDs & "," & tmpID
 
                             End If
                             ' Flushes when all PpriceNum slots are filled or the data ends.
@@ -226,7 +228,7 @@ Public Class ReportProjPrice_Fundation
                                                 InsertCopy(cell, tmpSheet, tmpHeadColName, PriceNumII, RowCount, FootRows, HeadRows, ColCount, False)
                                                 ' Only the column map from the last filled row is
                                                 ' kept. The clean-up pass after the loop uses it.
-                                                Rows = FillCellData(cell, tmpSheet, tbRation.DefaultView(k).Row, PriceNumII, ColCount, cols, NumDigital, tmpID, PpriceNum)
+                                                Rows = FillCellData(cell, tmpSheet, tbRation.DefaultView(k).Row, PriceNumII, ColCount, cols, NumDigital, BlockPriceIDs.Substring(1), PpriceNum)
 
                                                 PriceNumII = PriceNumII + 1
                                             Next
@@ -244,6 +246,7 @@ Public Class ReportProjPrice_Fundation
                                     End If
                                 Next
                                 PriceNumII = PriceNumII + 1
+                                BlockPriceIDs = ""
                             End If
                         End If
 
@@ -420,7 +423,7 @@ Public Class ReportProjPrice_Fundation
     ''' Returns the column of unit at index 0 and the amount columns at 1..PpriceNum. A column
     ''' that is not found stays -1, and index PpriceNum+1 stays 0.
     ''' </summary>
-    Public Function FillCellData(ByVal cell As AxCELL50Lib.AxCell, ByVal curSheet As Integer, ByVal DtRow As DataRow, ByVal curRow As Integer, ByVal ColCount As Integer, ByVal strFiled As String(), ByVal intNumDigital As Integer(), ByVal PriceID As Integer, ByVal PpriceNum As Integer) As Integer()
+    Public Function FillCellData(ByVal cell As AxCELL50Lib.AxCell, ByVal curSheet As Integer, ByVal DtRow As DataRow, ByVal curRow As Integer, ByVal ColCount As Integer, ByVal strFiled As String(), ByVal intNumDigital As Integer(), ByVal PriceID As String, ByVal PpriceNum As Integer) As Integer()
         Dim strField As String
         Dim PrjPriceValue As Decimal
         Dim stFormaTStr As String
@@ -469,7 +472,7 @@ Public Class ReportProjPrice_Fundation
                             End If
                             ' Single quotes are doubled for the filter literal: ab'c becomes
                             ' 'ab''c'. Only the first matching memo is written.
-                            dtMemo.DefaultView.RowFilter = "priceid = (" & PriceID & ") and name='" & Replace(DtRow("name") & "", "'", "''") & "'"
+                            dtMemo.DefaultView.RowFilter = "priceid in (" & PriceID & ") and name='" & Replace(DtRow("name") & "", "'", "''") & "'"
                             If dtMemo.DefaultView.Count >= 1 Then
                                 .SetCellString(j, curRow, curSheet, dtMemo.DefaultView.Item(0).Row("memo"))
                             End If
@@ -480,9 +483,8 @@ Public Class ReportProjPrice_Fundation
                             ElseIf IsNumeric(DtRow(strField)) And intNumDigital(j) > 0 Then
 
 
-                                ' Only positive numbers are written. Zero and negative values
-                                ' leave the cell empty.
-                                If DtRow(strField) > 0 Then
+                                ' Zero is not written and leaves the cell empty.
+                                If DtRow(strField) <> 0 Then
                                     PrjPriceValue = DtRow(strField)
 
                                     stFormaTStr = New String("0"c, intNumDigital(j))

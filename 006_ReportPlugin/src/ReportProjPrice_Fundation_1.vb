@@ -351,9 +351,9 @@ Public Class ReportProjPrice_Fundation_1
                             End If
                         ElseIf Not DtRow(sField) Is DBNull.Value Then
                             ' A numeric value with a digit count above 0 is written only when
-                            ' it is above 0, so zero and negative values leave the cell blank.
+                            ' it is not 0, so zero leaves the cell blank.
                             If IsNumeric(DtRow(sField)) And intNumDigital(i) > 0 Then
-                                If DtRow(sField) > 0 Then
+                                If DtRow(sField) <> 0 Then
                                     Dim num As Decimal = CDec(DtRow(sField))
                                     Dim mystr As String
                                     mystr = New String("0"c, intNumDigital(i))

@@ -90,6 +90,7 @@ Public Class ReportProjPrice_SSL
                     Dim IsCanCopy As Boolean = True
                     Dim ArrayPriceID As New ArrayList
                     Dim ArrayN As Integer = 0   '对二个子节点计数，达到二就清空数组
+                    Dim GroupPriceIDs As String = ""
                     Dim curHashtable As New Hashtable
                     For index As Integer = 0 To dtSheet.Rows.Count - 1
                         Dim dr As DataRow = dtSheet.Rows(index)
@@ -128,6 +129,7 @@ Public Class ReportProjPrice_SSL
                                 tempArray(ArrayN) = tempDT
                                 dtFirst(ArrayN) = dr
                                 ArrayN += 1
+                                GroupPriceIDs = GroupPriceIDs & "," & PpriceID
                             End If
 
                             ' A group is written when it holds PpricenumID prices or the data
@@ -193,9 +195,9 @@ Public Class ReportProjPrice_SSL
                                                 ReportCommon.InsertCopy(cell, beginSheetIndex, Step1, rowEnd1, rowCopyCount, rowBegin, icount, Col_End, False)
                                                 ' firstIndex keeps the columns from the last detail
                                                 ' row written, and the cleanup loop after all groups
-                                                ' relies on it. PpriceID is the last price read, and
-                                                ' FillCellData uses it for the memo lookup.
-                                                firstIndex = FillCellData(cell, beginSheetIndex, tempDT.DefaultView(index1).Row, rowEnd1, Col_End, strFiled, intNumDigital, PpriceID, PpricenumID)
+                                                ' relies on it. GroupPriceIDs lists the group's prices,
+                                                ' among which FillCellData looks up the memo.
+                                                firstIndex = FillCellData(cell, beginSheetIndex, tempDT.DefaultView(index1).Row, rowEnd1, Col_End, strFiled, intNumDigital, GroupPriceIDs.Substring(1), PpricenumID)
                                                 rowEnd1 = rowEnd1 + 1
                                             Next
                                         End If
@@ -211,6 +213,7 @@ Public Class ReportProjPrice_SSL
                                     End If
                                 Next
                                 rowEnd1 = rowEnd1 + 1
+                                GroupPriceIDs = ""
 
                             End If
 
@@ -353,7 +356,7 @@ Public Class ReportProjPrice_SSL
     ''' <param name="strFiled"></param>
     ''' <param name="intNumDigital"></param>
     ''' <remarks></remarks>
-    Function FillCellData(ByVal cell As AxCELL50Lib.AxCell, ByVal curSheet As Integer, ByVal DtRow As DataRow, ByVal curRow As Integer, ByVal ColCount As Integer, ByVal strFiled() As String, ByVal intNumDigital() As Integer, ByVal PriceID As Integer, ByVal PpriceNum As Integer) As Integer()
+    Function FillCellData(ByVal cell As AxCELL50Lib.AxCell, ByVal curSheet As Integer, ByVal DtRow As DataRow, ByVal curRow As Integer, ByVal ColCount As Integer, ByVal strFiled() As String, ByVal intNumDigital() As Integer, ByVal PriceID As String, ByVal PpriceNum As Integer) As Integer()
         ' Slots 0 to PpriceNum start at -1, meaning the column was not found; the extra last slot
         ' stays 0.
         Dim ReturnArray(PpriceNum + 1) As Integer
@@ -391,7 +394,7 @@ Public Class ReportProjPrice_SSL
                             End If
                             ' Single quotes in the name are doubled so the filter expression stays
                             ' valid.
-                            dtMemo.DefaultView.RowFilter = "priceid = (" & PriceID & ") and name='" & Replace(DtRow("name") & "", "'", "''") & "'"
+                            dtMemo.DefaultView.RowFilter = "priceid in (" & PriceID & ") and name='" & Replace(DtRow("name") & "", "'", "''") & "'"
                             If dtMemo.DefaultView.Count >= 1 Then
                                 .SetCellString(col, curRow, curSheet, dtMemo.DefaultView.Item(0).Row("memo"))
                             End If
@@ -399,8 +402,8 @@ Public Class ReportProjPrice_SSL
                             If Not DtRow(tmpstr) Is DBNull.Value Then
                                 If IsNumeric(DtRow(tmpstr)) And intNumDigital(col) > 0 Then
 
-                                    ' Zero and negative numbers leave the cell empty.
-                                    If DtRow(tmpstr) > 0 Then
+                                    ' Zero leaves the cell empty.
+                                    If DtRow(tmpstr) <> 0 Then
                                         tmpValue = DtRow(tmpstr)
                                         Dim tmpValue_1 As String
                                         tmpValue_1 = (New String("0", intNumDigital(col)))

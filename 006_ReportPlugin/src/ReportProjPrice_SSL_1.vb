@@ -337,11 +337,11 @@ Public Class ReportProjPrice_SSL_1
                             End If
                         ElseIf DtRow(strFiledName) IsNot DBNull.Value Then
                             ' A numeric value with digits set is written as a number rounded by
-                            ' Format, e.g. 3.14159 with 2 digits gives 3.14. Values of 0 or below
-                            ' leave the cell empty. A numeric value with 0 digits goes to the text
+                            ' Format, e.g. 3.14159 with 2 digits gives 3.14. A value of 0
+                            ' leaves the cell empty. A numeric value with 0 digits goes to the text
                             ' branch.
                             If IsNumeric(DtRow(strFiledName)) And intNumDigital(i) > 0 Then
-                                If DtRow(strFiledName) > 0 Then
+                                If DtRow(strFiledName) <> 0 Then
                                     dv = DtRow(strFiledName)
                                     strDig = New String("0"c, intNumDigital(i))
 

@@ -146,12 +146,12 @@ Public Class ReportProjTable
                             ' column "name".
                             strKey = strFiled(i).Substring(1, strFiled(i).Length - 2)
                             If DtRow(strKey) IsNot System.DBNull.Value Then
-                                ' With a digit count above zero, only positive numbers are
+                                ' With a digit count above zero, numbers other than zero are
                                 ' written, rounded by a "#.00"-style pattern; two digits turn
-                                ' 12.346 into 12.35. Zero and negatives stay blank, and all other
-                                ' values are written as text.
+                                ' 12.346 into 12.35. Zero stays blank, and all other values are
+                                ' written as text.
                                 If IsNumeric(DtRow(strKey)) And intNumDigital(i) > 0 Then
-                                    If (DtRow(strKey)) > 0 Then
+                                    If (DtRow(strKey)) <> 0 Then
                                         dTmp = CDec(DtRow(strKey))
                                         Dim strNum As String = New String("0", intNumDigital(i))
                                         dTmp = CDec(Format(dTmp, "#." & strNum))

@@ -165,8 +165,8 @@ Public Class ReportProjTableFixture
                                 ' Non-numeric values, or numbers in columns with 0 digits, are
                                 ' written as text.
                                 If IsNumeric(DtRow.Item(strKey)) And intNumDigital(I) > 0 Then
-                                    ' Zero and negative amounts are left blank.
-                                    If DtRow.Item(strKey) > 0 Then
+                                    ' Zero amounts are left blank.
+                                    If DtRow.Item(strKey) <> 0 Then
                                         Dim db As Decimal
                                         db = DtRow.Item(strKey)
                                         Dim strDigt As String = StrDup(intNumDigital(I), "0")

@@ -205,9 +205,8 @@ Public Class ReportProjTableMMFixture
 
                             Else
                                 If IsNumeric(DtRow(ValueFormat)) And intNumDigital(T) > 0 Then
-                                    ' Only positive numbers are written. Zero and negative values
-                                    ' leave the cell blank.
-                                    If ((DtRow(ValueFormat)) > 0) Then  ''说明要将数值填充到表格中
+                                    ' Zero is not written and leaves the cell blank.
+                                    If ((DtRow(ValueFormat)) <> 0) Then  ''说明要将数值填充到表格中
                                         curValue = DtRow(ValueFormat)
                                         Dim TStr As String
                                         TStr = New String("0", intNumDigital(T))

@@ -147,9 +147,9 @@ Public Class ReportProjtemp
                             rsFiledName = strFiled(i).Substring(1, strFiled(i).Length - 2)
                             If DtRow.Item(rsFiledName) IsNot DBNull.Value Then
                                 If IsNumeric(DtRow.Item(rsFiledName)) And intNumDigital(i) > 0 Then
-                                    ' With a positive digit count, only values above zero are
-                                    ' written. Zero and negative values leave the cell blank.
-                                    If DtRow.Item(rsFiledName) > 0 Then
+                                    ' With a positive digit count, only values other than zero
+                                    ' are written. Zero leaves the cell blank.
+                                    If DtRow.Item(rsFiledName) <> 0 Then
                                         Dim Value As Decimal = DtRow.Item(rsFiledName)
                                         Dim iZero As String = New String("0", intNumDigital(i))
                                         ' Rounds to the configured number of decimals, e.g.

@@ -93,9 +93,8 @@ Public Class ReportSBDriveFee
                                     ' Numeric values in a column with no digits set are written as
                                     ' text.
                                     If IsNumeric(row(field)) And arrDigits(col) > 0 Then
-                                        ' Only positive values are written, so a zero or negative
-                                        ' amount leaves the cell blank.
-                                        If row(field) > 0 Then
+                                        ' A zero amount is not written and leaves the cell blank.
+                                        If row(field) <> 0 Then
                                             Dim dTemp As Decimal = CType(row(field), Decimal)
                                             Dim sDigits As String = New String("0"c, arrDigits(col))
                                             ' Rounds to the column's digits. With 2 digits the

@@ -242,12 +242,12 @@ Public Class ReportSumEngineer
                                 fieldName = HeaderText(j1).Substring(1, HeaderText(j1).Length - 2)
 
                                 If Not drRow.Item(fieldName) Is DBNull.Value Then
-                                    ' Only positive numbers are written, rounded to
+                                    ' Numbers other than zero are written, rounded to
                                     ' IsintHeader decimals. With 2 decimals, 3.456 formats as
                                     ' "3.46". Non-numeric values, and columns with no decimal
                                     ' count, are written as text.
                                     If IsNumeric(drRow.Item(fieldName)) And IsintHeader(j1) > 0 Then
-                                        If drRow.Item(fieldName) > 0 Then
+                                        If drRow.Item(fieldName) <> 0 Then
                                             temp = CDec(drRow.Item(fieldName))
                                             tmpStr = New String("0", IsintHeader(j1))
                                             temp = Format(temp, "#." & tmpStr)

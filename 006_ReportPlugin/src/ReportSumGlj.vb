@@ -91,12 +91,11 @@ Public Class ReportSumGlj
                                     sj_str = Trim(drow(str) & "")
                                     ' A non-negative colFormat is the decimal places of a numeric
                                     ' column; a negative one writes text as is. With 2 places
-                                    ' "12.346" becomes 12.35. Zero and negative amounts are not
-                                    ' written.
+                                    ' "12.346" becomes 12.35. Zero amounts are not written.
                                     If colFormat(ExcelCol) >= 0 Then
                                         Dim strNum As String = New String("0", colFormat(ExcelCol))
                                         Dim db As Decimal = Format$(Val(sj_str), If(strNum = "", "0", "#." & strNum))
-                                        If db > 0 Then .SetCellDouble(ExcelCol, ExcelRow, SheetCol, db)
+                                        If db <> 0 Then .SetCellDouble(ExcelCol, ExcelRow, SheetCol, db)
                                     Else
                                         .SetCellString(ExcelCol, ExcelRow, SheetCol, sj_str)
                                     End If

@@ -462,6 +462,16 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub BuildingPriceAnalysisPrintsADeductedResourceAndItsNegativeFees()
+        Dim m As PrjModule = Project("建筑单价分析表扣减", Prices, Rations, PriceRations, Details, "UPDATE ProjRationDetail SET NewAmount = -3 WHERE GljCode = 'C00006'")
+        Dim r As ReportBase = Nothing
+        Dim cancel As Boolean? = Nothing
+        Dim t As String = Text(GenerateWithOptions(m, "ReportProjPrice_Fundation_1", r, cancel))
+        Assert.Contains("柴油|kg|-3.00|6.50|-19.50", t)
+        Assert.Contains("材料费||||-19.50", t)
+    End Sub
+
+    <Fact>
     Public Sub SandAndGravelProcessAnalysisGivesAPagePerProcessPrice()
         Dim m As PrjModule = Project("砂石料工序分析表", Prices, Rations, PriceRations, Details, "UPDATE ProjPrice SET PriceSort = 8, PriceCode = 'SSL01' WHERE PriceID = 1")
         Dim cell As AxCell = Generate(m, "ReportProjPrice_SSL_1")

@@ -73,6 +73,61 @@ namespace WaterCost.Tests
             item.Close();
         }
         [Fact]
+        public void APartsFormulaStartingWithMinusTakesFromItsAmount()
+        {
+            FormItem item = Open("机械组成扣减", 4);
+            BaseGrid machines = Machines(item, "土石方机械");
+            BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
+            machines.Row = Row(machines, PrjMachineMainCols.ColGLjCode, "J1001");
+            TheProgram.Edit(parts, Row(parts, PrjMachineDetailCols.ColDetailCode, "A0003"), parts.ColFixed + PrjMachineDetailCols.ColChangeFormula, "-0.7");
+            Assert.Equal("2.0000", Query(item, "SELECT NewAmount FROM PriceMachineDetail WHERE GljCode = 'J1001' AND DetailCode = 'A0003'"));
+            item.Close();
+        }
+        [Fact]
+        public void TheMachineSearchTypedWithNoClassSelectedFiltersTheClassPickedNext()
+        {
+            FormItem item = Open("机械无分类过滤", 4);
+            BaseGrid tree = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Tree");
+            BaseGrid machines = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_Machine_Main");
+            tree.Row = -1;
+            ((TextBox)((Control[])machines.UserData)[2]).Text = "J1001";
+            machines = Machines(item, "土石方机械");
+            Assert.Equal(1, machines.Rows.Count - machines.Rows.Fixed);
+            item.Close();
+        }
+        [Fact]
+        public void APickedPartsQuantityStaysEditableAtZero()
+        {
+            FormItem item = Open("机械组成数量", 4);
+            BaseGrid machines = Machines(item, "土石方机械");
+            BaseGrid parts = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PMachineControl, "m_machine_Detail");
+            machines.Row = Row(machines, PrjMachineMainCols.ColGLjCode, "J1001");
+            Pick("manualCtrl", "GridManual", () => TheProgram.Click(parts.UIElement.COMM_ADD), DialogResult.OK, dlg =>
+            {
+                BaseGrid chosen = TheProgram.Field<BaseGrid>(dlg, "m_SelectedGrid");
+                TheProgram.Edit(chosen, chosen.Rows.Fixed, chosen.Cols["数量"].Index, "0");
+                TheProgram.Edit(chosen, chosen.Rows.Fixed, chosen.Cols["数量"].Index, "2");
+            }, "A0002");
+            Assert.Equal("2.0000", Query(item, "SELECT NewAmount FROM PriceMachineDetail WHERE GljCode = 'J1001' AND DetailCode = 'A0002'"));
+            item.Close();
+        }
+        [Fact]
+        public void TheMixMaterialDialogShowsPricesButNoQuantityTypeOrCapacity()
+        {
+            FormItem item = Open("配合比选材料", 7);
+            BaseGrid details = TheProgram.Field<BaseGrid>(item.ctrlBasePrice.PAssortCtrl, "m_GridDetail");
+            string widths = null;
+            TheProgram.Answer(() => TheProgram.Click(details.UIElement.COMM_ADD), dlg =>
+            {
+                if (!(dlg is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)) return false;
+                BaseGrid chosen = TheProgram.Field<BaseGrid>(dlg, "m_SelectedGrid");
+                widths = string.Join(",", Array.ConvertAll(new[] { "预算单价", "基价", "数量", "类型", "额定容量" }, c => chosen.Cols[c].Width == 0 ? "hidden" : "shown"));
+                return false;
+            }, DialogResult.OK, DialogResult.Cancel, false);
+            Assert.Equal("shown,shown,hidden,hidden,hidden", widths);
+            item.Close();
+        }
+        [Fact]
         public void AnInterpolatedMachineSizeIsPricedByCalculateCurrent()
         {
             FormItem item = Open("补充台时费单价", 4);
@@ -87,6 +142,25 @@ namespace WaterCost.Tests
             CalculateCurrent(item);
             // Halfway between 8 t and 12 t: first class 26.545, second 1.3 × 5.62 + 12.4 × 4.5, third 1.2.
             Assert.Equal("26.5450,63.1060,1.2000,90.8510", Query(item, "SELECT CONCAT_WS(',', OneTotol, TwoTotol, ThreeTotol, Price) FROM PriceMachine WHERE GljCode = 'J3002_0'"));
+            item.Close();
+        }
+
+        [Fact]
+        public void AnInterpolatedSizeAfterTenOthersOfItsModelTakesTheNextFreeCode()
+        {
+            FormItem item = Open("补充台时费编号", 4);
+            for (int i = 0; i <= 10; i++)
+                item.m_PrjModule.ExecuteNonQuery(CommandType.Text, "INSERT INTO PriceMachine (TreeID, GljCode, Name, Unit, GGName, GGNumeric) "
+                    + "SELECT TreeID, 'J3002_" + i + "', Name, Unit, GGName, 13 + " + i + " FROM PriceMachine WHERE GljCode = 'J3002'");
+            BaseGrid machines = Machines(item, "运输机械");
+            int row = Row(machines, PrjMachineMainCols.ColGLjCode, "J3001");
+            machines.Select(machines.GetCellRange(row, machines.Cols.Fixed + 2, row + 1, machines.Cols.Fixed + 2));
+            TheProgram.Answer(delegate(Form dlg)
+            {
+                TheProgram.Field<TextBox>(dlg, "txtModel").Text = "10";
+                TheProgram.Field<Button>(dlg, "btnOK").PerformClick();
+            }, () => TheProgram.Press(Bar(machines), "补充机械台时费"));
+            Assert.Equal("10.0000", Query(item, "SELECT GGNumeric FROM PriceMachine WHERE GljCode = 'J3002_11'"));
             item.Close();
         }
 

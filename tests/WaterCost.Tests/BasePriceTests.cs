@@ -29,6 +29,12 @@ namespace WaterCost.Tests
         /// message boxes are answered with answer.</summary>
         internal static void Pick(string ctrl, string grid, Action action, DialogResult answer, params string[] codes)
         {
+            Pick(ctrl, grid, action, answer, null, codes);
+        }
+
+        /// <summary>As Pick, with <paramref name="chosen"/> run on the dialog after the rows are picked, before 确定.</summary>
+        internal static void Pick(string ctrl, string grid, Action action, DialogResult answer, Action<Form> chosen, params string[] codes)
+        {
             TheProgram.Answer(action, dlg =>
             {
                 if (!(dlg is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)) return false;
@@ -41,6 +47,7 @@ namespace WaterCost.Tests
                     Cursor.Position = source.PointToScreen(new System.Drawing.Point(rc.Left + 2, rc.Top + rc.Height / 2));
                     source.GetType().GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(source, new object[] { EventArgs.Empty });
                 }
+                if (chosen != null) chosen(dlg);
                 dlg.GetType().GetMethod("ButtonOk_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(dlg, new object[] { null, EventArgs.Empty });
                 return true;
             }, answer, DialogResult.Cancel, false);

@@ -191,6 +191,27 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void ComputingAShownListWithoutLimitPricesTotalsItAtTheNewPrices()
+        {
+            FormItem win = TheProgram.OpenWindow("不限价计算");
+            try
+            {
+                win.m_PrjModule.m_PrjProperty.LimitPrice = false;
+                Sql(win, "INSERT INTO ProjPrice (PriceCode, Name, Unit, Price, PriceSort) VALUES ('C0001', '水轮机安装', '台', 400, 2)");
+                Fundation(win);
+                TheProgram.Find<Crownwood.Magic.Controls.TabControl>(win.ctrlStepGYS, x => true).SelectedIndex = 1;
+                Application.DoEvents();
+                AddLeaf(win, (BaseTree)win.m_PrjModule.m_PrjStepMachineFix.TheGrid, "水轮机", "台", "2");
+                PickPrice(win, "C0001");
+                Assert.Empty(Suit(win));
+                Sql(win, "UPDATE ProjPrice SET Price = 500");
+                TheProgram.Press(FormMain.theMainForm.c1ToolBar, "计算当前(&C)");
+                Assert.Equal(1000m, Scalar(win, "SELECT Total FROM ProjTable WHERE Name = '水轮机'"));
+            }
+            finally { win.Close(); }
+        }
+
+        [Fact]
         public void ComputingAllTotalsTheOtherFeesWhoseTabWasNeverShown()
         {
             FormItem win = TheProgram.OpenWindow("独立费用");

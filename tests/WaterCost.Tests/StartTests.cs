@@ -63,6 +63,12 @@ namespace WaterCost.Tests
                 Click(dlg, "DlgLogin_Load");
                 Assert.Equal(new[] { Resource.Items["KEY_WAR_LOGIN"] }, TheProgram.Answer(() => Click(dlg, "Button_Login_Click"), null));
                 Assert.False(dlg.LoginSuccess);
+                LoginConfig refused = TheProgram.Config("admin", "admin");
+                refused.m_SqlServPass = "not-the-password";
+                DlgLogin server = new DlgLogin(refused, true);
+                Click(server, "DlgLogin_Load");
+                Assert.Empty(TheProgram.Answer(() => Click(server, "Button_Login_Click"), null));
+                Assert.Equal(refused.MAX_HEIGHT, server.Height);
                 Ctl<TextBox>(dlg, "TextBox_UserPassW").Text = "admin";
                 Assert.Empty(TheProgram.Answer(() => Click(dlg, "Button_Login_Click"), null));
                 Assert.True(dlg.LoginSuccess);
@@ -296,6 +302,8 @@ namespace WaterCost.Tests
             Assert.Empty(TheProgram.Answer(() => Click(manager, "ButtonDelete_Click"), null, DialogResult.Yes).FindAll(t => t != Resource.Items["SURE_DELETE_ITEM", name]));
             Assert.Equal(-1, grid.FindRow(name, 1, 1, false));
             Assert.False(DBUtility.ExistsDbName(db));
+            grid.Row = -1;
+            Assert.Empty(TheProgram.Answer(() => Click(manager, "ButtonExport_Click"), null));
             manager.Dispose();
             File.Delete(file);
         }

@@ -446,6 +446,63 @@ namespace WaterCost.Tests
         }
 
         [Fact]
+        public void AQuantityBetweenTwoChangeSchemesMovesEachResourceTowardsItsOwnLineInTheOther()
+        {
+            TheProgram.SignIn();
+            Func<string, int> foundation = sql => VbLibrary.DataLayer.SqlHelper.ExecuteNonQuery(VbLibrary.DataLayer.FoundationConnstr.ConnStr, System.Data.CommandType.Text, sql);
+            foundation("INSERT INTO RationChangeWay (ChangeWayID, MainID, RationSort, WayName, Number, IsSelect) VALUES (2, 1, 1, 'Ⅳ类土', 2, 0)");
+            foundation("INSERT INTO RationChangeDetail (ChangeWayID, RationSort, GljCode, ChangeCode, Number) VALUES (2, 1, 'C00006', '*', 5), (2, 1, 'A0004', '*', 2.3)");
+            try
+            {
+                FormItem win = PriceWithNorm("定额内插", "00010001", "10001", f =>
+                {
+                    if (f is Business.Dialog.DlgInsertDetail.DlgRationChangeAction)
+                    {
+                        BaseGrid ways = ((Business.Dialog.DlgInsertDetail.DlgRationChangeAction)f).m_GridWay;
+                        Edit(ways, ways.Rows.Fixed, ways.ColFixed + WaterCost.Ixtator.Dialog.PrjRationChangeWayCol.calISselect, true);
+                        ((Button)f.Controls.Find("btnOK", true)[0]).PerformClick();
+                        return true;
+                    }
+                    if (!(f is Business.Dialog.DlgInsertDetail.DlgRationChangeModel)) return false;
+                    f.Controls.Find("txtModel", true)[0].Text = "1.5";
+                    ((Button)f.Controls.Find("btnOK", true)[0]).PerformClick();
+                    return true;
+                });
+                BaseGrid details = win.m_PrjModule.m_prjRationDetailFoundation.TheGrid;
+                // Halfway from Ⅲ类土's 1.3 to Ⅳ类土's 2.3: 78.2 × 1.8.
+                Assert.Equal(140.76, Convert.ToDouble(Cell(details, RowOf(details, PrjRationFetailCols.GljCode, "A0004"), PrjRationFetailCols.NewAmount)), 4);
+            }
+            finally
+            {
+                foundation("DELETE FROM RationChangeDetail WHERE ChangeWayID = 2");
+                foundation("DELETE FROM RationChangeWay WHERE ChangeWayID = 2");
+            }
+        }
+
+        [Fact]
+        public void EachNormDialogShowsTheTextOfTheChapterPicked()
+        {
+            FormItem win = OpenPricePage("章节说明");
+            Click(win.m_PrjModule.m_prjPriceFoundation.TheGrid.UIElement.COMM_ADD);
+            foreach (string[] norm in new[] { new[] { "00010001", "10001", "人工挖土;" }, new[] { "00040001", "40001", "混凝土浇筑;" } })
+            {
+                string shown = null;
+                TheProgram.Answer(() => Click(win.m_PrjModule.m_prjPriceRationFoundation.TheGrid.UIElement.COMM_ADD), f =>
+                {
+                    if (!(f is WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)) return false;
+                    // From the first chapter, which an earlier dialog may have left selected, to the norm's.
+                    BaseGrid tree = ((WaterCost.Ixtator.Dialog.DlgInsertDetail.FoundationRationSelect)typeof(WaterCost.Ixtator.Dialog.DlgInsertDetail.DlgInsertDetail)
+                        .GetField("rationSelect", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null)).m_TreeChapter;
+                    tree.Row = tree.FindRow("0001", tree.Rows.Fixed, tree.ColFixed + Business.Dialog.DlgInsertDetail.PrjRationChapterCols.TreeCode, false);
+                    PickNorm(f, norm[0], norm[1]);
+                    shown = TheProgram.Field<TextBox>(f, "TxtContext").Text;
+                    return true;
+                }, DialogResult.Yes);
+                Assert.Equal(norm[2], shown);
+            }
+        }
+
+        [Fact]
         public void AFeeClassPricesTheUnitAndAmountsRescaleIt()
         {
             FormItem win = PriceWithNorm("取费计算", "00010001", "10001");

@@ -48,6 +48,7 @@ Public Class frmLocate
         Dim xlSel As Object
         Dim strCell As String
         Dim lngSheet As Integer
+        xlSel = Me.Owner
         strCell = txtCell.Text
         ' CInt throws InvalidCastException on empty or non-numeric text, and rounds fractions to
         ' the nearest even integer, so "2.5" becomes 2.
@@ -57,6 +58,7 @@ Public Class frmLocate
 
     Private Sub frmLocate_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         Dim xlSel As Object
+        xlSel = Me.Owner
         txtSheet.Text = CStr(xlSel.Cell1.GetCurSheet + 1)
     End Sub
 End Class

@@ -405,6 +405,9 @@ namespace Business.Dialog
 
 		private void ButtonExport_Click(object sender, System.EventArgs e)
 		{
+			// This stops on the header row or when there is no selection.
+			if (m_GridItems.Row < m_GridItems.Rows.Fixed || m_GridItems.Row >= m_GridItems.Rows.Count)
+				return;
 			saveDlg.DefaultExt = "dat";
 			saveDlg.FileName = m_GridItems[m_GridItems.Row,1].ToString();
             saveDlg.Filter = "导出项目|*.dat";

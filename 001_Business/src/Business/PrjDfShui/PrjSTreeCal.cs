@@ -611,11 +611,12 @@ namespace Business.PrjDfShui
 		public void btnRoot_Click(object sender,System.EventArgs e)
 		{
 			// Only rows of sort 2 other than the root code C110030 are cleared, and the sort-2
-			// parameters are then copied from GsFoundation under the root code. The delete has to
-			// run before the insert.
+			// parameters are then copied from GsFoundation under the root code, in place of the
+			// ones an earlier click copied. The deletes have to run before the insert.
 			string sqlclear="delete  from dbo.PriceMaterialDFS where Sort=2 and gljcode<>'C110030'";
 			string sqlsynch="insert into dbo.PriceMaterialDFSParMain select  'C110030',[FldEle_ID],[FldEle_Para],[FldEle_Unit],[FldEle_Num],[FldEle_Memo],[FldEle_SPell],[sort] from GsFoundation..PriceMaterialDFSparaDetail where sort=2 ";
 			TheModule.ExecuteNonQuery( System.Data.CommandType.Text,sqlclear);
+			TheModule.ExecuteNonQuery( System.Data.CommandType.Text,"delete from dbo.PriceMaterialDFSParMain where sort=2 and gljcode='C110030'");
 			TheModule.ExecuteNonQuery( System.Data.CommandType.Text,sqlsynch);
 		}
 

@@ -323,7 +323,7 @@ namespace Business.PrjMachine
                     // stands, so old 2 with "+1" evaluates "2+1". Anything else is treated as a
                     // multiplier, so "1.5" becomes "2*1.5".
                     if (changeAmountTmp.StartsWith("*") || changeAmountTmp.StartsWith("+")
-                            || changeAmountTmp.StartsWith("_")) dat += changeAmountTmp;
+                            || changeAmountTmp.StartsWith("-")) dat += changeAmountTmp;
                     else dat = dat + "*" + changeAmountTmp;
 
                     newAmountTmp = CalcluteNormalExpress.Calclute(dat);

@@ -191,14 +191,15 @@ namespace Business.PrjMachine
         }
 
         /// <summary>
-        /// Next code within one model name: take the largest existing code and add one to the
-        /// number after its first underscore. For example "JV0012_3" becomes "JV0012_4". A code
-        /// without an underscore gets "_0". If the suffix does not parse, the number stays 0.
+        /// Next code within one model name: take the longest existing code, the largest of those,
+        /// so that "_10" counts after "_9", and add one to the number after its first underscore.
+        /// For example "JV0012_3" becomes "JV0012_4". A code without an underscore gets "_0". If
+        /// the suffix does not parse, the number stays 0.
         /// </summary>
         private string getAutoGljCode(string strNum)
         {
             //定额编码
-            string sql = "SELECT max(gljcode)  FROM PriceMachine  WHERE ggname='" + SqlText(strNum) + "'";
+            string sql = "SELECT TOP 1 gljcode  FROM PriceMachine  WHERE ggname='" + SqlText(strNum) + "' ORDER BY LEN(gljcode) DESC, gljcode DESC";
             object result = TheModule.ExecuteScalar(CommandType.Text, sql);
             string code = result.ToString().Trim();
             int position = code.IndexOfAny("_".ToCharArray());
@@ -475,8 +476,8 @@ namespace Business.PrjMachine
                 m_Filter.Append(") ");
             }
 
-            // When no tree node is selected, the filter starts with " AND". This branch and the
-            // next then assume that the node clause was written.
+            // When no tree node is selected, the filter has no node clause, so the next clause
+            // is written without its " AND".
             if (txtResult.Text.Trim().Length > 0)//快速过滤
             {
 
@@ -488,12 +489,12 @@ namespace Business.PrjMachine
                 // Without the fuzzy box, the text must match spell, code or name exactly. With it,
                 // any substring matches.
                 if (CheckBoxSoSo.Checked) Item = "%" + Item + "%";
-                m_Filter.Append(" AND ( Spell LIKE '" + Item + "' OR GljCode LIKE '" + Item + "' OR "
+                m_Filter.Append((m_Filter.Length > 0 ? " AND" : "") + " ( Spell LIKE '" + Item + "' OR GljCode LIKE '" + Item + "' OR "
                     + "Name LIKE '" + Item + "')");
             }
 
 
-            if (CheckBoxBig0.Checked) m_Filter.Append(" AND isused=1");
+            if (CheckBoxBig0.Checked) m_Filter.Append((m_Filter.Length > 0 ? " AND" : "") + " isused=1");
 
             _set.Tables[0].DefaultView.RowFilter = m_Filter.ToString();
         }

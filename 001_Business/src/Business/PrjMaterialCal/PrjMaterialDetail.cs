@@ -540,13 +540,13 @@ namespace Business.PrjMaterialCal
                 temp = System.Text.RegularExpressions.Regex.Replace(temp, @"[\*\[\]]", "[$0]");
                 if (cbSoSo.Checked) temp = "%" + temp + "%";
 
-                m_Filter.Append(" AND ( Spell LIKE '" + temp + "' OR GljCode LIKE '" + temp + "' OR Name LIKE '" + temp + "' )");
+                m_Filter.Append((m_Filter.Length > 0 ? " AND" : "") + " ( Spell LIKE '" + temp + "' OR GljCode LIKE '" + temp + "' OR Name LIKE '" + temp + "' )");
             }
 
-            if (cbOnlyUsed.Checked) m_Filter.Append(" AND isused=1");
+            if (cbOnlyUsed.Checked) m_Filter.Append((m_Filter.Length > 0 ? " AND" : "") + " isused=1");
             if (cbBigger0.Checked)
             {
-                sFilter += "AND (" + m_Filter.ToString() + ")";
+                if (m_Filter.Length > 0) sFilter += "AND (" + m_Filter.ToString() + ")";
 
                 _set.Tables[0].DefaultView.RowFilter = sFilter;
             }

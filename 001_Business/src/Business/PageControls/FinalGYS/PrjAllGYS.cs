@@ -269,12 +269,15 @@ namespace Business.PageControls.FinalGYS
         {
             Cursor.Current = Cursors.WaitCursor;
             // Writing these values raises TextChanged and CheckedChanged, which call
-            // UpdateData(false) and write the values back to the source.
-            this.ckbByhand.Checked = m_prjMoneyFinalInfor.GYSByhand;
-            this.txtbankNum.Text = m_prjMoneyFinalInfor.GYSbankNum.ToString();
-            this.txtcaption.Text = m_prjMoneyFinalInfor.GYScaption.ToString();
-            this.txtBaseFeeP.Text = m_prjMoneyFinalInfor.baseFeeP.ToString();
-            this.txtPriceDiffFee.Text = m_prjMoneyFinalInfor.PriceDiffFee.ToString();
+            // UpdateData(false) and write the boxes back to the source, so every value is read
+            // from the source before the first one is written.
+            bool byhand = m_prjMoneyFinalInfor.GYSByhand;
+            decimal bankNum = m_prjMoneyFinalInfor.GYSbankNum, caption = m_prjMoneyFinalInfor.GYScaption, baseFeeP = m_prjMoneyFinalInfor.baseFeeP, priceDiffFee = m_prjMoneyFinalInfor.PriceDiffFee;
+            this.ckbByhand.Checked = byhand;
+            this.txtbankNum.Text = bankNum.ToString();
+            this.txtcaption.Text = caption.ToString();
+            this.txtBaseFeeP.Text = baseFeeP.ToString();
+            this.txtPriceDiffFee.Text = priceDiffFee.ToString();
             base.DataFromSource2UI();
             Cursor.Current = Cursors.Default;
         }

@@ -212,11 +212,12 @@ namespace Business.PageControls.FinalGYS
         protected override void FuncCalcluteAll()
         {
             PageControlBase[] als = new PageControlBase[4] { PrjMoneyYear, PrjMoneyMove, PrjpeopleMove, PrjAllGYS };
-            // Selects every tab in turn, which fires SelectionChanged and runs the permission
-            // check for each view; the array above is not used by this loop.
+            // Selects every tab in turn, which loads its view and runs its permission check, then
+            // calculates that view; the array holds the views in tab order.
             for (int i = 0; i < this.FinalGYSMain.TabPages.Count; i++)
             {
                 this.FinalGYSMain.SelectedIndex = i;
+                als[i].CalcluteAll();
             }
         }
 	}

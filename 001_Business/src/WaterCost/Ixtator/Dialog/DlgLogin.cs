@@ -462,9 +462,15 @@ namespace WaterCost.Ixtator.Dialog
                 this.loginCfg = GetConfig();
 
                 // The base database is attached first, so the connection check below finds it. A
-                // false return leaves without any message, and the finally block still restores
-                // the cursor.
-                if (!InstallFoundation(this.loginCfg)) return;
+                // false return (the server cannot be reached, refuses the SQL login or cannot
+                // attach) opens the settings panel without any message, and the finally block
+                // still restores the cursor.
+                if (!InstallFoundation(this.loginCfg))
+                {
+                    this.Height = this.loginCfg.MAX_HEIGHT;
+                    Button_SqlConfig.Text = VbLibrary.Resource.Items["TEXT_EXPAND_LOGINDLGSQL2"];
+                    return;
+                }
 
                 FoundationConnstr.DbConnetError err = FoundationConnstr.Initial(loginCfg.m_SqlServName, loginCfg.m_SqlServUser, loginCfg.m_SqlServPass
                     , "GsFoundation");
@@ -575,11 +581,10 @@ namespace WaterCost.Ixtator.Dialog
                 sConn = string.Format("Server={0}; Database={1}; User Id={2}; Password={3}; Pooling=false",
                     loginCfg.m_SqlServName, "master", loginCfg.m_SqlServUser, loginCfg.m_SqlServPass);
             SqlConnection ConnectDb = new SqlConnection(sConn);
-            // Open runs before the try, so a failure to reach the server is thrown to the caller
-            // rather than returned as false.
-            ConnectDb.Open();
             try
             {
+                // A failure to reach the server is returned as false, as a failed attach is.
+                ConnectDb.Open();
                 string sSQL = "select * from master..sysdatabases where name='GSFoundation'";
                 object obj = SqlHelper.ExecuteScalar(ConnectDb, CommandType.Text, sSQL);
                 // ExecuteScalar yields null only when no row matches, which means the base

@@ -203,14 +203,14 @@ namespace WaterCost.Ixtator.Dialog
                                 {
                                     strGljcode[i] = dtchangedetail.Rows[i]["gljcode"].ToString();
                                     double number = Function.ToDouble(dtchangedetail.Rows[i]["number"], 0);
-                                    double numberafter = Function.ToDouble(dtchangedetailafter.Rows[i]["number"], 0);
+                                    DataRow[] after = dtchangedetailafter.Select("gljcode = '" + strGljcode[i].Replace("'", "''") + "'");
+                                    double numberafter = after.Length > 0 ? Function.ToDouble(after[0]["number"], 0) : number;
                                     // Linear interpolation between this scheme and its neighbour.
                                     // For example, number 10 at quantity 100, neighbour number 6
                                     // at quantity 50, entered quantity 120: 10 + (10 - 6) * (120 -
-                                    // 100) / (100 - 50) = 11.6. Detail rows of the two schemes are
-                                    // paired by position, so both must list the same resources in
-                                    // the same order, and the neighbour needs at least as many
-                                    // rows.
+                                    // 100) / (100 - 50) = 11.6. Each resource is paired with the
+                                    // neighbour's line of the same resource; one the neighbour
+                                    // does not list keeps this scheme's number.
                                     double theChangeNumber = number + (number - numberafter) * (DblNumber - selectNum) / (selectNum - beforeselectNum);
                                     DblNumber1[i] = theChangeNumber;
                                     changeCode[i] = dtchangedetail.Rows[i]["changecode"].ToString();
@@ -334,8 +334,8 @@ namespace WaterCost.Ixtator.Dialog
         public DataTable GetChangeDetail(int changeWayID)
         {
             string rationcode = TheGrid.UserData.ToString();
-            // Detail rows come back in database order. The interpolation above pairs rows by that
-            // order.
+            // Detail rows come back in database order. The interpolation above pairs rows by
+            // resource, not by that order.
             string sql = "select gljcode,changecode,number from gsfoundation.dbo.rationchangedetail where changewayid="
                 + changeWayID + " and rationsort=" + TheGlobalRationSort.ID;
             DataTable dt = TheModule.ExecuteDataset(CommandType.Text, sql).Tables[0];

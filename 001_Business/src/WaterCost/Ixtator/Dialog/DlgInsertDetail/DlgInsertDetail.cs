@@ -195,11 +195,11 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
                 if (!value.ShowPrice)
                     this.m_SelectedGrid.Cols[5].Width = 0;
                 if (!value.ShowAmount)
-                    this.m_SelectedGrid.Cols[6].Width = 0;
-                if (!value.ShowType)
                     this.m_SelectedGrid.Cols[7].Width = 0;
-                if (!value.ShowEdrl)
+                if (!value.ShowType)
                     this.m_SelectedGrid.Cols[8].Width = 0;
+                if (!value.ShowEdrl)
+                    this.m_SelectedGrid.Cols[9].Width = 0;
             }
         }
 
@@ -292,12 +292,12 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
                 this.pageAppendRation.Controls.Add(appendCtrl);
 
                 // rationSelect is static and built only once, then shared by every instance.
-                // Adding it to this page moves it out of any earlier dialog, and RationSort and
-                // the double-click delegate are reassigned to this instance each time.
+                // Adding it to this page moves it out of any earlier dialog, and RationSort, the
+                // chapter text box and the double-click delegate are reassigned to this instance
+                // each time.
                 if (null == rationSelect)
                 {
                     rationSelect = new WaterCost.Ixtator.Dialog.DlgInsertDetail.FoundationRationSelect();
-                    rationSelect.TxtContent = TxtContext;
 
                     theChap.TheModule = _TheModule;
                     rationSelect.m_TreeChapter.InitialBaseGrid(null, theChap);
@@ -315,6 +315,7 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
                 }
 
                 rationSelect.RationSort = this.RationSort;
+                rationSelect.TxtContent = TxtContext;
                 this.pageFoundationRation.Controls.Add(rationSelect);
 
                 PrjSubPrice theSubPrice = new PrjSubPrice();
@@ -1201,11 +1202,10 @@ namespace WaterCost.Ixtator.Dialog.DlgInsertDetail
         {
             try
             {
-                // This checks the value of the cell being edited, in any column. A cell holding 0
-                // cannot be edited, which locks the 类型 cell of machine rows. Text that is not an
-                // integer throws, goes to the handler and leaves editing allowed.
-                int gLJType = (int)int.Parse(this.m_SelectedGrid[e.Row, e.Col].ToString());
-                if (0 == gLJType)
+                // A row whose 类型 is 0, a machine row, cannot have its 类型 cell edited. Text that
+                // is not an integer throws, goes to the handler and leaves editing allowed.
+                int gLJType = (int)int.Parse(this.m_SelectedGrid[e.Row, "类型"].ToString());
+                if (0 == gLJType && e.Col == this.m_SelectedGrid.Cols["类型"].Index)
                 { e.Cancel = true; }
             }
             catch (Exception ex)

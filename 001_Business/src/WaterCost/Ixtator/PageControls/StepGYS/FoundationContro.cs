@@ -226,10 +226,11 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
                 if( this.ItemForm.m_PrjModule.m_PrjProperty.LimitPrice == true )
                 {
                     this.ItemForm.m_PrjModule.m_PrjStepFundation.SetPriceDiff( 1 );
-                    this.ItemForm.m_PrjModule.m_PrjStepFundation.TheGrid.UpdateData( true , null , null );
                 }
+                this.ItemForm.m_PrjModule.m_PrjStepFundation.TheGrid.UpdateData( true , null , null );
                 // Same order as the standalone branch: price difference, reload, cursor reset,
-                // then totals.
+                // then totals; the shown grid is reloaded even without the limit, so the totals
+                // read the prices updated above.
                 this.ItemForm.m_PrjModule.m_PrjStepFundation.TheGrid.Row = this.ItemForm.m_PrjModule.m_PrjStepFundation.TheGrid.Rows.Fixed;
                 this.ItemForm.m_PrjModule.m_PrjStepFundation.AggreteAllTotalNode();
                 this.ActiveControl = this.ItemForm.m_PrjModule.m_PrjStepFundation.TheGrid;

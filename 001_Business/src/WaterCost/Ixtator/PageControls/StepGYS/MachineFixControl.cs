@@ -263,12 +263,13 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
             }
             else
             {
-                // Same limit-price step as above, applied to the grid that is already shown.
+                // Same limit-price step as above, applied to the grid that is already shown, which
+                // is reloaded in any case so the aggregation reads the prices updated above.
                 if (this.m_ItemForm.m_PrjModule.m_PrjProperty.LimitPrice)
                 {
                     this.ItemForm.m_PrjModule.m_PrjStepMachineFix.SetPriceDiff(2);
-                    this.ItemForm.m_PrjModule.m_PrjStepMachineFix.TheGrid.UpdateData(true, null, null);
                 }
+                this.ItemForm.m_PrjModule.m_PrjStepMachineFix.TheGrid.UpdateData(true, null, null);
                 this.ItemForm.m_PrjModule.m_PrjStepMachineFix.TheGrid.Row = this.ItemForm.m_PrjModule.m_PrjStepMachineFix.TheGrid.Rows.Fixed; ;
                 this.ItemForm.m_PrjModule.m_PrjStepMachineFix.AggreteAllTotalNode();
                 this.ActiveControl = this.ItemForm.m_PrjModule.m_PrjStepMachineFix.TheGrid;

@@ -205,8 +205,10 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
             }
             else
             {
-                // Moves the cursor to the first non-fixed row before aggregating, so no cell on
+                // The shown grid is reloaded so the totals read the prices updated above. The
+                // cursor then moves to the first non-fixed row before aggregating, so no cell on
                 // the visible grid is still being edited during the recalculation.
+                this.ItemForm.m_PrjModule.m_PrjStepOtherFee.TheGrid.UpdateData(true, null, null);
                 this.ItemForm.m_PrjModule.m_PrjStepOtherFee.TheGrid.Row = this.ItemForm.m_PrjModule.m_PrjStepOtherFee.TheGrid.Rows.Fixed; ;
                 this.ItemForm.m_PrjModule.m_PrjStepOtherFee.AggreteAllTotalNode();
                 this.ActiveControl = this.ItemForm.m_PrjModule.m_PrjStepOtherFee.TheGrid;

@@ -264,8 +264,9 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
 				if(m_ItemForm.m_PrjModule.m_PrjProperty.LimitPrice )
 				{
 					this.ItemForm.m_PrjModule.m_PrjStepStellFix.SetPriceDiff(3);
-					this.ItemForm.m_PrjModule.m_PrjStepStellFix.TheGrid.UpdateData(true,null,null);
 				}
+				// Reloaded in any case, so the roll-up reads the prices updated above.
+				this.ItemForm.m_PrjModule.m_PrjStepStellFix.TheGrid.UpdateData(true,null,null);
 				
 				this.ItemForm.m_PrjModule.m_PrjStepStellFix.TheGrid.Row =  this.ItemForm.m_PrjModule.m_PrjStepStellFix.TheGrid.Rows.Fixed;
 		

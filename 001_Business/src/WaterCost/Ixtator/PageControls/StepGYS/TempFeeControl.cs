@@ -251,8 +251,9 @@ namespace WaterCost.Ixtator.PageControls.StepGYS
 				{
 					//更新限价后价格
 					this.ItemForm.m_PrjModule.m_PrjStepTempFee.SetPriceDiff( 4 ); //4、8            
-					this.ItemForm.m_PrjModule.m_PrjStepTempFee.TheGrid.UpdateData( true );									
 				}	
+				// Reloaded in any case, so the totals read the prices updated above.
+				this.ItemForm.m_PrjModule.m_PrjStepTempFee.TheGrid.UpdateData( true );									
 								
 				this.ItemForm.m_PrjModule.m_PrjStepTempFee.TheGrid.Row = this.ItemForm.m_PrjModule.m_PrjStepTempFee.TheGrid.Rows.Fixed;
 				this.ItemForm.m_PrjModule.m_PrjStepTempFee.AggreteAllTotalNode();
